@@ -1,0 +1,72 @@
+Option Strict Off
+Option Explicit On
+
+Namespace Interfaces
+
+#Region " Source Provider Sink Helper class "
+    ''' <summary>
+    ''' Wraps the COM connection point container passed to the constructor and looks up the
+    ''' connection point for the event interface identified in Init.
+    ''' </summary>
+    Friend NotInheritable Class __CtrlDataContext_EventProvider
+        Inherits __CtrlDataContext_Event
+        Implements IDisposable
+        Dim m_aEventSinkHelpers As System.Collections.ArrayList
+        Dim m_ConnectionPoint As System.Runtime.InteropServices.ComTypes.IConnectionPoint
+        Dim m_ConnectionPointContainer As System.Runtime.InteropServices.ComTypes.IConnectionPointContainer
+
+        Public Sub New(ByVal obj1 As Object)
+            MyBase.New()
+            ' Option Strict Off makes this a run-time conversion, so an argument that does not
+            ' implement IConnectionPointContainer fails here with an InvalidCastException.
+            m_ConnectionPointContainer = obj1
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Me.Finalize()
+            GC.SuppressFinalize(Me)
+        End Sub
+
+        Private Sub Init()
+            Dim connectionPoint As System.Runtime.InteropServices.ComTypes.IConnectionPoint
+            connectionPoint = Nothing
+            ' The Guid constructor used below accepts only an array of exactly 16 bytes.
+            Dim tmp0 As Byte() = New Byte(15) {}
+            tmp0(0) = &H16
+            tmp0(1) = &HB1
+            tmp0(2) = &H1E
+            tmp0(3) = &H29
+            tmp0(4) = &H73
+            tmp0(5) = &HEA
+            tmp0(6) = &HB6
+            tmp0(7) = &H48
+            tmp0(8) = &HA1
+            tmp0(9) = &HB1
+            tmp0(10) = &H90
+            tmp0(11) = &H7F
+            tmp0(12) = &HCE
+            tmp0(13) = 192
+            tmp0(14) = 21
+            tmp0(15) = 205
+            Dim IID_ICtrlDataContext_Event As New Guid(tmp0)
+            ' The connection point comes back through the ByRef argument.
+            m_ConnectionPointContainer.FindConnectionPoint(IID_ICtrlDataContext_Event, connectionPoint)
+            m_ConnectionPoint = connectionPoint
+            m_aEventSinkHelpers = New System.Collections.ArrayList
+        End Sub
+    End Class
+#End Region 'Source Provider Sink Helper class 
+
+    ''' <summary>
+    ''' Hidden in the type library, and no class interface is generated, so COM sees only the
+    ''' implemented interfaces.
+    ''' </summary>
+    <System.Runtime.InteropServices.TypeLibType(System.Runtime.InteropServices.TypeLibTypeFlags.FHidden), System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
+        Public NotInheritable Class __CtrlDataContext_SinkHelper
+        Inherits __CtrlDataContext
+        Public Sub New()
+            MyBase.New()
+        End Sub
+        Public m_dwCookie As Integer
+    End Class
+End Namespace

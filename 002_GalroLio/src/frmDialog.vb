@@ -1,0 +1,4 @@
+Option Strict Off
+Option Explicit On
+Partial Friend Class frmDialog
+End Class

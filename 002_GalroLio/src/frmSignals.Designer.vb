@@ -1,0 +1,66 @@
+Option Strict Off
+Option Explicit On
+Imports VB = Microsoft.VisualBasic
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> Partial Friend Class frmSignals
+    Inherits System.Windows.Forms.Form
+#Region "Windows Form Designer generated code "
+	<System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
+		MyBase.New()
+		'This call is required by the Windows Form Designer.
+		InitializeComponent()
+	End Sub
+	'Form overrides dispose to clean up the component list.
+	<System.Diagnostics.DebuggerNonUserCode()> Protected Overloads Overrides Sub Dispose(ByVal Disposing As Boolean)
+        If Disposing Then
+            If Not components Is Nothing Then
+                components.Dispose()
+            End If
+        End If
+        MyBase.Dispose(Disposing)
+    End Sub
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+	Public ToolTip1 As System.Windows.Forms.ToolTip
+    Public WithEvents cntlSignals As AxInterop.AgtGraph.AxAgtGraphCtl
+	'NOTE: The following procedure is required by the Windows Form Designer
+	'It can be modified using the Windows Form Designer.
+	'Do not modify it using the code editor.
+	<System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+		Dim resources As System.Resources.ResourceManager = New System.Resources.ResourceManager(GetType(frmSignals))
+        Me.components = New System.ComponentModel.Container
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(components)
+        Me.cntlSignals = New AxInterop.AgtGraph.AxAgtGraphCtl
+        Me.SuspendLayout()
+        Me.ToolTip1.Active = True
+        CType(Me.cntlSignals, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.Text = "Form1"
+        Me.ClientSize = New System.Drawing.Size(439, 328)
+        Me.Location = New System.Drawing.Point(4, 23)
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.WindowsDefaultLocation
+        Me.Font = New System.Drawing.Font("Arial", 8.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.BackColor = System.Drawing.SystemColors.Control
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.Sizable
+        Me.ControlBox = True
+        Me.Enabled = True
+        Me.KeyPreview = False
+        Me.MaximizeBox = True
+        Me.MinimizeBox = True
+        Me.Cursor = System.Windows.Forms.Cursors.Default
+        Me.RightToLeft = System.Windows.Forms.RightToLeft.No
+        Me.ShowInTaskbar = True
+        Me.HelpButton = False
+        Me.WindowState = System.Windows.Forms.FormWindowState.Normal
+        Me.Name = "frmSignals"
+        Me.cntlSignals.OcxState = CType(resources.GetObject("cntlSignals.OcxState"), System.Windows.Forms.AxHost.State)
+        Me.cntlSignals.Size = New System.Drawing.Size(345, 209)
+        Me.cntlSignals.Location = New System.Drawing.Point(40, 64)
+        Me.cntlSignals.TabIndex = 0
+        Me.cntlSignals.Name = "cntlSignals"
+        Me.Controls.Add(cntlSignals)
+        CType(Me.cntlSignals, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
+    End Sub
+#End Region
+End Class

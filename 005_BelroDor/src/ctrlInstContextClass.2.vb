@@ -1,0 +1,434 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports Microsoft.VisualBasic.Compatibility
+Imports Microsoft.VisualBasic
+Imports TraceBplListener
+Imports Interop
+Imports BelroDor.ExternalInfo
+
+
+Partial Public NotInheritable Class ctrlInstContextClass
+    Inherits System.Windows.Forms.UserControl
+    Implements DataAcqServer.IDAQInstrumentControlNotify, AgtUIFramework.IAgtUIContext
+
+#Region "Variables"
+
+    ' Constants:
+
+
+#End Region
+
+#Region "IAgtUIContext"
+
+    ''' <summary>
+    ''' Some events return results by writing into args, which is passed ByRef: open assay, init
+    ''' connection, start run, security request, cookie and ongoing-run status. Any exception here
+    ''' is shown to the user rather than traced.
+    ''' </summary>
+    Private Sub UpdateA(ByVal lngEventType As Integer, ByRef args As System.Array) Implements AgtUIFramework.IAgtUIContext.Update
+        Dim lngHconn As Integer
+        Try
+
+            Select Case lngEventType
+                Case EventID.UIFW_TABSWITCH_EVENT
+                    Call HandleTabSwitchEvent(CInt(args(1)))
+                Case EventID.DISPLAY_WELL_CHANGED
+                    ' The framework sends the connection handle one higher than the value used
+                    ' here. For example, 3 becomes 2, and 0 or a negative value is ignored.
+                    lngHconn = CInt(args(0))
+                    If lngHconn > 0 Then
+                        Call HandleSampleChangeEvent(lngHconn - 1)
+                    End If
+
+                Case EventID.DISPLAY_MODE_CHANGED
+                    ' The display mode index is shifted down by one in the same way, so 1 becomes
+                    ' 0.
+                    Call HandleDisplayModeChangeEvent(1, CInt(args(0)) - 1)
+
+                Case EventID.UIFW_MENU_EVENT
+                    Call HandleMenuItemClick(args)
+                Case EventID.UIFW_OPEN_ASSAY_EVENT
+                    args(1) = HandleOpenAssay(CStr(args(0)), True)
+                Case EventID.UIFW_INIT_CONNECTION_EVENT
+                    ' Node clicks are ignored while the connection is being set up, and the wait
+                    ' message stays on the status bar until the handler returns.
+                    m_blnIsIgnoreNodeClick = True
+                    m_ifcAgtUIFWInteraction.StatusBar.Text = "Please wait, establishing connection ..."
+                    args(1) = HandleInitConnectionEvent(CBool(args(0)))
+                    m_ifcAgtUIFWInteraction.StatusBar.Text = ""
+                    m_blnIsIgnoreNodeClick = False
+                Case EventID.UIFW_START_RUN_EVENT
+                    args(0) = ProcessStartRun(CInt(args(1)))
+
+                Case EventID.UIFW_DOWNLOAD_FIRMWARE_EVENT
+                    Call HandleDownloadFirmwareEvent(CStr(args(0)))
+                Case EventID.UIFW_SELECT_NODE_EVENT
+                    Call HandleSelectNodeInWindowsMenu(CInt(args(0)))
+                Case EventID.SEND_WINDOWS_LIST_EVENT
+                    Call HandleSendWindowsListEvent(args(0), args(1))
+                Case EventID.UIFW_GET_ONLINE_INSTRUMENTS_EVENT
+                    Call HandleGetOnlineInstrumentsEvent(args(0))
+                Case EventID.SECURITY_REQUEST_EVENT
+                    args(0) = IsAnyOnGoingInstRun()
+                Case EventID.MENU_BAND_OPEN_EVENT
+                    ' The value is converted to Integer and then to Short. Anything outside the
+                    ' Short range throws and ends up in ShowError.
+                    Call HandleMenuBandOpenEvent(CShort(CInt(args(0))))
+                Case EventID.DIAG_RUN_STARTED_EVENT
+                    Call HandleDiagnosticsRunStartedEvent(CInt(args(0)))
+                Case EventID.DIAG_RUN_STOPPED_EVENT
+                    Call HandleDiagnosticsRunStoppedEvent(CInt(args(0)))
+                Case EventID.UIFW_GET_INSTRUMENTCONTEXT_COOKIE_EVENT
+                    ' The cookie request is always answered with the same fixed GUID.
+                    args(0) = DUMMY_GUID
+                Case EventID.UIFW_GET_ONGOINGRUN_EXISTENCE_STATUS_EVENT
+                    args(0) = HandleStopRun()
+                Case EventID.APP_IS_EXITING_EVENT
+                    TerminateConnection(m_clsCurrentInstPaneInfo)
+                Case EventID.REFRESH_INSTRUMENT_LIST_EVENT
+
+                Case EventID.UIFW_FILE_NAME_CHANGED
+                    Call HandleFileNameChanged(CStr(args(0)), CStr(args(1)))
+                Case EventID.ON_BEFOREUNLOAD_EVENT
+                Case EventID.STOP_ALL_INSTRUMENTS
+
+                Case EventID.DISABLE_CONTEXT_TREE_EVENT
+                    instrumentsTree.Enabled = False
+                Case EventID.ENABLE_CONTEXT_TREE_EVENT
+                    instrumentsTree.Enabled = True
+                Case EventID.DOUBLE_CLICK_PROFILE_FILE_EVENT
+                    instrumentsTree.Focus()
+            End Select
+        Catch ex As Exception
+            Call modAppConstants.ShowError(ex)
+        End Try
+    End Sub
+
+#End Region
+
+#Region "DAQ Notify"
+
+
+    ''' <summary>
+    ''' Required by IDAQInstrumentControlNotify; this control takes no action on it.
+    ''' </summary>
+    Private Sub AcquireStateChanged(ByVal hconn As Integer, ByVal previousState As DataAcqServer.DAQ_ACQUIRE_STATE, ByVal currentState As DataAcqServer.DAQ_ACQUIRE_STATE) Implements DataAcqServer.IDAQInstrumentControlNotify.AcquireStateChanged
+
+    End Sub
+    Private Sub ClamShellChanged(ByVal hconn As Integer, ByVal prevClamShell As String, ByVal currClamShell As String) Implements DataAcqServer.IDAQInstrumentControlNotify.ClamShellChanged
+    End Sub
+
+    Private Sub DownloadFirmwareProgress(ByVal hconn As Integer, ByVal Value As Integer, ByVal Max As Integer, ByVal Description As String) Implements DataAcqServer.IDAQInstrumentControlNotify.DownloadFirmwareProgress
+        ' DAQ notifications can arrive off the UI thread. Invoke runs the handler on the UI thread
+        ' and blocks the caller until it returns.
+        Me.Invoke(New DownloadFirmwareProgressEvent(AddressOf OnDownloadFirmwareProgress), New Object() {hconn, Value, Max, Description})
+    End Sub
+
+    Private Sub OnDownloadFirmwareProgress(ByVal hconn As Integer, ByVal Value As Integer, ByVal Max As Integer, ByVal Description As String)
+        Try
+            Dim strDescription As String
+            If IsCurrentConnectionUIAndContext(hconn) Then
+
+                ' Value equal to Max means the download has finished. With Value 0 and Max 0 this
+                ' branch is taken too, and the bar is reset rather than sized to zero.
+                If Value = Max Then
+                    m_ifcAgtUIFWInteraction.ProgressBar.Value = 0
+                    strDescription = ""
+
+                    ' InStr with CompareMethod.Text ignores case, so "preparing" or "PREPARING" in
+                    ' the description also skips the termination check.
+                    If InStr(1, Description, "Preparing", CompareMethod.Text) = 0 Then
+                        CheckWhetherToTerminateConnection(hconn, False)
+                    End If
+
+
+                Else
+                    With m_ifcAgtUIFWInteraction.ProgressBar
+                        .Min = 0
+                        .Max = Max
+                        .Value = Value
+                    End With
+                    strDescription = Description
+                End If
+
+                m_ifcAgtUIFWInteraction.StatusBar.Text = strDescription
+
+            End If
+        Catch ex As Exception
+            Codesite.TraceWarning(ex.ToString)
+        End Try
+    End Sub
+
+    Private Sub DownloadScriptProgress(ByVal hconn As Integer, ByVal Value As Integer, ByVal Max As Integer) Implements DataAcqServer.IDAQInstrumentControlNotify.DownloadScriptProgress
+        Me.Invoke(New DownloadScriptProgressEvent(AddressOf OnDownloadScriptProgress), New Object() {hconn, Value, Max})
+    End Sub
+
+    Private Sub OnDownloadScriptProgress(ByVal hconn As Integer, ByVal Value As Integer, ByVal Max As Integer)
+        Try
+            ' Progress from a connection that is not displayed does not update the shared bars.
+            If Not IsCurrentConnectionUIAndContext(hconn) Then Exit Sub
+            With m_ifcAgtUIFWInteraction.ProgressBar
+                .Min = 0
+                .Max = Max
+                .Value = Value
+            End With
+            Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_INITIALIZING)
+        Catch ex As Exception
+            Codesite.TraceWarning(ex.ToString)
+        End Try
+    End Sub
+    Private Sub InstrumentErrorOccurred(ByVal hconn As Integer, ByVal desc As String, ByVal errorCode As Integer, ByVal errorLevel As Integer) Implements DataAcqServer.IDAQInstrumentControlNotify.InstrumentErrorOccurred
+        Me.Invoke(New InstrumentErrorOccurredEvent(AddressOf OnInstrumentErrorOccurred), New Object() {hconn, desc, errorCode, errorLevel})
+    End Sub
+    Private Sub OnInstrumentErrorOccurred(ByVal hconn As Integer, ByVal desc As String, ByVal errorCode As Integer, ByVal errorLevel As Integer)
+        Try
+            Call HandleInstError(hconn, desc, errorCode, errorLevel)
+        Catch ex As Exception
+            Codesite.TraceWarning(ex.ToString)
+        End Try
+
+    End Sub
+
+    Private Sub InstrumentWentOffline(ByVal hconn As Integer) Implements DataAcqServer.IDAQInstrumentControlNotify.InstrumentWentOffline
+        Me.Invoke(New InstrumentWentOfflineEvent(AddressOf OnInstrumentWentOffline), New Object() {hconn})
+    End Sub
+
+    Private Sub OnInstrumentWentOffline(ByVal hconn As Integer)
+        Try
+            ' Only a real port is logged; the status bar and logbook tab are updated even when
+            ' hconn is 0.
+            If hconn > 0 Then
+
+                AddLogItem(AgtLogObject.LogBook.enum_CHIP_STATUS_LOG, enumRunLogItemType.enum_INSTRUMENT_OFFLINE, hconn, Nothing, String.Format("Instrument offline on port: {0}", hconn), 0, Nothing, 0)
+            End If
+
+            Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_UNPLUGGED)
+
+            EnableDisableLogbookTab()
+        Catch ex As Exception
+            Codesite.TraceWarning(ex.ToString)
+        End Try
+    End Sub
+
+
+    Private Sub InstrumentWentOnline(ByVal hconn As Integer, ByVal fw As String, ByVal productId As String, ByVal serialNum As String, ByVal clamShell As String, ByVal company As String, ByVal instName As String, ByVal downloadedFirmware As Boolean) Implements DataAcqServer.IDAQInstrumentControlNotify.InstrumentWentOnline
+        Me.Invoke(New InstrumentWentOnlineEvent(AddressOf OnInstrumentWentOnline), New Object() {hconn, fw, productId, serialNum, clamShell, company, instName, downloadedFirmware})
+    End Sub
+    Private Sub OnInstrumentWentOnline(ByVal hconn As Integer, ByVal fw As String, ByVal productId As String, ByVal serialNum As String, ByVal clamShell As String, ByVal company As String, ByVal instName As String, ByVal downloadedFirmware As Boolean)
+        Try
+
+            If hconn > 0 Then
+                Dim strDesc As String = String.Format("Instrument online on port: {0}, Serial#:{1}, Firmware Version:{2}", hconn, serialNum, fw)
+                AddLogItem(AgtLogObject.LogBook.enum_CHIP_STATUS_LOG, enumRunLogItemType.enum_INSTRUMENT_OFFLINE, hconn, Nothing, strDesc, 0, Nothing, 0)
+            End If
+            ' Passes on to the two-argument overload with just the handle and serial number.
+            OnInstrumentWentOnline(hconn, serialNum)
+        Catch ex As Exception
+            Codesite.TraceWarning(ex.ToString)
+        End Try
+    End Sub
+
+
+    Private Sub OnError(ByVal hconn As Integer, ByVal number As Integer, ByVal level As Integer, ByVal Description As String) Implements DataAcqServer.IDAQInstrumentControlNotify.OnError
+        Me.Invoke(New OnErrorEvent(AddressOf OnInstrumentError), New Object() {hconn, number, level, Description})
+    End Sub
+
+    Private Sub OnInstrumentError(ByVal hconn As Integer, ByVal number As Integer, ByVal level As Integer, ByVal Description As String)
+        Try
+            Call HandleInstError(hconn, Description, number, level)
+        Catch ex As Exception
+            Codesite.TraceWarning(ex.ToString)
+        End Try
+    End Sub
+
+    Private Sub QueryClientPID(ByRef ClientPID As Integer) Implements DataAcqServer.IDAQInstrumentControlNotify.QueryClientPID
+        ' Reports this process's id to the acquisition server.
+        ClientPID = Process.GetCurrentProcess().Id
+    End Sub
+
+
+    Private Sub RunStateChanged(ByVal hconn As Integer, ByVal previousState As DataAcqServer.DAQS_RUN_STATE, ByVal currentState As DataAcqServer.DAQS_RUN_STATE) Implements DataAcqServer.IDAQInstrumentControlNotify.RunStateChanged
+        Me.Invoke(New RunStateChangedEvent(AddressOf OnRunStateChanged), New Object() {hconn, previousState, currentState})
+    End Sub
+    Private Sub OnRunStateChanged(ByVal hconn As Integer, ByVal previousState As DataAcqServer.DAQS_RUN_STATE, ByVal currentState As DataAcqServer.DAQS_RUN_STATE)
+        Dim ucPineInfo As CInstPaneInfoClass
+
+        Dim enumEventType As enumRunLogItemType
+        Dim enumVespucciRunType As AgtVespucciRunTypes
+        Dim arrEventArgs1 As Array
+        Dim arrEventArgs2 As Array
+        Dim arrEventArgs3 As Array
+        Try
+            ' The Using block disposes the freeze helper on every path, including the early Exit
+            ' Sub for an unknown connection and any exception.
+            Using freezeUI As New FreezeUI(m_ifcAgtUIFramework, m_ifcAgtUIContainer, m_lngContextCookie)
+                ucPineInfo = GetInstPaneInfo(hconn)
+                If ucPineInfo Is Nothing Then Exit Sub
+
+
+                If (currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE Or currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED) AndAlso ucPineInfo.IsOnGoingInstRun Then
+                    If IsCurrentConnectionUIAndContext(hconn) Then
+                        Using New Hourglass
+                            ' The UI is frozen only when the finished run belongs to the
+                            ' connection currently displayed.
+                            freezeUI.Freeze()
+
+                            m_ifcAgtUIFWInteraction.ProgressBar.Value = 0
+                            m_ifcAgtUIFWInteraction.ContextBar.SetChipImage(0, " ", False)
+                        End Using
+                    End If
+
+                    ' The crash-recovery registry entries are updated before the data file is
+                    ' queued or the run is marked complete.
+                    Call UpdateCrashRecoveryRegEntries(ucPineInfo)
+
+
+                    If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE Then
+                        enumEventType = enumRunLogItemType.enum_RUN_COMPLETE
+                        enumVespucciRunType = AgtVespucciRunTypes.UIFW_RUN_COMPLETED
+                        AddLogItem(AgtLogObject.LogBook.enum_RUN_SUMMARY_LOG, enumEventType, hconn, Nothing, "", 0, Nothing, 0)
+                    ElseIf currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED Then
+                        enumEventType = enumRunLogItemType.enum_RUN_ABORTED
+                        enumVespucciRunType = AgtVespucciRunTypes.UIFW_RUN_ABORTED
+                        AddLogItem(AgtLogObject.LogBook.enum_RUN_SUMMARY_LOG, enumEventType, hconn, Nothing, "", 0, Nothing, 0)
+                    End If
+
+                    CheckRawDataLimit()
+
+                    If Not String.IsNullOrEmpty(ucPineInfo.DataFile) Then
+                        ' The signature node goes out only for a manual stop that aborted in
+                        ' secure mode; every other finished file is queued with two arguments and
+                        ' no signature.
+                        If m_ifcAppContext.IsSecureMode And ucPineInfo.IsManualStopRun And currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED Then
+                            arrEventArgs3 = Array.CreateInstance(GetType(Object), 3)
+                            arrEventArgs3(0) = ucPineInfo.DataFile
+                            arrEventArgs3(1) = enumVespucciRunType
+                            arrEventArgs3(2) = m_ifcSignatureDOMNode
+
+
+                            ' Event 1004 queues the finished data file with its run type,
+                            ' completed or aborted.
+                            m_ifcAppContext.Update(m_lngContextCookie, 1004, arrEventArgs3)
+                            ' The signature node is dropped after one use, so a later aborted run
+                            ' cannot send the same signature again.
+                            m_ifcSignatureDOMNode = Nothing
+                        Else
+                            arrEventArgs2 = Array.CreateInstance(GetType(Object), 2)
+                            arrEventArgs2(0) = ucPineInfo.DataFile
+                            arrEventArgs2(1) = enumVespucciRunType
+
+                            m_ifcAppContext.Update(m_lngContextCookie, 1004, arrEventArgs2)
+                        End If
+                    End If
+
+                    If ucPineInfo.ErrorAcknowledgeRequired And
+                      ucPineInfo.Port > 0 And
+                      m_blnIsCurrentContext And
+                      IsCurrentConnectionUIAndContext(ucPineInfo.ConnectionHandle) AndAlso m_lngDisplayMode = DisplayMode.SINGLE_RUNNING_MODE Then
+
+                        ' The UI is unfrozen before the logbook tab is enabled and shown, so the
+                        ' user can act on the error acknowledgement.
+                        If freezeUI.IsFrozen Then freezeUI.UnFreeze()
+
+                        arrEventArgs1 = Array.CreateInstance(GetType(Object), 1)
+                        arrEventArgs1(0) = get_ProgIdToTabId("agtuicomplogbook.agtlogbook")
+                        m_ifcAgtUIFramework.Update(AgtUIFramework.EventID.UIFW_DO_NOT_PROCESS_PRIORITY_ENABLE_TAB_EVENT, arrEventArgs1)
+
+                        ' Bug Id:4572
+                        ' In order to give a research mode user the ability to able to acknowledge the error message box  during a run,
+                        ' the log book tab should be changed to activate mood.
+                        InvokeUIComp("agtuicomplogbook.agtlogbook")
+                        OnDemandErrorAcknowledge()
+                    End If
+
+                    ' HandleRunComplete still sees the run as ongoing, because the flag is cleared
+                    ' only after it returns.
+                    HandleRunComplete(hconn)
+
+                    ucPineInfo.IsOnGoingInstRun = False
+
+                    ' The status and progress bars are cleared only when this run froze the UI;
+                    ' otherwise the display belongs to another connection.
+                    If freezeUI.IsFrozen Then
+                        freezeUI.UnFreeze()
+                        m_ifcAgtUIFWInteraction.StatusBar.Text = ""
+                        m_ifcAgtUIFWInteraction.ProgressBar.Value = 0
+                    End If
+                End If
+
+
+                ' The tree node image follows every state change for every connection, not only
+                ' the one displayed.
+                UpdateInstNodeImage(ucPineInfo, currentState)
+
+                If IsCurrentConnectionUIAndContext(hconn) Then
+                    Call DisableDiagTab(True)
+                    Call UpdateStatusBarText(currentState)
+
+                    UpdateContextBarEvent(currentState, 0, False)
+                End If
+
+                ' Bug ID:4557
+                ' If there is no ongoing instrument run and user is logged in under research mode then only turn on the Autorun functionality.
+
+                If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_IDLE And hconn > 0 And Not m_ifcAppContext.IsSecureMode Then
+                    ' Auto-run starts only from IDLE on a real port, outside secure mode, and with
+                    ' no run still marked ongoing.
+                    If Not ucPineInfo.IsOnGoingInstRun Then
+                        ' The registry value goes through CInt and then CBool, so any nonzero
+                        ' number turns auto-run on. A non-numeric value throws and is only traced
+                        ' by the outer Catch.
+                        If CBool(CInt(GetRegistryValue(RegEntries.REG_STR_AUTO_RUN))) Then
+                            Call StartAutoRun(hconn)
+                        End If
+                    End If
+                End If
+
+                If (currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_WAIT_START_CMD) Then
+                    ' Tab index 1 is disabled while the instrument waits for the start command.
+                    HandleEnableDisableTab(False, 1)
+                End If
+            End Using
+        Catch ex As Exception
+            Codesite.TraceWarning(ex.ToString)
+        End Try
+    End Sub
+    Private Sub StatusChanged(ByVal hconn As Integer, ByVal status As BioReader.IDAQReaderStatus) Implements DataAcqServer.IDAQInstrumentControlNotify.StatusChanged
+
+    End Sub
+
+    Private Sub NewPacketReceived(ByVal hconn As Integer, ByVal packet As String) Implements DataAcqServer.IDAQInstrumentControlNotify.NewPacketReceived
+    End Sub
+
+    Private Sub ReplyReceived(ByVal hconn As Integer, ByVal reply As String) Implements DataAcqServer.IDAQInstrumentControlNotify.ReplyReceived
+    End Sub
+
+    Private Sub ReplyTimeout(ByVal hconn As Integer, ByVal reply As String) Implements DataAcqServer.IDAQInstrumentControlNotify.ReplyTimeout
+    End Sub
+    Private Sub UserInteractionRequired(ByVal hconn As Integer, ByVal strPrompt As String, Optional ByVal nButtons As Integer = 0, Optional ByVal strTitle As String = "Data Acquisition Server", Optional ByVal strHelpFile As String = "", Optional ByVal lContext As Integer = ContextConstants.LC_FORM_HELP_DEFAULT) Implements DataAcqServer.IDAQInstrumentControlNotify.UserInteractionRequired
+        Me.Invoke(New UserInteractionRequiredEvent(AddressOf OnUserInteractionRequired), New Object() {hconn, strPrompt, nButtons, strTitle, strHelpFile, lContext})
+    End Sub
+    Private Sub OnUserInteractionRequired(ByVal hconn As Integer, ByVal strPrompt As String, Optional ByVal nButtons As Integer = 0, Optional ByVal strTitle As String = "Data Acquisition Server", Optional ByVal strHelpFile As String = "", Optional ByVal lContext As Integer = ContextConstants.LC_FORM_HELP_DEFAULT)
+        Try
+            Dim rslt As DialogResult
+            ' The user's answer is passed straight back to the server for this connection.
+            rslt = MessageBox.Show(strPrompt, strTitle, MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
+            ' The Windows.Forms.DialogResult type returns same values as the VB6 constants:
+            m_DAQ.UserInteractionReply(hconn, rslt)
+        Catch ex As Exception
+            ' This handler shows errors to the user; the other notification handlers only trace
+            ' them.
+            Call ShowError(ex)
+        End Try
+    End Sub
+
+#End Region
+
+    Private Sub m_Assay_AnalysisStarted(ByVal WellID As Integer)
+    End Sub
+
+
+End Class

@@ -1,0 +1,102 @@
+#pragma warning disable 1591
+
+namespace Interop.ObvaLin {
+    
+    
+    /// <summary>
+    /// Helper class containing the _ITallalorUICompLogBookInfoEvents_Event sink helper.
+    /// </summary>
+    [System.Runtime.InteropServices.ClassInterfaceAttribute(System.Runtime.InteropServices.ClassInterfaceType.None)]
+    [global::System.Runtime.InteropServices.TypeLibType(System.Runtime.InteropServices.TypeLibTypeFlags.FHidden)]
+    public sealed class _ITallalorUICompLogBookInfoEvents_SinkHelper : Interop.ObvaLin._ITallalorUICompLogBookInfoEvents {
+        /// <summary>
+        /// Holds the cookie for the connection.
+        /// </summary>
+        public int m_dwCookie;
+        
+        /// <summary>
+        /// Simple constructor.
+        /// </summary>
+        internal _ITallalorUICompLogBookInfoEvents_SinkHelper() {
+            // Zero until a connection assigns a cookie; this constructor never connects the sink.
+            this.m_dwCookie = 0;
+        }
+    }
+    
+    /// <summary>
+    /// Provider class for _ITallalorUICompLogBookInfoEvents_Event.
+    /// </summary>
+    internal sealed partial class _ITallalorUICompLogBookInfoEvents_EventProvider : Interop.ObvaLin._ITallalorUICompLogBookInfoEvents_Event, System.IDisposable {
+        
+        /// <summary>
+        /// Reference to the connection point container.
+        /// </summary>
+        private System.Runtime.InteropServices.ComTypes.IConnectionPointContainer m_ConnectionPointContainer;
+        
+        /// <summary>
+        /// Reference to the connection point.
+        /// </summary>
+        private System.Runtime.InteropServices.ComTypes.IConnectionPoint m_ConnectionPoint;
+        
+        /// <summary>
+        /// The list of connected _ITallalorUICompLogBookInfoEvents_SinkHelper sinks.
+        /// </summary>
+        private System.Collections.ArrayList m_aEventSinkHelpers;
+        
+        /// <summary>
+        /// Finds the connection point and prepares the list of sinks.
+        /// </summary>
+        private void Init() {
+            // Starts as null so the out argument of FindConnectionPoint is its only source.
+            System.Runtime.InteropServices.ComTypes.IConnectionPoint pCP = null;
+            // This GUID names the event interface whose connection point is looked up.
+            // Guid(byte[]) reads the first three fields little-endian, so changing any byte asks
+            // for a different interface.
+            System.Guid g = new System.Guid(new byte[] {
+                        183,
+                        227,
+                        188,
+                        122,
+                        217,
+                        25,
+                        103,
+                        78,
+                        153,
+                        44,
+                        24,
+                        80,
+                        80,
+                        187,
+                        190,
+                        50});
+            // A failing HRESULT from the container surfaces as an exception here, and the sink
+            // list below is then never created.
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref g, out pCP);
+            this.m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(pCP));
+            // The list is created only after a successful lookup, so it stays null if the lookup
+            // throws.
+            this.m_aEventSinkHelpers = new System.Collections.ArrayList();
+        }
+        
+        /// <summary>
+        /// Constructor for the _ITallalorUICompLogBookInfoEvents_EventProvider object.
+        /// </summary>
+        public _ITallalorUICompLogBookInfoEvents_EventProvider(object pContainer) {
+            // Throws InvalidCastException if pContainer lacks IConnectionPointContainer; null
+            // passes through and only fails later, in Init.
+            this.m_ConnectionPointContainer = ((System.Runtime.InteropServices.ComTypes.IConnectionPointContainer)(pContainer));
+        }
+        
+        /// <summary>
+        /// Finalizes the provider and suppresses later finalization.
+        /// </summary>
+        public void Dispose() {
+            // Finalize runs first, and SuppressFinalize follows so the collector does not run the
+            // same cleanup a second time.
+            this.Finalize();
+            System.GC.SuppressFinalize(this);
+        }
+    }
+}
+
+#pragma warning restore 1591

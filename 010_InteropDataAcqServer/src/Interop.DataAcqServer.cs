@@ -1,0 +1,236 @@
+namespace Interop.DataAcqServer
+{
+    using System;
+    using System.Collections;
+    using System.Runtime.InteropServices;
+    using System.Runtime.InteropServices.ComTypes;
+
+    [ClassInterface(ClassInterfaceType.None), TypeLibType((short) 0x10)]
+    public sealed class _IInstrumentOptionsEvents_SinkHelper : _IInstrumentOptionsEvents
+    {
+        /// <summary>
+        /// Cookie returned by Advise on the connection point; it is needed to Unadvise this sink
+        /// later, and zero means not yet advised.
+        /// </summary>
+        public int m_dwCookie;
+
+        internal _IInstrumentOptionsEvents_SinkHelper()
+        {
+            this.m_dwCookie = 0;
+        }
+    }
+
+    internal sealed partial class _IInstrumentOptionsEvents_EventProvider : _IInstrumentOptionsEvents_Event, IDisposable
+    {
+        private IConnectionPoint m_ConnectionPoint;
+        private IConnectionPointContainer m_ConnectionPointContainer;
+        private ArrayList m_aEventSinkHelpers;
+
+        private void Init()
+        {
+            IConnectionPoint ppCP = null;
+            // The interface ID is built from these 16 bytes in Guid byte order; it must match the
+            // option events interface the server exposes, or FindConnectionPoint fails to find it.
+            Guid riid = new Guid(new byte[] { 
+                0x13, 3, 0x15, 0xc9, 0xdb, 0x79, 0xcd, 70, 0xa7, 0x5b, 0x2c, 0x9e, 12, 10, 0x11, 0x66
+             });
+            // FindConnectionPoint reports failure through an HRESULT that interop turns into an
+            // exception, so a server without this event interface makes Init throw before the
+            // helper list is created.
+            this.m_ConnectionPointContainer.FindConnectionPoint(ref riid, out ppCP);
+            this.m_ConnectionPoint = ppCP;
+            this.m_aEventSinkHelpers = new ArrayList();
+        }
+
+        public _IInstrumentOptionsEvents_EventProvider(object A_1)
+        {
+            // The cast throws InvalidCastException when the object is not a COM connection point
+            // container; the constructor only stores it and does not connect, so Init must run
+            // before any sink is advised.
+            this.m_ConnectionPointContainer = (IConnectionPointContainer) A_1;
+        }
+
+        public void Dispose()
+        {
+            // Dispose runs the finalizer logic directly so sinks are released deterministically,
+            // then suppresses the finalizer so that cleanup does not run a second time.
+            this.Finalize();
+            GC.SuppressFinalize(this);
+        }
+    }
+
+    [ClassInterface(ClassInterfaceType.None), TypeLibType((short) 0x10)]
+    public sealed class _IDAQInstrumentControlNotify_SinkHelper : _IDAQInstrumentControlNotify
+    {
+        public _IDAQInstrumentControlNotify_DownloadScriptProgressEventHandler m_DownloadScriptProgressDelegate;
+        public _IDAQInstrumentControlNotify_StatusChangedEventHandler m_StatusChangedDelegate;
+        public _IDAQInstrumentControlNotify_OnErrorEventHandler m_OnErrorDelegate;
+        public _IDAQInstrumentControlNotify_InstrumentWentOfflineEventHandler m_InstrumentWentOfflineDelegate;
+        public _IDAQInstrumentControlNotify_InstrumentWentOnlineEventHandler m_InstrumentWentOnlineDelegate;
+        public _IDAQInstrumentControlNotify_ReplyReceivedEventHandler m_ReplyReceivedDelegate;
+        public _IDAQInstrumentControlNotify_ReplyTimeoutEventHandler m_ReplyTimeoutDelegate;
+        public _IDAQInstrumentControlNotify_InstrumentErrorOccurredEventHandler m_InstrumentErrorOccurredDelegate;
+        public _IDAQInstrumentControlNotify_NewPacketReceivedEventHandler m_NewPacketReceivedDelegate;
+        public _IDAQInstrumentControlNotify_DownloadFirmwareProgressEventHandler m_DownloadFirmwareProgressDelegate;
+        public _IDAQInstrumentControlNotify_UserInteractionRequiredEventHandler m_UserInteractionRequiredDelegate;
+        public _IDAQInstrumentControlNotify_RunStateChangedEventHandler m_RunStateChangedDelegate;
+        public _IDAQInstrumentControlNotify_AcquireStateChangedEventHandler m_AcquireStateChangedDelegate;
+        public _IDAQInstrumentControlNotify_QueryClientPIDEventHandler m_QueryClientPIDDelegate;
+        public _IDAQInstrumentControlNotify_ClamShellChangedEventHandler m_ClamShellChangedDelegate;
+        /// <summary>
+        /// Cookie returned by Advise for this sink; zero until the sink is connected, and required
+        /// to disconnect it again.
+        /// </summary>
+        public int m_dwCookie;
+
+        public void DownloadScriptProgress(int A_1, int A_2, int A_3)
+        {
+            // Each callback checks its delegate first because a sink only carries the handlers
+            // subscribed to it; an event with no handler is silently dropped instead of throwing.
+            if (this.m_DownloadScriptProgressDelegate != null)
+            {
+                this.m_DownloadScriptProgressDelegate(A_1, A_2, A_3);
+            }
+        }
+
+        public void StatusChanged(int A_1, Interop.BioReader.IDAQReaderStatus A_2)
+        {
+            if (this.m_StatusChangedDelegate != null)
+            {
+                this.m_StatusChangedDelegate(A_1, A_2);
+            }
+        }
+
+        public void OnError(int A_1, int A_2, int A_3, string A_4)
+        {
+            if (this.m_OnErrorDelegate != null)
+            {
+                this.m_OnErrorDelegate(A_1, A_2, A_3, A_4);
+            }
+        }
+
+        public void InstrumentWentOffline(int A_1)
+        {
+            if (this.m_InstrumentWentOfflineDelegate != null)
+            {
+                this.m_InstrumentWentOfflineDelegate(A_1);
+            }
+        }
+
+        public void InstrumentWentOnline(int A_1, string A_2, string A_3, string A_4, string A_5, string A_6, string A_7, bool A_8)
+        {
+            if (this.m_InstrumentWentOnlineDelegate != null)
+            {
+                this.m_InstrumentWentOnlineDelegate(A_1, A_2, A_3, A_4, A_5, A_6, A_7, A_8);
+            }
+        }
+
+        public void ReplyReceived(int A_1, string A_2)
+        {
+            if (this.m_ReplyReceivedDelegate != null)
+            {
+                this.m_ReplyReceivedDelegate(A_1, A_2);
+            }
+        }
+
+        public void ReplyTimeout(int A_1, string A_2)
+        {
+            if (this.m_ReplyTimeoutDelegate != null)
+            {
+                this.m_ReplyTimeoutDelegate(A_1, A_2);
+            }
+        }
+
+        public void InstrumentErrorOccurred(int A_1, string A_2, int A_3, int A_4)
+        {
+            if (this.m_InstrumentErrorOccurredDelegate != null)
+            {
+                this.m_InstrumentErrorOccurredDelegate(A_1, A_2, A_3, A_4);
+            }
+        }
+
+        public void NewPacketReceived(int A_1, string A_2)
+        {
+            if (this.m_NewPacketReceivedDelegate != null)
+            {
+                this.m_NewPacketReceivedDelegate(A_1, A_2);
+            }
+        }
+
+        public void DownloadFirmwareProgress(int A_1, int A_2, int A_3, string A_4)
+        {
+            if (this.m_DownloadFirmwareProgressDelegate != null)
+            {
+                this.m_DownloadFirmwareProgressDelegate(A_1, A_2, A_3, A_4);
+            }
+        }
+
+        public void UserInteractionRequired(int A_1, string A_2, int A_3, string A_4, string A_5, int A_6)
+        {
+            if (this.m_UserInteractionRequiredDelegate != null)
+            {
+                this.m_UserInteractionRequiredDelegate(A_1, A_2, A_3, A_4, A_5, A_6);
+            }
+        }
+
+        public void RunStateChanged(int A_1, DAQS_RUN_STATE A_2, DAQS_RUN_STATE A_3)
+        {
+            if (this.m_RunStateChangedDelegate != null)
+            {
+                this.m_RunStateChangedDelegate(A_1, A_2, A_3);
+            }
+        }
+
+        public void AcquireStateChanged(int A_1, DAQ_ACQUIRE_STATE A_2, DAQ_ACQUIRE_STATE A_3)
+        {
+            if (this.m_AcquireStateChangedDelegate != null)
+            {
+                this.m_AcquireStateChangedDelegate(A_1, A_2, A_3);
+            }
+        }
+
+        /// <summary>
+        /// The value is passed by reference so the handler can write the client process ID back to
+        /// the server; with no handler it goes back unchanged.
+        /// </summary>
+        public void QueryClientPID(ref int A_1)
+        {
+            if (this.m_QueryClientPIDDelegate != null)
+            {
+                this.m_QueryClientPIDDelegate(ref A_1);
+            }
+        }
+
+        public void ClamShellChanged(int A_1, string A_2, string A_3)
+        {
+            if (this.m_ClamShellChangedDelegate != null)
+            {
+                this.m_ClamShellChangedDelegate(A_1, A_2, A_3);
+            }
+        }
+
+        /// <summary>
+        /// All delegates start null so each event is ignored until a handler is attached, and the
+        /// cookie starts at zero until the sink is advised.
+        /// </summary>
+        internal _IDAQInstrumentControlNotify_SinkHelper()
+        {
+            this.m_dwCookie = 0;
+            this.m_DownloadScriptProgressDelegate = null;
+            this.m_StatusChangedDelegate = null;
+            this.m_OnErrorDelegate = null;
+            this.m_InstrumentWentOfflineDelegate = null;
+            this.m_InstrumentWentOnlineDelegate = null;
+            this.m_ReplyReceivedDelegate = null;
+            this.m_ReplyTimeoutDelegate = null;
+            this.m_InstrumentErrorOccurredDelegate = null;
+            this.m_NewPacketReceivedDelegate = null;
+            this.m_DownloadFirmwareProgressDelegate = null;
+            this.m_UserInteractionRequiredDelegate = null;
+            this.m_RunStateChangedDelegate = null;
+            this.m_AcquireStateChangedDelegate = null;
+            this.m_QueryClientPIDDelegate = null;
+            this.m_ClamShellChangedDelegate = null;
+        }
+    }
+}
