@@ -8,9 +8,9 @@ Imports Agilent.Bioanalyzer.Diagnostics
  ClassInterface(ClassInterfaceType.None), _
  ComVisible(True), _
  TypeLibType(TypeLibTypeFlags.FControl), _
- ProgId("GarteVia.TallalorDisplayHTML")> _
+ ProgId("GarteVia.AgtDisplayHTML")> _
 Public Class TallalorDisplayHTML
-    Implements Interop.TallalorUIFramework.ITallalorUIComponent
+    Implements Interop.AgtUIFramework.IAgtUIComponent
 
     Private Codesite As New CodesiteTrace("HTML Display Control", Drawing.Color.DarkOrange)
 
@@ -26,42 +26,45 @@ Public Class TallalorDisplayHTML
         AddHandler wbrHTML.DocumentCompleted, AddressOf wbrHTML_DocumentCompleted
     End Sub
 
+    Private Sub wbrHTML_DocumentCompleted(ByVal sender As Object, ByVal e As WebBrowserDocumentCompletedEventArgs)
+    End Sub
+
 
 #Region " ITallalorUIDisplay "
-    Private Sub ITallalorUIComponent_Hide() Implements Interop.TallalorUIFramework.ITallalorUIComponent.Hide
+    Private Sub ITallalorUIComponent_Hide() Implements Interop.AgtUIFramework.IAgtUIComponent.Hide
     End Sub
 
-    Private Sub ITallalorUIComponent_Init(ByVal lngCookie As Integer, ByVal pAppContext As Interop.TallalorUIFramework.ITallalorAppContext) Implements Interop.TallalorUIFramework.ITallalorUIComponent.Init
+    Private Sub ITallalorUIComponent_Init(ByVal lngCookie As Integer, ByVal pAppContext As Interop.AgtUIFramework.IAgtAppContext) Implements Interop.AgtUIFramework.IAgtUIComponent.Init
     End Sub
 
-    Private ReadOnly Property ITallalorUIComponent_MenuItems() As Object Implements Interop.TallalorUIFramework.ITallalorUIComponent.MenuItems
+    Private ReadOnly Property ITallalorUIComponent_MenuItems() As Object Implements Interop.AgtUIFramework.IAgtUIComponent.MenuItems
         Get
             Return Nothing
         End Get
     End Property
-    Private ReadOnly Property ITallalorUIComponent_ToolBarItems() As Object Implements Interop.TallalorUIFramework.ITallalorUIComponent.ToolBarItems
+    Private ReadOnly Property ITallalorUIComponent_ToolBarItems() As Object Implements Interop.AgtUIFramework.IAgtUIComponent.ToolBarItems
         Get
             Return Nothing
         End Get
     End Property
 
-    Private Sub ITallalorUIComponent_OnExit() Implements Interop.TallalorUIFramework.ITallalorUIComponent.OnExit
+    Private Sub ITallalorUIComponent_OnExit() Implements Interop.AgtUIFramework.IAgtUIComponent.OnExit
     End Sub
 
-    Private Sub ITallalorUIComponent_OnPrepareForExit(ByRef blnCancel As Boolean) Implements Interop.TallalorUIFramework.ITallalorUIComponent.OnPrepareForExit
+    Private Sub ITallalorUIComponent_OnPrepareForExit(ByRef blnCancel As Boolean) Implements Interop.AgtUIFramework.IAgtUIComponent.OnPrepareForExit
     End Sub
 
-    Private Sub ITallalorUIComponent_OnSelect(ByVal obj As Object, ByVal blnReLoad As Boolean, ByRef events As System.Array, ByRef eventparams As System.Array) Implements Interop.TallalorUIFramework.ITallalorUIComponent.OnSelect
+    Private Sub ITallalorUIComponent_OnSelect(ByVal obj As Object, ByVal blnReLoad As Boolean, ByRef events As System.Array, ByRef eventparams As System.Array) Implements Interop.AgtUIFramework.IAgtUIComponent.OnSelect
         ' Selection is handled exactly like an update, so a display event passed on select also
         ' loads its page.
         ITallalorUIComponent_Update(events, eventparams)
     End Sub
 
-    Private Sub ITallalorUIComponent_Show() Implements Interop.TallalorUIFramework.ITallalorUIComponent.Show
+    Private Sub ITallalorUIComponent_Show() Implements Interop.AgtUIFramework.IAgtUIComponent.Show
     End Sub
 
 
-    Private Sub ITallalorUIComponent_Update(ByRef events As System.Array, ByRef eventparams As System.Array) Implements Interop.TallalorUIFramework.ITallalorUIComponent.Update
+    Private Sub ITallalorUIComponent_Update(ByRef events As System.Array, ByRef eventparams As System.Array) Implements Interop.AgtUIFramework.IAgtUIComponent.Update
         ' Any failure, such as a malformed address or mismatched arrays, is traced and shown here
         ' instead of being thrown back to the host.
         Try
