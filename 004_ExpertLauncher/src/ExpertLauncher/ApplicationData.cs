@@ -13,7 +13,7 @@ namespace ExpertLauncher
 	class ApplicationData
         : IDisposable
 	{
-        private Interop.agtlicensewrapper.TallalorLicenseWrapperClass licenceWrapper_;
+        private Interop.agtlicensewrapper.AgtLicenseWrapperClass licenceWrapper_;
 		private readonly SystemWaitCursor systemCursor_;
 		private static CodesiteTrace trace_ = new CodesiteTrace("ExpertLauncher", System.Drawing.Color.Firebrick);
         private string commandLine_;
@@ -21,6 +21,21 @@ namespace ExpertLauncher
 		private bool systemIsMinimumVista_;
 		private readonly BASecurityService service_;
 		private readonly ExpertEnvironment environment_;
+
+		/// <summary>
+		/// Shows the wait cursor until the application starts. The application is the shell, Host.exe in the
+		/// launcher's folder; it gets the launcher's own arguments.
+		/// </summary>
+		public ApplicationData(string[] args)
+		{
+			systemCursor_ = new SystemWaitCursor();
+			service_ = new BASecurityService();
+			environment_ = new ExpertEnvironment();
+			licenceWrapper_ = new Interop.agtlicensewrapper.AgtLicenseWrapperClass();
+			systemIsMinimumVista_ = Environment.OSVersion.Version.Major >= 6;
+			executableName_ = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(CurrentProcess), "Host.exe");
+			commandLine_ = string.Join(" ", Array.ConvertAll(args, arg => arg.Length == 0 || arg.IndexOf(' ') >= 0 ? "\"" + arg + "\"" : arg));
+		}
 
 		/// <summary>
 		/// Resets the wait cursor before launching. When not waiting, returns 0 at once, so 0 here
@@ -283,8 +298,9 @@ namespace ExpertLauncher
         {
             get
             {
-                // Strips "vshost." from the path, so "App.vshost.exe" becomes "App.exe".
-                return System.Diagnostics.Process.GetCurrentProcess().MainModule.FileName.Replace("vshost.","");
+                // Strips "vshost." from the path, so "App.vshost.exe" becomes "App.exe". The launcher's own
+                // assembly: under Mono the process's main module is the runtime.
+                return typeof(ApplicationData).Assembly.Location.Replace("vshost.","");
             }
         }
 
@@ -299,7 +315,7 @@ namespace ExpertLauncher
 					{
 						// Compares SIDs, not names. Any failure to resolve the account counts as
 						// false, which leads to a restart under Account.
-						return systemUser.Sid == WindowsIdentity.GetCurrent().User;
+						return systemUser.Sid == new User().UserInfo.Sid;
 					}
 				}
 				catch (Exception ex)
