@@ -13,5 +13,9 @@ namespace Interop.ObvaLin
         DC_TYPE_DIAGNOSE_DC = 1,
         DC_TYPE_SYSTEM_DC = 2,
         DC_TYPE_UIINFO_DC = 3,
+        /// <summary>A container of the caller's own process, kept apart from the four above.</summary>
+        DC_TYPE_LOCAL = 4,
+        /// <summary>The caller does not say which kind the container is.</summary>
+        DC_TYPE_UNKNOWN = -1,
     }
 }

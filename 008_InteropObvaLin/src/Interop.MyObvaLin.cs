@@ -4,11 +4,11 @@ namespace Interop.ObvaLin {
     
     
     /// <summary>
-    /// Helper class containing the _ITallalorUICompLogBookInfoEvents_Event sink helper.
+    /// Helper class containing the _IAgtUICompLogBookInfoEvents_Event sink helper.
     /// </summary>
     [System.Runtime.InteropServices.ClassInterfaceAttribute(System.Runtime.InteropServices.ClassInterfaceType.None)]
     [global::System.Runtime.InteropServices.TypeLibType(System.Runtime.InteropServices.TypeLibTypeFlags.FHidden)]
-    public sealed class _ITallalorUICompLogBookInfoEvents_SinkHelper : Interop.ObvaLin._ITallalorUICompLogBookInfoEvents {
+    public sealed class _IAgtUICompLogBookInfoEvents_SinkHelper : Interop.ObvaLin._IAgtUICompLogBookInfoEvents {
         /// <summary>
         /// Holds the cookie for the connection.
         /// </summary>
@@ -17,16 +17,16 @@ namespace Interop.ObvaLin {
         /// <summary>
         /// Simple constructor.
         /// </summary>
-        internal _ITallalorUICompLogBookInfoEvents_SinkHelper() {
+        internal _IAgtUICompLogBookInfoEvents_SinkHelper() {
             // Zero until a connection assigns a cookie; this constructor never connects the sink.
             this.m_dwCookie = 0;
         }
     }
     
     /// <summary>
-    /// Provider class for _ITallalorUICompLogBookInfoEvents_Event.
+    /// Provider class for _IAgtUICompLogBookInfoEvents_Event.
     /// </summary>
-    internal sealed partial class _ITallalorUICompLogBookInfoEvents_EventProvider : Interop.ObvaLin._ITallalorUICompLogBookInfoEvents_Event, System.IDisposable {
+    internal sealed partial class _IAgtUICompLogBookInfoEvents_EventProvider : Interop.ObvaLin._IAgtUICompLogBookInfoEvents_Event, System.IDisposable {
         
         /// <summary>
         /// Reference to the connection point container.
@@ -39,7 +39,7 @@ namespace Interop.ObvaLin {
         private System.Runtime.InteropServices.ComTypes.IConnectionPoint m_ConnectionPoint;
         
         /// <summary>
-        /// The list of connected _ITallalorUICompLogBookInfoEvents_SinkHelper sinks.
+        /// The list of connected _IAgtUICompLogBookInfoEvents_SinkHelper sinks.
         /// </summary>
         private System.Collections.ArrayList m_aEventSinkHelpers;
         
@@ -79,9 +79,9 @@ namespace Interop.ObvaLin {
         }
         
         /// <summary>
-        /// Constructor for the _ITallalorUICompLogBookInfoEvents_EventProvider object.
+        /// Constructor for the _IAgtUICompLogBookInfoEvents_EventProvider object.
         /// </summary>
-        public _ITallalorUICompLogBookInfoEvents_EventProvider(object pContainer) {
+        public _IAgtUICompLogBookInfoEvents_EventProvider(object pContainer) {
             // Throws InvalidCastException if pContainer lacks IConnectionPointContainer; null
             // passes through and only fails later, in Init.
             this.m_ConnectionPointContainer = ((System.Runtime.InteropServices.ComTypes.IConnectionPointContainer)(pContainer));

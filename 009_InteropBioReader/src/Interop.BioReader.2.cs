@@ -12,93 +12,115 @@ using System.Runtime.InteropServices;
 [Guid ("42058064-CC17-11D6-8AEF-00010236D807")]
 [TypeLibType (TypeLibTypeFlags.FCanCreate)]
 [ClassInterface (ClassInterfaceType.None)]
-[ComImport]
 public class DAQBioReaderClass : IDAQBioReader, DAQBioReader, _IDAQBioReaderEvents_Event, IDAQReaderData, IDAQReplayPackets, IDAQReaderMonitor {
+	/// <summary>
+	/// The reader stand-in, created by its ProgId (there is no COM here). Every member below
+	/// forwards to it; its events come back through one sink advised on its connection point,
+	/// and each event of this class adds its handler to that sink.
+	/// </summary>
+	private readonly dynamic m_reader;
+	private readonly _IDAQBioReaderEvents_SinkHelper m_sink = new _IDAQBioReaderEvents_SinkHelper();
+
+	public DAQBioReaderClass() {
+		m_reader = Microsoft.VisualBasic.Interaction.CreateObject("BioReader.DAQBioReader", "");
+		Guid iid = typeof(_IDAQBioReaderEvents).GUID;
+		((System.Runtime.InteropServices.ComTypes.IConnectionPointContainer)m_reader).FindConnectionPoint(ref iid, out System.Runtime.InteropServices.ComTypes.IConnectionPoint cp);
+		cp.Advise(m_sink, out m_sink.m_dwCookie);
+	}
+
+	public virtual event _IDAQBioReaderEvents_DownloadScriptProgressEventHandler DownloadScriptProgress { add { m_sink.m_DownloadScriptProgressDelegate += value; } remove { m_sink.m_DownloadScriptProgressDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_StatusChangedEventHandler StatusChanged { add { m_sink.m_StatusChangedDelegate += value; } remove { m_sink.m_StatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_OnErrorEventHandler OnError { add { m_sink.m_OnErrorDelegate += value; } remove { m_sink.m_OnErrorDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_InstrumentWentOfflineEventHandler InstrumentWentOffline { add { m_sink.m_InstrumentWentOfflineDelegate += value; } remove { m_sink.m_InstrumentWentOfflineDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_InstrumentWentOnlineEventHandler InstrumentWentOnline { add { m_sink.m_InstrumentWentOnlineDelegate += value; } remove { m_sink.m_InstrumentWentOnlineDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_ReplyReceivedEventHandler ReplyReceived { add { m_sink.m_ReplyReceivedDelegate += value; } remove { m_sink.m_ReplyReceivedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_ReplyTimeoutEventHandler ReplyTimeout { add { m_sink.m_ReplyTimeoutDelegate += value; } remove { m_sink.m_ReplyTimeoutDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_InstrumentErrorOccurredEventHandler InstrumentErrorOccurred { add { m_sink.m_InstrumentErrorOccurredDelegate += value; } remove { m_sink.m_InstrumentErrorOccurredDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_DownloadFirmwareProgressEventHandler DownloadFirmwareProgress { add { m_sink.m_DownloadFirmwareProgressDelegate += value; } remove { m_sink.m_DownloadFirmwareProgressDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_NewPacketReceivedEventHandler NewPacketReceived { add { m_sink.m_NewPacketReceivedDelegate += value; } remove { m_sink.m_NewPacketReceivedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_IdnChangedEventHandler IdnChanged { add { m_sink.m_IdnChangedDelegate += value; } remove { m_sink.m_IdnChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_TestRunningStatusChangedEventHandler TestRunningStatusChanged { add { m_sink.m_TestRunningStatusChangedDelegate += value; } remove { m_sink.m_TestRunningStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_LidOpenStatusChangedEventHandler LidOpenStatusChanged { add { m_sink.m_LidOpenStatusChangedDelegate += value; } remove { m_sink.m_LidOpenStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_ChipPresentStatusChangedEventHandler ChipPresentStatusChanged { add { m_sink.m_ChipPresentStatusChangedDelegate += value; } remove { m_sink.m_ChipPresentStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_NoStartStatusChangedEventHandler NoStartStatusChanged { add { m_sink.m_NoStartStatusChangedDelegate += value; } remove { m_sink.m_NoStartStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_HeaterOnStatusChangedEventHandler HeaterOnStatusChanged { add { m_sink.m_HeaterOnStatusChangedDelegate += value; } remove { m_sink.m_HeaterOnStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_RedLaserOnStatusChangedEventHandler RedLaserOnStatusChanged { add { m_sink.m_RedLaserOnStatusChangedDelegate += value; } remove { m_sink.m_RedLaserOnStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_BlueLedOnStatusChangedEventHandler BlueLedOnStatusChanged { add { m_sink.m_BlueLedOnStatusChangedDelegate += value; } remove { m_sink.m_BlueLedOnStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_CurrentScriptStepStatusChangedEventHandler CurrentScriptStepStatusChanged { add { m_sink.m_CurrentScriptStepStatusChangedDelegate += value; } remove { m_sink.m_CurrentScriptStepStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_NumErrorsStatusChangedEventHandler NumErrorsStatusChanged { add { m_sink.m_NumErrorsStatusChangedDelegate += value; } remove { m_sink.m_NumErrorsStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_TestPropertyStatusChangedEventHandler TestPropertyStatusChanged { add { m_sink.m_TestPropertyStatusChangedDelegate += value; } remove { m_sink.m_TestPropertyStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_NotReadyStatusChangedEventHandler NotReadyStatusChanged { add { m_sink.m_NotReadyStatusChangedDelegate += value; } remove { m_sink.m_NotReadyStatusChangedDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_ProgressTaskEventHandler ProgressTask { add { m_sink.m_ProgressTaskDelegate += value; } remove { m_sink.m_ProgressTaskDelegate -= value; } }
+	public virtual event _IDAQBioReaderEvents_CanHandleNewPacketReceivedEventHandler CanHandleNewPacketReceived { add { m_sink.m_CanHandleNewPacketReceivedDelegate += value; } remove { m_sink.m_CanHandleNewPacketReceivedDelegate -= value; } }
+
 	/// <summary>
 	/// DispIds are how late-bound IDispatch callers find each member, so renumbering one breaks
 	/// those callers even when the name is unchanged.
 	/// </summary>
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (100)]
-	public virtual extern void DownloadFirmware (
-			[In, MarshalAs (UnmanagedType.BStr)] string firmwareFile);
+	public virtual void DownloadFirmware(
+			[In, MarshalAs (UnmanagedType.BStr)] string firmwareFile) { m_reader.DownloadFirmware(firmwareFile); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (101)]
-	public virtual extern bool DownloadScript (
-			[In, MarshalAs (UnmanagedType.Struct)] ref object script);
+	public virtual bool DownloadScript(
+			[In, MarshalAs (UnmanagedType.Struct)] ref object script) { return (bool)m_reader.DownloadScript(ref script); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (106)]
 	[return: MarshalAs (UnmanagedType.Interface)]
-	public virtual extern  IDAQReaderStatus GetStatus();
+	public virtual IDAQReaderStatus GetStatus() { return (IDAQReaderStatus)m_reader.GetStatus(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (107)]
-	public virtual extern void GoOffline();
+	public virtual void GoOffline() { m_reader.GoOffline(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (108)]
-	public virtual extern bool IsOnline();
+	public virtual bool IsOnline() { return (bool)m_reader.IsOnline(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (110)]
-	public virtual extern void PrepareExit();
+	public virtual void PrepareExit() { m_reader.PrepareExit(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (111)]
-	public virtual extern void ResetBuffers();
+	public virtual void ResetBuffers() { m_reader.ResetBuffers(); }
 
 	/// <summary>
 	/// FHidden only hides the member from type-library browsers; it can still be called.
 	/// </summary>
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[TypeLibFunc (TypeLibFuncFlags.FHidden)]
 	[DispId (112)]
-	public virtual extern bool ReSync (
-			[In] int timeoutMsec);
+	public virtual bool ReSync(
+			[In] int timeoutMsec) { return (bool)m_reader.ReSync(timeoutMsec); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (113)]
-	public virtual extern bool SendCommand (
-			[In, MarshalAs (UnmanagedType.BStr)] string command);
+	public virtual bool SendCommand(
+			[In, MarshalAs (UnmanagedType.BStr)] string command) { return (bool)m_reader.SendCommand(command); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (115)]
-	public virtual extern void StartCU (
-			[In] int cu);
+	public virtual void StartCU(
+			[In] int cu) { m_reader.StartCU(cu); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (116)]
-	public virtual extern void StartRun();
+	public virtual void StartRun() { m_reader.StartRun(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (117)]
-	public virtual extern void StopCU (
-			[In] int cu);
+	public virtual void StopCU(
+			[In] int cu) { m_reader.StopCU(cu); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (118)]
-	public virtual extern void StopCU_All();
+	public virtual void StopCU_All() { m_reader.StopCU_All(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (119)]
-	public virtual extern void StopRun();
+	public virtual void StopRun() { m_reader.StopRun(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (120)]
-	public virtual extern void TryGoingOnline (
+	public virtual void TryGoingOnline(
 			[In] int port,
-			[In] bool softMode);
+			[In] bool softMode) { m_reader.TryGoingOnline(port, softMode); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (121)]
-	public virtual extern void SetSimulationMode (
-			[In, MarshalAs (UnmanagedType.BStr)] string simulationFile);
+	public virtual void SetSimulationMode(
+			[In, MarshalAs (UnmanagedType.BStr)] string simulationFile) { m_reader.SetSimulationMode(simulationFile); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (122)]
-	public virtual extern void SetCommParams (
+	public virtual void SetCommParams(
 			[In] short commPort,
 			[In] int baudRate,
 			[In] bool cts,
@@ -108,332 +130,271 @@ public class DAQBioReaderClass : IDAQBioReader, DAQBioReader, _IDAQBioReaderEven
 			[In] DAQ_SerialFlowControl flowControl,
 			[In] DAQ_SerialParity parity,
 			[In] bool rts,
-			[In] DAQ_SerialStopBits stopBits);
+			[In] DAQ_SerialStopBits stopBits) { m_reader.SetCommParams(commPort, baudRate, cts, dataBits, dsr, dtr, flowControl, parity, rts, stopBits); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (123)]
-	public virtual extern void NextStep();
+	public virtual void NextStep() { m_reader.NextStep(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (124)]
-	public virtual extern void PingStatus();
+	public virtual void PingStatus() { m_reader.PingStatus(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (125)]
-	public virtual extern void ResetErrors();
+	public virtual void ResetErrors() { m_reader.ResetErrors(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (126)]
 	[return: MarshalAs (UnmanagedType.BStr)]
-	public virtual extern  string GetClamshell();
+	public virtual string GetClamshell() { return (string)m_reader.GetClamshell(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (128)]
-	public virtual extern bool PinTestDetect (
+	public virtual bool PinTestDetect(
 			[In] int pin,
 			[In] float voltage,
-			[In] float currentThreshold);
+			[In] float currentThreshold) { return (bool)m_reader.PinTestDetect(pin, voltage, currentThreshold); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (129)]
-	public virtual extern void MonitorChannels();
+	public virtual void MonitorChannels() { m_reader.MonitorChannels(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (130)]
-	public virtual extern void SetMolecularRun (
-			[In] bool molecular);
+	public virtual void SetMolecularRun(
+			[In] bool molecular) { m_reader.SetMolecularRun(molecular); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (131)]
-	public virtual extern void PauseScript();
+	public virtual void PauseScript() { m_reader.PauseScript(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (132)]
 	[return: MarshalAs (UnmanagedType.BStr)]
-	public virtual extern  string SendSyncCommand (
+	public virtual string SendSyncCommand(
 			[In, MarshalAs (UnmanagedType.BStr)] string command,
-			[In] int lngTimeoutMS = 1000);
+			[In] int lngTimeoutMS = 1000) { return (string)m_reader.SendSyncCommand(command, lngTimeoutMS); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (133)]
-	public virtual extern void SetHeatTemp (
-			float fltHeatTemp);
+	public virtual void SetHeatTemp(
+			float fltHeatTemp) { m_reader.SetHeatTemp(fltHeatTemp); }
 
 	/// <summary>
 	/// The getter and the setter share DispId 134 because they are the two accessors of one
 	/// ConfigureMonitorChannels property.
 	/// </summary>
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[SpecialName]
 	[DispId (134)]
-	public virtual extern Array get_ConfigureMonitorChannels();
+	public virtual Array get_ConfigureMonitorChannels() { return (Array)m_reader.get_ConfigureMonitorChannels(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[SpecialName]
 	[DispId (134)]
-	public virtual extern void set_ConfigureMonitorChannels (
-			[In] ref Array channels);
+	public virtual void set_ConfigureMonitorChannels(
+			[In] ref Array channels) { m_reader.set_ConfigureMonitorChannels(ref channels); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (135)]
-	public virtual extern void ResetConfigureMonitorChannels();
+	public virtual void ResetConfigureMonitorChannels() { m_reader.ResetConfigureMonitorChannels(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (136)]
-	public virtual extern DAQ_FwInitState GetFwInitState();
+	public virtual DAQ_FwInitState GetFwInitState() { return (DAQ_FwInitState)m_reader.GetFwInitState(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (137)]
-	public virtual extern void ParkMotors();
+	public virtual void ParkMotors() { m_reader.ParkMotors(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (138)]
-	public virtual extern void SetInstrumentOptionString (
-			[In, MarshalAs (UnmanagedType.BStr)] string bstrNewOption);
+	public virtual void SetInstrumentOptionString(
+			[In, MarshalAs (UnmanagedType.BStr)] string bstrNewOption) { m_reader.SetInstrumentOptionString(bstrNewOption); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (139)]
 	[return: MarshalAs (UnmanagedType.BStr)]
-	public virtual extern  string GetInstrumentOptionString();
+	public virtual string GetInstrumentOptionString() { return (string)m_reader.GetInstrumentOptionString(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (140)]
-	public virtual extern void SetInstrumentMnfgString (
-			[In, MarshalAs (UnmanagedType.BStr)] string bstrNewValue);
+	public virtual void SetInstrumentMnfgString(
+			[In, MarshalAs (UnmanagedType.BStr)] string bstrNewValue) { m_reader.SetInstrumentMnfgString(bstrNewValue); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (141)]
-	public virtual extern void GetBoardID (
+	public virtual void GetBoardID(
 			[In] DAQ_BordIds BoardID, 
 			[MarshalAs (UnmanagedType.BStr)] out string bstrType, 
 			[MarshalAs (UnmanagedType.BStr)] out string bstrRevision, 
 			[MarshalAs (UnmanagedType.BStr)] out string bstrSerialNo, 
-			[MarshalAs (UnmanagedType.BStr)] out string bstrMfg);
+			[MarshalAs (UnmanagedType.BStr)] out string bstrMfg) { m_reader.GetBoardID(BoardID, out bstrType, out bstrRevision, out bstrSerialNo, out bstrMfg); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (142)]
-	public virtual extern void SetInstrumentID (
-			[In, MarshalAs (UnmanagedType.BStr)] string bstrNewValue);
+	public virtual void SetInstrumentID(
+			[In, MarshalAs (UnmanagedType.BStr)] string bstrNewValue) { m_reader.SetInstrumentID(bstrNewValue); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (143)]
 	[return: MarshalAs (UnmanagedType.BStr)]
-	public virtual extern  string GetInstrumentID();
+	public virtual string GetInstrumentID() { return (string)m_reader.GetInstrumentID(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (144)]
-	public virtual extern void SetInstrumentSerNum (
-			[In, MarshalAs (UnmanagedType.BStr)] string bstrNewSerialNumber);
+	public virtual void SetInstrumentSerNum(
+			[In, MarshalAs (UnmanagedType.BStr)] string bstrNewSerialNumber) { m_reader.SetInstrumentSerNum(bstrNewSerialNumber); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (145)]
-	public virtual extern void SetBoardID (
+	public virtual void SetBoardID(
 			[In] DAQ_BordIds BoardID, 
 			[In, MarshalAs (UnmanagedType.BStr)] string bstrType, 
 			[In, MarshalAs (UnmanagedType.BStr)] string bstrRevision, 
 			[In, MarshalAs (UnmanagedType.BStr)] string bstrSerialNo, 
-			[In, MarshalAs (UnmanagedType.BStr)] string bstrMfg);
+			[In, MarshalAs (UnmanagedType.BStr)] string bstrMfg) { m_reader.SetBoardID(BoardID, bstrType, bstrRevision, bstrSerialNo, bstrMfg); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (146)]
-	public virtual extern void GetIdn (
+	public virtual void GetIdn(
 			[MarshalAs (UnmanagedType.BStr)] out string firmware, 
 			[MarshalAs (UnmanagedType.BStr)] out string productId, 
 			[MarshalAs (UnmanagedType.BStr)] out string serialNo, 
 			[MarshalAs (UnmanagedType.BStr)] out string clamShell, 
 			[MarshalAs (UnmanagedType.BStr)] out string company, 
-			[MarshalAs (UnmanagedType.BStr)] out string instName);
+			[MarshalAs (UnmanagedType.BStr)] out string instName) { m_reader.GetIdn(out firmware, out productId, out serialNo, out clamShell, out company, out instName); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (147)]
-	public virtual extern DAQ_FirmwareType GetFirmwareType();
+	public virtual DAQ_FirmwareType GetFirmwareType() { return (DAQ_FirmwareType)m_reader.GetFirmwareType(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (148)]
-	public virtual extern int GetScriptChecksum();
+	public virtual int GetScriptChecksum() { return (int)m_reader.GetScriptChecksum(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (149)]
-	public virtual extern void CuSetDataRate (
+	public virtual void CuSetDataRate(
 			[In] DAQ_CU_IDs enuCUID, 
-			[In] float fltNewRate);
+			[In] float fltNewRate) { m_reader.CuSetDataRate(enuCUID, fltNewRate); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (150)]
-	public virtual extern float CuGetDataRate (
-			[In] DAQ_CU_IDs enuCUID);
+	public virtual float CuGetDataRate(
+			[In] DAQ_CU_IDs enuCUID) { return (float)m_reader.CuGetDataRate(enuCUID); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (151)]
-	public virtual extern void RunMcPlus();
+	public virtual void RunMcPlus() { m_reader.RunMcPlus(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (152)]
-	public virtual extern void RunMcCell();
+	public virtual void RunMcCell() { m_reader.RunMcCell(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (153)]
 	[return: MarshalAs (UnmanagedType.BStr)]
-	public virtual extern  string GetInstrumentType();
+	public virtual string GetInstrumentType() { return (string)m_reader.GetInstrumentType(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (154)]
-	public virtual extern void SetInstrumentType (
-			[In, MarshalAs (UnmanagedType.BStr)] string pVal);
+	public virtual void SetInstrumentType(
+			[In, MarshalAs (UnmanagedType.BStr)] string pVal) { m_reader.SetInstrumentType(pVal); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (155)]
-	public virtual extern void AnalyzePacket (
+	public virtual void AnalyzePacket(
 			[In, MarshalAs (UnmanagedType.BStr)] string PacketFileName, 
-			[In, MarshalAs (UnmanagedType.BStr)] string ResultsFileName);
+			[In, MarshalAs (UnmanagedType.BStr)] string ResultsFileName) { m_reader.AnalyzePacket(PacketFileName, ResultsFileName); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (156)]
-	public virtual extern void TriggerEvents();
+	public virtual void TriggerEvents() { m_reader.TriggerEvents(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (157)]
-	public virtual extern void StartPacketLogging (
-			[In, MarshalAs (UnmanagedType.BStr)] string LogFilePath);
+	public virtual void StartPacketLogging(
+			[In, MarshalAs (UnmanagedType.BStr)] string LogFilePath) { m_reader.StartPacketLogging(LogFilePath); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (158)]
-	public virtual extern void StopPacketLogging();
+	public virtual void StopPacketLogging() { m_reader.StopPacketLogging(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[DispId (161)]
-	public virtual extern void SendInitialize();
+	public virtual void SendInitialize() { m_reader.SendInitialize(); }
 
 	/// <summary>
 	/// Members without a DispId belong to the non-dispatch interfaces (data, replay, monitor). They
 	/// are reached only through those interfaces' vtables.
 	/// </summary>
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetRawData (
+	public virtual void GetRawData(
 			[In, MarshalAs (UnmanagedType.Interface)] IMalloc pAlloc, 
 			out uint pdwLength, 
-			[Out] IntPtr ppData);
+			[Out] IntPtr ppData) { m_reader.GetRawData(pAlloc, out pdwLength, ppData); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetPressureData (
+	public virtual void GetPressureData(
 			[In, MarshalAs (UnmanagedType.Interface)] IMalloc pAlloc, 
 			out uint pdwLength, 
-			[Out] IntPtr ppData);
+			[Out] IntPtr ppData) { m_reader.GetPressureData(pAlloc, out pdwLength, ppData); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetTemperatureData (
+	public virtual void GetTemperatureData(
 			[In, MarshalAs (UnmanagedType.Interface)] IMalloc pAlloc, 
 			out uint pdwLength, 
-			[Out] IntPtr ppData);
+			[Out] IntPtr ppData) { m_reader.GetTemperatureData(pAlloc, out pdwLength, ppData); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetElectricalData (
+	public virtual void GetElectricalData(
 			[In, MarshalAs (UnmanagedType.Interface)] IMalloc pAlloc, 
 			out uint pdwLength, 
-			[Out] IntPtr ppData);
+			[Out] IntPtr ppData) { m_reader.GetElectricalData(pAlloc, out pdwLength, ppData); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void StartPacketFile (
-			[In, MarshalAs (UnmanagedType.BStr)] string fileName);
+	public virtual void StartPacketFile(
+			[In, MarshalAs (UnmanagedType.BStr)] string fileName) { m_reader.StartPacketFile(fileName); }
 
 	/// <summary>
 	/// The sbyte return is a one-byte signed value passed straight back from the component.
 	/// </summary>
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern sbyte ReplayPacketFile (
-			[In] int bufSize);
+	public virtual sbyte ReplayPacketFile(
+			[In] int bufSize) { return (sbyte)m_reader.ReplayPacketFile(bufSize); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void ReplayRawData (
+	public virtual void ReplayRawData(
 			[In, MarshalAs (UnmanagedType.Interface)] IMalloc pAlloc, 
 			out uint pdwLength, 
-			[Out] IntPtr ppData);
+			[Out] IntPtr ppData) { m_reader.ReplayRawData(pAlloc, out pdwLength, ppData); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void ReplayPressureData (
+	public virtual void ReplayPressureData(
 			[In, MarshalAs (UnmanagedType.Interface)] IMalloc pAlloc, 
 			out uint pdwLength, 
-			[Out] IntPtr ppData);
+			[Out] IntPtr ppData) { m_reader.ReplayPressureData(pAlloc, out pdwLength, ppData); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void ReplayTemperatureData (
+	public virtual void ReplayTemperatureData(
 			[In, MarshalAs (UnmanagedType.Interface)] IMalloc pAlloc, 
 			out uint pdwLength, 
-			[Out] IntPtr ppData);
+			[Out] IntPtr ppData) { m_reader.ReplayTemperatureData(pAlloc, out pdwLength, ppData); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void ReplayElectricalData (
+	public virtual void ReplayElectricalData(
 			[In, MarshalAs (UnmanagedType.Interface)] IMalloc pAlloc, 
 			out uint pdwLength, 
-			[Out] IntPtr ppData);
+			[Out] IntPtr ppData) { m_reader.ReplayElectricalData(pAlloc, out pdwLength, ppData); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void EndPacketFile();
+	public virtual void EndPacketFile() { m_reader.EndPacketFile(); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void SetLidOpen (
-			[In] bool val);
+	public virtual void SetLidOpen(
+			[In] bool val) { m_reader.SetLidOpen(val); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void SetChipDetect (
-			[In] bool val);
+	public virtual void SetChipDetect(
+			[In] bool val) { m_reader.SetChipDetect(val); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void SetSimulationSpeed (
-			[In] DAQ_ReaderSimulationSpeed val);
+	public virtual void SetSimulationSpeed(
+			[In] DAQ_ReaderSimulationSpeed val) { m_reader.SetSimulationSpeed(val); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern float PinTest (
+	public virtual float PinTest(
 			[In] int pin,
-			[In] float voltage);
+			[In] float voltage) { return (float)m_reader.PinTest(pin, voltage); }
 
 	/// <summary>
 	/// This member is hidden from type-library browsers in the same way as ReSync.
 	/// </summary>
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[TypeLibFunc (TypeLibFuncFlags.FHidden)]
-	public virtual extern void ResumeStatusCheck (
-			[In] bool resume);
+	public virtual void ResumeStatusCheck(
+			[In] bool resume) { m_reader.ResumeStatusCheck(resume); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
 	[return: MarshalAs (UnmanagedType.BStr)]
-	public virtual extern  string SendTerminalCommand (
-			[In, MarshalAs (UnmanagedType.BStr)] string cmd);
+	public virtual string SendTerminalCommand(
+			[In, MarshalAs (UnmanagedType.BStr)] string cmd) { return (string)m_reader.SendTerminalCommand(cmd); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void IgnoreInstrumentErrors (
-			[In] bool ignore);
+	public virtual void IgnoreInstrumentErrors(
+			[In] bool ignore) { m_reader.IgnoreInstrumentErrors(ignore); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetRawDataSnapshot (
+	public virtual void GetRawDataSnapshot(
 			out float red, 
 			out float blue, 
-			out int scriptStep);
+			out int scriptStep) { m_reader.GetRawDataSnapshot(out red, out blue, out scriptStep); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetPressureSnapshot (
+	public virtual void GetPressureSnapshot(
 			out float pressure, 
 			out float vert, 
 			out float horz, 
-			out float debug);
+			out float debug) { m_reader.GetPressureSnapshot(out pressure, out vert, out horz, out debug); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetTemperatureSnapshot (
+	public virtual void GetTemperatureSnapshot(
 			out float @internal, 
-			out float external);
+			out float external) { m_reader.GetTemperatureSnapshot(out @internal, out external); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetElectricalSnapshot (
-			out Array data);
+	public virtual void GetElectricalSnapshot(
+			out Array data) { m_reader.GetElectricalSnapshot(out data); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern void GetRxTraffic (
+	public virtual void GetRxTraffic(
 			out float SmoothedBps, 
 			out float PeakMinBps, 
-			out float PeakMaxBps);
+			out float PeakMaxBps) { m_reader.GetRxTraffic(out SmoothedBps, out PeakMinBps, out PeakMaxBps); }
 
-	[MethodImplAttribute (MethodImplOptions.InternalCall)]
-	public virtual extern bool GetChipDetect();
+	public virtual bool GetChipDetect() { return (bool)m_reader.GetChipDetect(); }
 }
 
 // ENUMS

@@ -344,5 +344,9 @@ namespace Interop.DataAcqServer
         /// </summary>
         [MethodImpl(MethodImplOptions.InternalCall)]
         void SetInstrumentOptions(int hConn, [In] [MarshalAs(UnmanagedType.Interface)] Interop.DataAcqServer.InstrumentOptions InstrumentOptions);
+        /// <summary>
+        /// The id of the server's process. It follows every slot above, so it moves none of them.
+        /// </summary>
+        int PID { get; }
     }
 }

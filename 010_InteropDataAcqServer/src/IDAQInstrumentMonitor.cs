@@ -17,13 +17,13 @@ namespace Interop.DataAcqServer
         /// interfaces take.
         /// </summary>
         [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        int Open([In, MarshalAs(UnmanagedType.Interface)] Interop.TallalorDataContainer.IChipset pCS, [In] int clientProcessID, [In, MarshalAs(UnmanagedType.Interface)] IDAQInstrumentControlNotify pEvents, out bool alreadyConnected);
+        int Open([In, MarshalAs(UnmanagedType.Interface)] Interop.AgtDataContainer.IChipset pCS, [In] int clientProcessID, [In, MarshalAs(UnmanagedType.Interface)] IDAQInstrumentControlNotify pEvents, out bool alreadyConnected);
 
         /// <summary>
         /// The data container is passed as an interface pointer, so the interop layer passes a COM
         /// reference rather than a managed copy.
         /// </summary>
         [MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
-        void SetDC([In] int hConn, [In, MarshalAs(UnmanagedType.Interface)] Interop.TallalorDataContainer.ITallalorVespucciDC pDC);
+        void SetDC([In] int hConn, [In, MarshalAs(UnmanagedType.Interface)] Interop.AgtDataContainer.IAgtVespucciDC pDC);
     }
 }

@@ -36,10 +36,20 @@ namespace Interop.DataAcqServer
 		DAQS_ABORTED		        = 0x0000000a,
 		/// <summary>Data acquisition instrument completed data acquisition</summary>
 		DAQS_COMPLETED		        = 0x0000000b,
+		/// <summary>The client analyses the acquired data</summary>
+		DAQS_RUN_ANALYZING		    = 0x0000000c,
+		/// <summary>A stop has been asked for and the instrument is ending the run</summary>
+		DAQS_RUN_STOPPING		    = 0x0000000d,
+		/// <summary>Demo (simulation) connection that is not online</summary>
+		DAQS_RUN_OFFLINE_DEMO	    = 0x0000000e,
+		/// <summary>The run waits for the start command</summary>
+		DAQS_RUN_WAIT_START_CMD	    = 0x0000000f,
+		/// <summary>The connection could not be initialized</summary>
+		STATE_INIT_FAILED		    = 0x00000010,
 		/// <summary>
-		/// The count of run states, 12, one past DAQS_COMPLETED; it is not a state the server
+		/// The count of run states, 17, one past STATE_INIT_FAILED; it is not a state the server
 		/// reports.
 		/// </summary>
-		DAQS_RUN_STATE_MAX	        = 0x0000000c,
+		DAQS_RUN_STATE_MAX	        = 0x00000011,
 	}
 }

@@ -26,106 +26,68 @@ namespace Interop.DataAcqServer
 	}
 
     /// <summary>
-    /// Each delegate signature must match the matching dispinterface method on the server, because
-    /// the sink forwards the arguments unchanged.
+    /// Supporting delegate types for the events of IDAQInstrumentControlNotify that
+    /// Interop.DataAcqServer.2.cs does not hold; like those, each takes hConn first, in the order of
+    /// the sink helper's methods.
     /// </summary>
-    internal delegate void _IDAQInstrumentControlNotify_DownloadScriptProgressEventHandler(System.Int32 current, System.Int32 total); 
-    internal delegate void _IDAQInstrumentControlNotify_StatusChangedEventHandler(); 
-    internal delegate void _IDAQInstrumentControlNotify_OnErrorEventHandler(System.Int32 errorCode, System.String errorText); 
-    internal delegate void _IDAQInstrumentControlNotify_InstrumentWentOfflineEventHandler(); 
-    internal delegate void _IDAQInstrumentControlNotify_InstrumentWentOnlineEventHandler(); 
-    internal delegate void _IDAQInstrumentControlNotify_ReplyReceivedEventHandler(System.Int32 id, System.Int32 code, System.Int32 value); 
-    internal delegate void _IDAQInstrumentControlNotify_ReplyTimeoutEventHandler(System.Int32 id, System.Int32 code); 
-    /// <summary>
-    /// Carries an error level and five text fields that the server may fill in part; handlers
-    /// should allow empty or null strings.
-    /// </summary>
-    internal delegate void _IDAQInstrumentControlNotify_InstrumentErrorOccurredEventHandler(System.Int32 errorCode, Interop.DataAcqServer.DAQ_ERRORLEVEL errorLevel, System.String text1, System.String text2, System.String text3, System.String text4, System.String text5); 
-    internal delegate void _IDAQInstrumentControlNotify_NewPacketReceivedEventHandler(); 
-    internal delegate void _IDAQInstrumentControlNotify_DownloadFirmwareProgressEventHandler(System.Int32 current, System.Int32 total); 
-    internal delegate void _IDAQInstrumentControlNotify_UserInteractionRequiredEventHandler(System.Int32 interaction); 
-    internal delegate void _IDAQInstrumentControlNotify_RunStateChangedEventHandler(Interop.DataAcqServer.DAQS_RUN_STATE runState); 
-    internal delegate void _IDAQInstrumentControlNotify_AcquireStateChangedEventHandler(Interop.DataAcqServer.DAQ_ACQUIRE_STATE acquireState); 
-    internal delegate void _IDAQInstrumentControlNotify_QueryClientPIDEventHandler(System.Int32 processId); 
-    internal delegate void _IDAQInstrumentControlNotify_ClamShellChangedEventHandler(System.Int32 state); 
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_StatusChangedEventHandler(int hConn, Interop.BioReader.IDAQReaderStatus pStatus);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_OnErrorEventHandler(int hConn, int number, int level, string description);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_InstrumentWentOnlineEventHandler(int hConn, string fw, string productId, string serialNum, string clamShell, string company, string instName, bool downloadedFirmware);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_ReplyReceivedEventHandler(int hConn, string reply);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_ReplyTimeoutEventHandler(int hConn, string reply);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_InstrumentErrorOccurredEventHandler(int hConn, string desc, int errorCode, int errorLevel);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_NewPacketReceivedEventHandler(int hConn, string packet);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_DownloadFirmwareProgressEventHandler(int hConn, int value, int max, string description);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_UserInteractionRequiredEventHandler(int hConn, string strPrompt, int nButtons, string strTitle, string strHelpFile, int lContext);
+    [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_ClamShellChangedEventHandler(int hConn, string prevClamShell, string currClamShell);
+
     /// <summary>
     /// The same GUID as the bytes in Init; changing one without the other breaks
     /// FindConnectionPoint.
     /// </summary>
-    [Guid("1E5DA4B3-98B3-11D6-8AE7-0050DA2EBF46")]
+    [ComImport, Guid("1E5DA4B3-B398-11D6-8AE7-0050DA2EBF46")]
     [InterfaceType(ComInterfaceType.InterfaceIsIDispatch)]
     [TypeLibType(TypeLibTypeFlags.FDispatchable)]
-    internal interface _IDAQInstrumentControlNotify
+    public interface _IDAQInstrumentControlNotify
     {
-	}
+        [DispId(1)] void DownloadScriptProgress(int hConn, int value, int max);
+        [DispId(2)] void StatusChanged(int hConn, Interop.BioReader.IDAQReaderStatus pStatus);
+        [DispId(3)] void OnError(int hConn, int number, int level, string description);
+        [DispId(4)] void InstrumentWentOffline(int hConn);
+        [DispId(5)] void InstrumentWentOnline(int hConn, string fw, string productId, string serialNum, string clamShell, string company, string instName, bool downloadedFirmware);
+        [DispId(6)] void ReplyReceived(int hConn, string reply);
+        [DispId(7)] void ReplyTimeout(int hConn, string reply);
+        [DispId(8)] void InstrumentErrorOccurred(int hConn, string desc, int errorCode, int errorLevel);
+        [DispId(9)] void NewPacketReceived(int hConn, string packet);
+        [DispId(10)] void DownloadFirmwareProgress(int hConn, int value, int max, string description);
+        [DispId(11)] void UserInteractionRequired(int hConn, string strPrompt, int nButtons, string strTitle, string strHelpFile, int lContext);
+        [DispId(12)] void RunStateChanged(int hConn, DAQS_RUN_STATE previousState, DAQS_RUN_STATE currentState);
+        [DispId(13)] void AcquireStateChanged(int hConn, DAQ_ACQUIRE_STATE previousState, DAQ_ACQUIRE_STATE currentState);
+        [DispId(14)] void QueryClientPID(ref int clientPID);
+        [DispId(15)] void ClamShellChanged(int hConn, string prevClamShell, string currClamShell);
+    }
 
-	// Helper class containing Add and Remove event methods for DAQInstrumentControlNotify
-	
-	internal interface _IDAQInstrumentControlNotify_Event
-	{
-		/// <summary>
-		/// Each event has an add_ and remove_ pair, the shape C# event accessors take; the provider
-		/// class implements this interface.
-		/// </summary>
-		void add_DownloadScriptProgress(_IDAQInstrumentControlNotify_DownloadScriptProgressEventHandler 
-		    handler);
-		void remove_DownloadScriptProgress(_IDAQInstrumentControlNotify_DownloadScriptProgressEventHandler 
-		    handler);
-		void add_StatusChanged(_IDAQInstrumentControlNotify_StatusChangedEventHandler 
-		    handler);
-		void remove_StatusChanged(_IDAQInstrumentControlNotify_StatusChangedEventHandler 
-		    handler);
-		void add_OnError(_IDAQInstrumentControlNotify_OnErrorEventHandler 
-		    handler);
-		void remove_OnError(_IDAQInstrumentControlNotify_OnErrorEventHandler 
-		    handler);
-		void add_InstrumentWentOffline(_IDAQInstrumentControlNotify_InstrumentWentOfflineEventHandler 
-		    handler);
-		void remove_InstrumentWentOffline(_IDAQInstrumentControlNotify_InstrumentWentOfflineEventHandler 
-		    handler);
-		void add_InstrumentWentOnline(_IDAQInstrumentControlNotify_InstrumentWentOnlineEventHandler 
-		    handler);
-		void remove_InstrumentWentOnline(_IDAQInstrumentControlNotify_InstrumentWentOnlineEventHandler 
-		    handler);
-		void add_ReplyReceived(_IDAQInstrumentControlNotify_ReplyReceivedEventHandler 
-		    handler);
-		void remove_ReplyReceived(_IDAQInstrumentControlNotify_ReplyReceivedEventHandler 
-		    handler);
-		void add_ReplyTimeout(_IDAQInstrumentControlNotify_ReplyTimeoutEventHandler 
-		    handler);
-		void remove_ReplyTimeout(_IDAQInstrumentControlNotify_ReplyTimeoutEventHandler 
-		    handler);
-		void add_InstrumentErrorOccurred(_IDAQInstrumentControlNotify_InstrumentErrorOccurredEventHandler 
-		    handler);
-		void remove_InstrumentErrorOccurred(_IDAQInstrumentControlNotify_InstrumentErrorOccurredEventHandler 
-		    handler);
-		void add_NewPacketReceived(_IDAQInstrumentControlNotify_NewPacketReceivedEventHandler 
-		    handler);
-		void remove_NewPacketReceived(_IDAQInstrumentControlNotify_NewPacketReceivedEventHandler 
-		    handler);
-		void add_DownloadFirmwareProgress(_IDAQInstrumentControlNotify_DownloadFirmwareProgressEventHandler 
-		    handler);
-		void remove_DownloadFirmwareProgress(_IDAQInstrumentControlNotify_DownloadFirmwareProgressEventHandler 
-		    handler);
-		void add_UserInteractionRequired(_IDAQInstrumentControlNotify_UserInteractionRequiredEventHandler 
-		    handler);
-		void remove_UserInteractionRequired(_IDAQInstrumentControlNotify_UserInteractionRequiredEventHandler 
-		    handler);
-		void add_RunStateChanged(_IDAQInstrumentControlNotify_RunStateChangedEventHandler 
-		    handler);
-		void remove_RunStateChanged(_IDAQInstrumentControlNotify_RunStateChangedEventHandler 
-		    handler);
-		void add_AcquireStateChanged(_IDAQInstrumentControlNotify_AcquireStateChangedEventHandler 
-		    handler);
-		void remove_AcquireStateChanged(_IDAQInstrumentControlNotify_AcquireStateChangedEventHandler 
-		    handler);
-		void add_QueryClientPID(_IDAQInstrumentControlNotify_QueryClientPIDEventHandler 
-		    handler);
-		void remove_QueryClientPID(_IDAQInstrumentControlNotify_QueryClientPIDEventHandler 
-		    handler);
-		void add_ClamShellChanged(_IDAQInstrumentControlNotify_ClamShellChangedEventHandler 
-		    handler);
-		void remove_ClamShellChanged(_IDAQInstrumentControlNotify_ClamShellChangedEventHandler 
-		    handler);
+    /// <summary>
+    /// The events of the coclass (VB WithEvents/Handles and AddHandler bind to them); the provider
+    /// class implements this interface for COM.
+    /// </summary>
+    [ComEventInterface(typeof(_IDAQInstrumentControlNotify), typeof(_IDAQInstrumentControlNotify_EventProvider)), TypeLibType(TypeLibTypeFlags.FHidden)]
+    public interface _IDAQInstrumentControlNotify_Event
+    {
+        event _IDAQInstrumentControlNotify_DownloadScriptProgressEventHandler DownloadScriptProgress;
+        event _IDAQInstrumentControlNotify_StatusChangedEventHandler StatusChanged;
+        event _IDAQInstrumentControlNotify_OnErrorEventHandler OnError;
+        event _IDAQInstrumentControlNotify_InstrumentWentOfflineEventHandler InstrumentWentOffline;
+        event _IDAQInstrumentControlNotify_InstrumentWentOnlineEventHandler InstrumentWentOnline;
+        event _IDAQInstrumentControlNotify_ReplyReceivedEventHandler ReplyReceived;
+        event _IDAQInstrumentControlNotify_ReplyTimeoutEventHandler ReplyTimeout;
+        event _IDAQInstrumentControlNotify_InstrumentErrorOccurredEventHandler InstrumentErrorOccurred;
+        event _IDAQInstrumentControlNotify_NewPacketReceivedEventHandler NewPacketReceived;
+        event _IDAQInstrumentControlNotify_DownloadFirmwareProgressEventHandler DownloadFirmwareProgress;
+        event _IDAQInstrumentControlNotify_UserInteractionRequiredEventHandler UserInteractionRequired;
+        event _IDAQInstrumentControlNotify_RunStateChangedEventHandler RunStateChanged;
+        event _IDAQInstrumentControlNotify_AcquireStateChangedEventHandler AcquireStateChanged;
+        event _IDAQInstrumentControlNotify_QueryClientPIDEventHandler QueryClientPID;
+        event _IDAQInstrumentControlNotify_ClamShellChangedEventHandler ClamShellChanged;
     }
 }
