@@ -4,6 +4,7 @@ namespace Agilent.Bioanalyzer.Analysis
     using System.Collections.Generic;
     using Agilent.Bioanalyzer.Analysis.Types;
     using Agilent.Bioanalyzer.DataContainer;
+    using DCEnum = Agilent.Bioanalyzer.DataContainer.DCEnum;
 
     /// <summary>
     /// The class implements a signal.

@@ -1,3 +1,4 @@
+using System;
 using Agilent.Bioanalyzer.DataContainer;
 using Interop.dadatac;
 using PeakType = Agilent.Bioanalyzer.DataContainer.PeakType;
@@ -49,7 +50,7 @@ namespace Agilent.Bioanalyzer.Analysis.Peaks {
         /// Specification of peak type in an int. value.
         /// </summary>
         public override PeakType PeakType {
-            get { return peak.PeakType; }
+            get { return (PeakType)peak.PeakType; }
         }
 
         /// <summary>

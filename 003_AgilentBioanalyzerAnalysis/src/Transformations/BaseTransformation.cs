@@ -6,6 +6,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
     using Agilent.Bioanalyzer.Analysis.Types;
     using Agilent.Bioanalyzer.DataContainer;
     using Agilent.Bioanalyzer.Diagnostics;
+    using DCEnum = Agilent.Bioanalyzer.DataContainer.DCEnum;
     using Sample = Agilent.Bioanalyzer.Analysis.Types.Sample;
     using SampleCollection = Agilent.Bioanalyzer.Analysis.Types.SampleCollection;
 
@@ -270,7 +271,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
 
         public void FlagAllSamplesAsError(Flag flag, bool persistent)
         {
-            this.FlagAllSamples(flag, DCEnum.SeverityConstant.itSEVERITY_ERROR, persistent);
+            this.FlagAllSamples(flag, DCEnum.SeverityConstant.Severity_Error, persistent);
         }
 
         public void FlagAllSamplesAsError(Flag flag)
@@ -351,12 +352,11 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             // A sample key with no matching sample leaves ActiveSample null, which makes the run a
             // chip-level analysis.
             this.ActiveSample = this.Sample(file.FileResults.SampleKey);
-            // If the ladder key matches no sample, ReferenceLadder is null and the check below
-            // throws NullReferenceException, which DoTransform reports with the unknown error
-            // code.
+            // A ladder key that matches no sample is reported like a reference ladder that is no
+            // ladder.
             this.ReferenceLadder = this.Sample(this.Assay.DAMAssayInfoMolecular.LadderKey);
             
-            if (!this.ReferenceLadder.IsLadder)
+            if (this.ReferenceLadder == null || !this.ReferenceLadder.IsLadder)
             {
                 throw new AnalysisException(Flag.ReferenceLadderIsNotALadder);
             }

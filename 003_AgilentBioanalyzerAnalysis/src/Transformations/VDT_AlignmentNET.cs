@@ -251,7 +251,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             if (!this.AlignmentSectionsAreFeasible())
             {
                 this.ActiveSample.Errors.AddWarning(
-                    Flag.PiecewiseAlignmentErrorInLadder, 
+                    this.ActiveSample.IsLadder ? Flag.PiecewiseAlignmentErrorInLadder : Flag.PiecewiseAlignmentErrorInSample, 
                     this.ActiveSample.SetpointChannel, 
                     this.ActiveSample.ResultChannel);
 
@@ -395,17 +395,10 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
 
             var lowerMarker = this.ActiveSample.Peaks.GetLowerMarker();
             var upperMarker = this.ActiveSample.Peaks.GetUpperMarker();
-            if (lowerMarker != null)
-            {
-                this.localSampleLowerMarkerTime = lowerMarker.Time;
-            }
+            this.localSampleLowerMarkerTime = lowerMarker != null ? lowerMarker.Time : -1;
+            this.localSampleUpperMarkerTime = upperMarker != null ? upperMarker.Time : -1;
 
-            if (upperMarker != null)
-            {
-                this.localSampleUpperMarkerTime = upperMarker.Time;
-            }
-
-            this.ladderPeaks = this.ActiveSample.Peaks.AllOfType(PeakType.DASLPeak);
+            this.ladderPeaks = this.ActiveSample.Peaks.AllOfType(PeakType.Ladder);
 
             this.maxAbsoluteSectionScaleDeviation = this.damAlignment.MaxAbsoluteSectionScaleDeviation;
             this.maxRelativeSectionScaleDeviation = this.damAlignment.MaxRelativeSectionScaleDeviation;

@@ -5,6 +5,7 @@ using Agilent.Bioanalyzer.Analysis.Types;
 using Agilent.Bioanalyzer.DataContainer;
 using Agilent.Bioanalyzer.DataContainer.DCEnum;
 using Agilent.Bioanalyzer.LoggingTrace;
+using Sample = Agilent.Bioanalyzer.Analysis.Types.Sample;
 
 namespace Agilent.Bioanalyzer.Analysis.Transformations
 {
@@ -38,9 +39,9 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             {
                 return;
             }
-            // Previous noise results are removed before the cancel and Apply checks, so an aborted
-            // run leaves none.
-            ActiveSample.ResultStructures.DARNoiseCalculation.DeleteAll();
+            // The previous noise result of this channel is marked failed before the cancel and
+            // Apply checks, so an aborted run leaves none.
+            ActiveSample.ResultStructures.DARNoiseCalculation.ItemEnsure(ResultChannel).Succeeded = false;
             if (!IsAnalysisRunning) return;
             if (!damNoiseCalculation.Apply) return;
 
@@ -121,7 +122,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
 
             // Calculate points
             int maxPoint = Convert.ToInt32((sample.MaxAnalysisRange / stepX - 1));
-            int minPoint = Convert.ToInt32((sample.MinAnalysisRange / stepX - 1));
+            int minPoint = Math.Max(0, Convert.ToInt32((sample.MinAnalysisRange / stepX - 1)));
 
             // Check analysis range
             if (maxPoint > signal.Count - 1 || maxPoint - minPoint >= signal.Count)

@@ -11,6 +11,8 @@ using Agilent.Bioanalyzer.DataContainer;
 using Agilent.Bioanalyzer.Analysis.Types.Collections;
 using Agilent.Bioanalyzer.DataContainer.DCEnum;
 using FragmentCollection = Agilent.Bioanalyzer.Analysis.Fragments.FragmentCollection;
+using IFragment = Agilent.Bioanalyzer.Analysis.Fragments.IFragment;
+using Fragment = Agilent.Bioanalyzer.DataContainer.Fragment;
 
 namespace Agilent.Bioanalyzer.Analysis.Transformations
 {
@@ -401,6 +403,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         /// </summary>
         void ResetResults ()
         {
+            if (measuring) return;
             float[] tmpVector = new float[0];
             darFragment.RegionEndpoints = tmpVector;
             darFragment.rRNAContamination = 0;

@@ -56,7 +56,8 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
 
         private void ClearResults ()
         {
-            ActiveSample.ResultStructures.DARConcentration.DeleteAll ();
+            GetConcentrationResultsChannel ().TotalConcentration = 0;
+            GetConcentrationResultsChannel ().Succeeded = false;
         }
 
         private bool GetApply ()

@@ -31,7 +31,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             if (!ActiveSample.SampleSetpoints.DAMSizing.ItemEnsure(SetpointChannel).Succeeded) return;
             PeakCollection<DataContainerPeak> peaks;
             if (ActiveSample.IsLadder)
-                peaks = ActiveSample.Peaks.AllOfType(PeakType.pk_Ladder);
+                peaks = ActiveSample.Peaks.AllOfType(PeakType.Ladder);
             else
                 peaks = ActiveSample.Peaks;
 

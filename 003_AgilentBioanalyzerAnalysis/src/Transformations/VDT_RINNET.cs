@@ -6,6 +6,7 @@ using Agilent.Bioanalyzer.Analysis.Fragments.Integrity;
 using Agilent.Bioanalyzer.Analysis.Types;
 using Agilent.Bioanalyzer.DataContainer;
 using Agilent.Bioanalyzer.DataContainer.DCEnum;
+using Sample = Agilent.Bioanalyzer.Analysis.Types.Sample;
 
 namespace Agilent.Bioanalyzer.Analysis.Transformations
 {

@@ -113,10 +113,10 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
                 index++;
             }
 
-            double mse, tss, rss, rSquared;
-            Functions.LinearFit(mobilityData, sizeData, out offset, out slope, out mse, out tss, out rss, out rSquared);
-            // The stored error is the residual sum of squares divided by the point count, not the
-            // mse from LinearFit. For example rss 0.02 over 10 peaks gives 0.002.
+            double siga, sigb, rss, q;
+            Functions.LinearFit(mobilityData, sizeData, out offset, out slope, out siga, out sigb, out rss, out q);
+            // The stored error is the residual sum of squares (chi2 of LinearFit) divided by the
+            // point count. For example rss 0.02 over 10 peaks gives 0.002.
             meanSquareError = rss / standardCurve.Count;
         }
 
@@ -153,10 +153,8 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             if (DoLogLinearFit)
             {
                 darSizing.Succeeded = false;
-                // Intercept gets DefaultSlope (1) and Slope gets DefaultOffset (0), the reverse of
-                // the defaults used for a fit.
-                darSizing.Intercept = DefaultSlope;
-                darSizing.Slope = DefaultOffset;
+                darSizing.Intercept = DefaultOffset;
+                darSizing.Slope = DefaultSlope;
                 darSizing.MeanSquareError = DefaultMeanSquareError;
             }
         }

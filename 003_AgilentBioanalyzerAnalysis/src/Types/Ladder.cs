@@ -200,7 +200,7 @@ namespace Agilent.Bioanalyzer.Analysis.Types
             foreach (PeakMolecular peakMolecular in darIntegrator.PeaksMolecular)
             {
                 var peak = new DataContainerPeak(peakMolecular, this.useTimeCorrection, this.useAlignedTime);
-                if (peak.IsType(PeakType.Peak_is_ladder))
+                if (peak.IsType(PeakType.Ladder))
                     result.Add(peak);
             }
             // Sizes are assigned by position, so the number of ladder-typed peaks must equal the

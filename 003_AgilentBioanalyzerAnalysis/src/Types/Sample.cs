@@ -3,6 +3,7 @@ using System.Globalization;
 using System.Linq;
 using Agilent.Bioanalyzer.Analysis.Peaks;
 using Agilent.Bioanalyzer.DataContainer;
+using DCEnum = Agilent.Bioanalyzer.DataContainer.DCEnum;
 using DCSample = Agilent.Bioanalyzer.DataContainer.Sample;
 
 namespace Agilent.Bioanalyzer.Analysis.Types
