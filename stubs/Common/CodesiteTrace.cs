@@ -6,6 +6,14 @@ using System.IO;
 
 namespace Agilent.Bioanalyzer.Diagnostics
 {
+    /// <summary>Categories a message may be filed under.</summary>
+    [Flags]
+    public enum TraceFlags
+    {
+        None = 0,
+        VespucciObjects = 1,
+    }
+
     public class CodesiteTrace
     {
         private static readonly object Sync = new object();
@@ -26,6 +34,8 @@ namespace Agilent.Bioanalyzer.Diagnostics
         }
 
         public void TraceError(string message) { Write("ERROR", message); }
+
+        public void TraceError(string message, TraceFlags flags) { Write("ERROR", message); }
 
         public void TraceWarning(string message) { Write("WARNING", message); }
 

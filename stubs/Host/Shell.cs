@@ -75,10 +75,27 @@ namespace Host
         private int progressMin_, progressMax_ = 100, progressValue_;
         private string context_ = "", documentState_ = "", eventText_ = "", chipImage_ = "";
 
+        /// <summary>Events that a context sends through the app context for another context: the event id and that context's ProgId.</summary>
+        public static readonly Dictionary<int, string> Routes = new Dictionary<int, string>
+        {
+            { 1002, "ZennoFen.CtrlDataContext" },        // a run's data file: add it to the Data context
+            { 1003, "ZennoFen.CtrlDataContext" },        // select that file's node
+            { 1004, "ZennoFen.CtrlDataContext" },        // the run state of that file
+            { 1006, "BelroDor.ctrlInstContext" },        // a file opened in the Instrument context
+            { 1007, "BelroDor.ctrlInstContext" },        // the online instruments
+            { 1015, "AgtMethodContext.CtrMethodContext" }, // an assay to add to the Method context
+        };
+
         public Shell()
         {
             Registry = new CRegAccess();
-            visible_ = new AgtMenuItemValues<bool>(true, (id, v) => ForItems(id, i => i.Visible = v));
+            string userId = Environment.UserName;
+            string systemData = Path.Combine(Path.GetDirectoryName(Path.GetFullPath(CRegAccess.DefaultFile)), "SystemData", "SystemData.xml");
+            Directory.CreateDirectory(Path.GetDirectoryName(systemData));
+            RSManager = new Interop.RSManager.RSM(Interop.RSManager.RSM.DefaultRoleFile, userId);
+            Log = new Interop.AgtLogObject.EventLog(Path.GetDirectoryName(systemData), userId);
+            SDAL = new Interop.SystemDataAccess.SDALayer(systemData);
+            visible_ = new AgtMenuItemValues<bool>(true, (id, v) => { ForItems(id, i => i.Visible = v); ShowParents(); });
             enable_ = new AgtMenuItemValues<bool>(true, (id, v) => ForItems(id, i => i.Enabled = v));
             checked_ = new AgtMenuItemValues<bool>(false, (id, v) => ForItems(id, i => { var m = i as ToolStripMenuItem; if (m != null) m.Checked = v; }));
             caption_ = new AgtMenuItemValues<string>(null, (id, v) => ForItems(id, i => i.Text = v));
@@ -179,9 +196,17 @@ namespace Host
                 || string.Equals(c.Context.Name, key, StringComparison.OrdinalIgnoreCase));
         }
 
+        /// <summary>The framework's recent-file items; their tool tip holds the path, opened as command 13001.</summary>
+        public const int FirstRecentFile = 37, LastRecentFile = 46, OpenNamedFile = 13001;
+
         /// <summary>A menu command of the active context, as the menu bar sends it.</summary>
         public void MenuCommand(int id, params object[] arguments)
         {
+            if (id >= FirstRecentFile && id <= LastRecentFile && arguments.Length == 0)
+            {
+                MenuCommand(OpenNamedFile, toolTip_[id]);
+                return;
+            }
             var args = new object[arguments.Length + 1];
             args[0] = id;
             arguments.CopyTo(args, 1);
@@ -256,6 +281,7 @@ namespace Host
             if (bands.Count > 0)
                 foreach (var tool in bands[0].Tools)
                     menuBar_.Items.Add(MenuItem(tool, bands, 0));
+            ShowParents();
             var toolbar = ParseBands(Current.Context.ToolBarItems);
             if (toolbar.Count > 0)
                 foreach (var tool in toolbar[0].Tools)
@@ -278,6 +304,14 @@ namespace Host
                 item.Click += (s, e) => MenuCommand(tool.Id);
             Apply(item, tool);
             return item;
+        }
+
+        /// <summary>A menu whose items the context shows is shown with them.</summary>
+        private void ShowParents()
+        {
+            foreach (var menu in AllItems(menuBar_.Items).OfType<ToolStripMenuItem>().Reverse())
+                if (menu.DropDownItems.Count > 0 && menu.DropDownItems.Cast<ToolStripItem>().Any(i => i.Available))
+                    menu.Available = true;
         }
 
         private ToolStripItem Apply(ToolStripItem item, Tool tool)
@@ -364,6 +398,14 @@ namespace Host
         public void Update(int lngCookie, int lngEventType, ref object args)
         {
             AppUpdates.Add(new KeyValuePair<int, object>(lngEventType, args));
+            string progId;
+            LoadedContext target;
+            if (Routes.TryGetValue(lngEventType, out progId) && (target = FindContext(progId)) != null && target.Cookie != lngCookie)
+            {
+                Array routed = args as Array ?? new[] { args };
+                target.Context.Update(lngEventType, ref routed);
+                args = routed;
+            }
         }
 
         // ---- IAgtUIContainer ----

@@ -202,13 +202,38 @@ namespace Interop.AgtUIFramework
 
     public enum UIFMenuID { RecentFile = 37 }
 
-    public enum UIFMenuNotifyID { RemoveUIComp = 1012, MainTitle = 1013, GetAIApp = 1014 }
+    /// <summary>Notifications that the contexts send; the numbers are the contexts' own ids of the same message.</summary>
+    public enum UIFMenuNotifyID { MainTitle = 7, RemoveUIComp = 1008, GetAIApp = 2029 }
 
-    public enum UIFNotifyID { InsertTraceUI = 3030, RemoveTraceUI = 3031, RemoveAllTraces = 3032 }
+    public enum UIFNotifyID { InsertTraceUI = 3017, RemoveTraceUI = 3018, RemoveAllTraces = 3020 }
 
     public enum UIFToolBarID { Save = 9 }
 
     public enum AgtFrameworkMethodIDs { TABS_SET_ACTIVE = 3 }
+
+    /// <summary>11: the main menu is disabled while an analysis runs ({False}) and enabled after it ({True}).</summary>
+    public enum AgtUIFrameworkCommand { Command_SetAnalysisStatus = 11 }
+
+    public enum AgtFWAppContextItems
+    {
+        AGT_FW_APCONTEXT_SUPPORTED_ACTIONS = 7,
+        AGT_FW_APCONTEXT_OPEN_FILES = 1008,
+        AGT_FW_APCONTEXT_FILE_SAVE_AS = 1016,
+        AGT_FW_APCONTEXT_CLEAR_ALL_SEL = 1017,
+        AGT_FW_APCONTEXT_CLOSING_FILE = 2029,
+    }
+
+    public enum AgtFWUIEvents
+    {
+        AGT_FW_UI_EVENT_ROLLBACK = 3032,
+        AGT_FW_UI_EVENT_ABOUT_TO_ROLLBACK = 3040,
+        AGT_FW_UI_EVENT_CHECK_FOR_SAVE = 3041,
+        AGT_FW_UI_EVENT_IS_DIRTY = 4005,
+    }
+
+    public enum ContextMenuItems { UIFW_MENU_ITEM_SAVE = 9, UIFW_MENU_ITEM_SAVE_AS = 10 }
+
+    public enum UIWindowsMenuItems { UIFW_MENU_ITEM_MRU_ASSAY = 37 }
 
     public enum EventID { UIFW_DO_NOT_PROCESS_PRIORITY_ENABLE_TAB_EVENT = 12 }
 }
