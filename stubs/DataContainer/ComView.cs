@@ -398,7 +398,7 @@ namespace Agilent.Bioanalyzer.DataContainer
     public partial class AssayBody
     {
         /// <summary>The assay's analysis steps in order.</summary>
-        public DCCollection<AnalysisStep> AnalysisSteps { get { return Child<DCCollection<AnalysisStep>>("AnalysisSteps"); } }
+        internal DCCollection<AnalysisStep> AnalysisSteps { get { return Child<DCCollection<AnalysisStep>>("AnalysisSteps"); } }
     }
 
     /// <summary>An analysis step of the assay: the ProgId of its class and the channel it runs on.</summary>
