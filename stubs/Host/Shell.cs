@@ -114,7 +114,16 @@ namespace Host
             Form.Controls.Add(menuBar_);
             Form.Controls.Add(statusBar);
             Form.MainMenuStrip = menuBar_;
-            Form.FormClosing += (s, e) => Terminate();
+            Form.FormClosing += (s, e) =>
+            {
+                bool cancel = false;
+                if (Current != null && !terminated_)
+                    Current.Context.Leave(ref cancel);
+                if (cancel)
+                    e.Cancel = true;
+                else
+                    Terminate();
+            };
         }
 
         public int ExitCode { get; set; }
