@@ -22,6 +22,8 @@ namespace Interop.AgtDataContainer
         TYPE_DIRECT = 4,
         TYPE_PICO = 5,
         TYPE_RNA = 6,
+        ASSAY_RUN = 7,
+        VALIDATION = 8,
     }
 
     public enum FileTypeConstants
@@ -65,6 +67,15 @@ namespace Interop.AgtDataContainer
         SUBCLASS_DNA_PRODUCTION_LR_DEFAULT,
         SUBCLASS_LIPID_NSC,
         SUBCLASS_ADULTERATION_NSC,
+        SUBCLASS_CELL_RNA_Plant_Default,
+        SUBCLASS_CELL_RNA_Pico_Default,
+        SUBCLASS_CELL_RNA_Nano_Default,
+        SUBCLASS_CELL_RNA_Generic_Default,
+        SUBCLASS_CELL_RNA_Pico_PRO_Protein_Default,
+        SUBCLASS_CELL_RNA_Plant_PRO_Protein_Default,
+        SUBCLASS_CELL_RNA_Generic_PRO_Protein_Default,
+        SUBCLASS_CELL_RNA_Nano_PRO_Protein_Default,
+        SUBCLASS_CELL_SMALL_MOLECULE_Default,
     }
 
     public enum SampleTypeShortLabel_Constants
@@ -266,9 +277,21 @@ namespace Agilent.Bioanalyzer.DataContainer
         public bool HighTemperatureHeaterPlate { get { return G<bool>(); } set { P(value); } }
     }
 
+    public enum ComPort_BaudRate_Constants
+    {
+        Agt9600 = 9600,
+    }
+
     public class ComPortSettings : DCNode
     {
         public short ComPort { get { return G<short>(); } set { P(value); } }
+        public ComPort_BaudRate_Constants BaudRate { get { return G<ComPort_BaudRate_Constants>(); } set { P(value); } }
+        public short DataBits { get { return G<short>(); } set { P(value); } }
+        public bool Cts { get { return G<bool>(); } set { P(value); } }
+        public bool Dsr { get { return G<bool>(); } set { P(value); } }
+        public short DAQ_SerialFlowControl { get { return G<short>(); } set { P(value); } }
+        public short DAQ_SerialParity { get { return G<short>(); } set { P(value); } }
+        public short DAQ_SerialStopBits { get { return G<short>(); } set { P(value); } }
     }
 
     public partial class DAAssaySetpoints

@@ -1,6 +1,7 @@
 // Stand-in for the framework's registry access (Interop.AgtRegAccess.CRegAccess): the application's settings
 // as "name=value" lines in a settings file. The file is seeded from the plain default install/Settings.default
-// of the repository; a relative InstallDirectory there is taken from that default's folder.
+// of the repository; a relative InstallDirectory there is taken from that default's folder, and $(InstallDirectory)
+// in a later value stands for it.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -48,15 +49,17 @@ namespace Interop.AgtRegAccess
         {
             var text = new StringBuilder();
             string defaults = DefaultsFile;
+            string installDirectory = "";
             foreach (string line in File.ReadAllLines(defaults))
             {
                 if (line.StartsWith("InstallDirectory=", StringComparison.OrdinalIgnoreCase))
                 {
                     string dir = line.Substring("InstallDirectory=".Length);
-                    text.AppendLine("InstallDirectory=" + Path.GetFullPath(Path.Combine(Path.GetDirectoryName(defaults), dir)).TrimEnd('/'));
+                    installDirectory = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(defaults), dir)).TrimEnd('/');
+                    text.AppendLine("InstallDirectory=" + installDirectory);
                 }
                 else
-                    text.AppendLine(line);
+                    text.AppendLine(line.Replace("$(InstallDirectory)", installDirectory));
             }
             Directory.CreateDirectory(Path.GetDirectoryName(Path.GetFullPath(file)));
             File.WriteAllText(file, text.ToString());
