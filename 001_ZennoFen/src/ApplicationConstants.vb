@@ -82,8 +82,8 @@ Friend Module ApplicationConstants
     Friend Const PROGID_MINIGEL_CTRL As String = "agtuicompminigel.minigel"
     Friend Const PROGID_MOL_RFUI_CTRL As String = "agtuicomprfui.agtrfui"
     Friend Const PROGID_DISPLAY_HTML_CTRL As String = "gartevia.agtdisplayhtml"
-    Friend Const PROGID_METHOD_PROPERTIES_CTRL As String = "TallalorUICompMethodProps.MethodPropsCtr"
-    Friend Const PROGID_RECORDER_CTRL As String = "TallalorUICompRecorder.TallalorRecorder"
+    Friend Const PROGID_METHOD_PROPERTIES_CTRL As String = "AgtUICompMethodProps.MethodPropsCtr"
+    Friend Const PROGID_RECORDER_CTRL As String = "AgtUICompRecorder.AgtRecorder"
 
     ' symbols which may be rererenced by ui framework
     Friend Const TALLALOR_UI_FW_MENU_ITEM_ASSAYFILE As Short = 13001S
@@ -233,17 +233,83 @@ Friend Module ApplicationConstants
     ''' <summary>
     ''' The values are set explicitly, so reordering the members does not change the numbers.
     ''' </summary>
-    Friend Enum TallalorVespucciRunTypes
+    Friend Enum AgtVespucciRunTypes
         UIFW_RUN_COMPLETED = 3
         UIFW_RUN_ABORTED = 2
         UIFW_RUNNING = 1
         UIFW_NO_RUN = 0
+        ' What the recorder is told about the current file.
+        eRUNNING_FILE = UIFW_RUNNING
+        eSTATIC_FILE = UIFW_NO_RUN
     End Enum
 
-    Friend Enum TallalorVespucciDisplayModeTypes
+    Friend Enum AgtVespucciDisplayModeTypes
         UIFW_DISPLAY_MODE_SINGLE = 1              ' single trace view
         UIFW_DISPLAY_MODE_GRID = 2                ' multi trace view
+        ' The electropherogram's modes: one sample, or the file's grid of samples.
+        eELECTRO_SAMPLE = UIFW_DISPLAY_MODE_SINGLE
+        eELECTRO_MODE = UIFW_DISPLAY_MODE_GRID
     End Enum
+
+    ''' <summary>
+    ''' The events that the framework sends to this context's Update, each the framework event of
+    ''' the same meaning, chosen by what its handler does with it.
+    ''' </summary>
+    Friend Enum AgtVespucciUIFrameworkEventTypes
+        UIFW_TAB_SWITCH_FROM_DOCUMENTVIEW_BAR = EventTypes.eUIFW_EVENT_TAB_SWITCH
+        UIFW_FILE_OPEN_HANDLER = EventTypes.eUIFW_EVENT_ADD_FILE_IN_DATACONTEXT
+        UIFW_RUN_STATUS = EventTypes.eUIFW_EVENT_SELECT_NODE_IN_CONTEXT
+        UIFW_TAB_CHANGE = EventTypes.eUIFW_EVENT_UPDATE_FILE_RUN_STATE
+        UIFW_GET_DATA_FILES = EventTypes.eUIFW_EVENT_GET_DATA_FILES_OPEN_IN_DATACONTEXT
+        UIFW_GET_DATA_FILE = EventTypes.eUIFW_EVENT_GET_DC_FROM_DATACONTEXT
+        UIFW_DISPLAY_MODE_CHANGE = EventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
+        UIFW_MENU_WIN_LIST = EventTypes.eUIFW_EVENT_WINDOWS_LIST
+        UIFW_GET_FILE_SERVER_PATH = EventTypes.eUIFW_EVENT_CURRENT_KEY
+        UIFW_OPEN_FILE_BY_ASSAY = EventTypes.eUIFW_EVENT_CURRENT_OBJECT
+        UIFW_TAB_IMPORT = EventTypes.eUIFW_EVENT_SILENT_IMPORT
+        UIFW_TAB_PRINT = EventTypes.eUIFW_EVENT_SILENT_PRINT
+        UIFW_TAB_EXPORT = EventTypes.eUIFW_EVENT_SILENT_EXPORT
+        UIFW_MODE_SINGLE_LAYOUT = EventTypes.eUIFW_EVENT_INVOKE_UICOMP_ELECTROPHERGRAM
+        UIFW_NODE_SELECTION_BEGIN = EventTypes.eUIFW_EVENT_OVERLAY_SAMPLE_ADD
+        UIFW_NODE_SELECTION_END = EventTypes.eUIFW_EVENT_OVERLAY_SAMPLE_REMOVE
+        UIFW_SELECTION_OVERLAY_RESET = EventTypes.eUIFW_EVENT_OVERLAY_ALL_SAMPLES
+        UIFW_DISABLE_OVERLAY_ACTION = EventTypes.eUIFW_EVENT_OVERLAY_DISABLE_ALL
+        UIFW_CMD_ROLLBACK = EventTypes.eUIFW_EVENT_CANCEL_CLICKED
+        UIFW_MENU_SAMPLEINFO_CHANGE = EventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
+        UIFW_MENU_CLICK = EventTypes.eUIFW_EVENT_MENU_ITEM_CLICKED
+        UIFW_SAMPLE_CHANGE = EventTypes.eUIFW_EVENT_SAMPLE_CHANGED
+        UIFW_OPEN_FILE_UTILITY = EventTypes.eUIFW_EVENT_MENU_BAND_OPEN
+        UIFW_GET_FILE_STATE = EventTypes.eUIFW_EVENT_IS_DIRTY
+        UIFW_CMD_GET_OPTIONS = EventTypes.eUIFW_EVENT_VIEW_SETPOINTS
+    End Enum
+
+    ''' <summary>
+    ''' The sample views: the electropherogram (chart) and the result flagging (summary) tabs.
+    ''' </summary>
+    Friend Enum AssayView
+        eChartCtrl = 4
+        eResultSum = 5
+    End Enum
+
+    ' Dirty state of the document tabs (ResetDirtyTabs), sent with the framework's dirty-tab event.
+    Friend Const eUIFW_SetState As Integer = EventTypes.eUIFW_EVENT_SET_CURRENT_TAB_DIRTY
+    Friend Const eDirtyTab_UI As Short = 0
+    Friend Const eDirtyTab_Audit As Short = 1
+
+    ' The export's wait cursor: the UI is locked as for a print or export.
+    Friend Const NULL_IFW_PTR As Integer = 0
+    Friend Const eUIFW_SaveCancelCursor As Integer = EventTypes.eUIFW_EVENT_LOCKUI_FOR_EXPORT_PRINT
+    Friend Const eUIFW_RestoreCursor As Integer = EventTypes.eUIFW_EVENT_UNLOCKUI_FOR_EXPORT_PRINT
+
+    ' Log books of the export callback's LogEvent.
+    Friend Const eLogBook_All As Short = 0
+    Friend Const eLogBook_LogBook As Short = 1
+    Friend Const eLogBook_Method As Short = 2
+
+    ' Keys of the assay setpoint tables that the report counts.
+    Friend Const INTEGRATION As String = "Integration"
+    Friend Const SAVITZKY_GOLAY As String = "SavitzkyGolay"
+    Friend Const FRAGMENT As String = "Fragment"
 
     ' An enumeration representing Event types from UI Framework
     Friend Enum EventTypes

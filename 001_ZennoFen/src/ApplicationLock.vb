@@ -4,17 +4,25 @@
 Friend Class ApplicationLock
     Implements IDisposable
 
-    Private mifcTallalorAppContext As Interop.TallalorUIFramework.ITallalorAppContext
+    Private mifcAgtAppContext As Interop.AgtUIFramework.IAgtAppContext
 
-    Friend Sub New(ByRef appContext As Interop.TallalorUIFramework.ITallalorAppContext)
-        mifcTallalorAppContext = appContext
+    Friend Sub New(ByRef appContext As Interop.AgtUIFramework.IAgtAppContext)
+        mifcAgtAppContext = appContext
 
-        mifcTallalorAppContext.LockApp()
+        mifcAgtAppContext.LockApp()
     End Sub
 
     Friend Sub Dispose() Implements IDisposable.Dispose
         Finalize()
         System.GC.SuppressFinalize(Me)
+    End Sub
+
+    ''' <summary>
+    ''' Releasing the lock unlocks the application again.
+    ''' </summary>
+    Protected Overrides Sub Finalize()
+        mifcAgtAppContext.UnlockApp()
+        MyBase.Finalize()
     End Sub
 
 End Class

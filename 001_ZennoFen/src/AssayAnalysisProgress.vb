@@ -1,5 +1,5 @@
-Imports Interop.TallalorAssayManagement
-Imports Interop.TallalorUIFramework
+Imports Interop.AgtAssayManagement
+Imports Interop.AgtUIFramework
 
 ''' <summary>
 ''' Passes assay events on to the host interface: analysis start and finish status, plus progress
@@ -14,8 +14,8 @@ Friend Class AssayAnalysisProgress
     ''' </summary>
     Private WithEvents mclsAssay As Assay
 
-    Private mifcTallalorUIFWInteraction As ITallalorUIFWInteraction
-    Private mifcTallalorUIFramework As ITallalorUIFramework
+    Private mifcAgtUIFWInteraction As IAgtUIFWInteraction
+    Private mifcAgtUIFramework As IAgtUIFramework
 
 
     Private mstrFileName As String
@@ -29,11 +29,11 @@ Friend Class AssayAnalysisProgress
     '						  to intialize module level variables.
     '
     '*****************************************************************
-    Public Sub New(ByVal clsAssay As Assay, ByVal strFileName As String, ByVal ifcUIFWInteraction As ITallalorUIFWInteraction, ByVal ifcUIFramework As ITallalorUIFramework)
+    Public Sub New(ByVal clsAssay As Assay, ByVal strFileName As String, ByVal ifcUIFWInteraction As IAgtUIFWInteraction, ByVal ifcUIFramework As IAgtUIFramework)
         mclsAssay = clsAssay
 
-        mifcTallalorUIFWInteraction = ifcUIFWInteraction
-        mifcTallalorUIFramework = ifcUIFramework
+        mifcAgtUIFWInteraction = ifcUIFWInteraction
+        mifcAgtUIFramework = ifcUIFramework
 
         ' The name is stored after TruncatePath with 40, and the status text applies TruncatePath
         ' with 30 on top of that.
@@ -45,6 +45,14 @@ Friend Class AssayAnalysisProgress
         Finalize()
         GC.SuppressFinalize(Me)
 
+    End Sub
+
+    ''' <summary>
+    ''' Releasing the object stops it from passing on the assay's events.
+    ''' </summary>
+    Protected Overrides Sub Finalize()
+        mclsAssay = Nothing
+        MyBase.Finalize()
     End Sub
 
 
@@ -71,7 +79,7 @@ Friend Class AssayAnalysisProgress
             paramValue = System.Array.CreateInstance(GetType(Object), 1)
 
             paramValue(0) = True
-            mifcTallalorUIFramework.Update(TallalorUIFrameworkCommand.Command_SetAnalysisStatus, paramValue)
+            mifcAgtUIFramework.Update(AgtUIFrameworkCommand.Command_SetAnalysisStatus, paramValue)
 
 
         Catch ex As Exception
@@ -98,7 +106,7 @@ Friend Class AssayAnalysisProgress
 
             ' False marks analysis as running. The finish handler sends True.
             paramValue(0) = False
-            mifcTallalorUIFramework.Update(TallalorUIFrameworkCommand.Command_SetAnalysisStatus, paramValue)
+            mifcAgtUIFramework.Update(AgtUIFrameworkCommand.Command_SetAnalysisStatus, paramValue)
 
 
         Catch ex As Exception
@@ -149,7 +157,7 @@ Friend Class AssayAnalysisProgress
                 Return
             End If
 
-            With mifcTallalorUIFWInteraction
+            With mifcAgtUIFWInteraction
                 If mblnSavingFile Then
                     .StatusBar.Text = String.Format("Saving {0}...", TruncatePath(mstrFileName, 30))
                 Else

@@ -16,12 +16,34 @@ Partial Public Class CtrlDataContext
 
 #End Region
 
-    Friend Const menuItemExpandAll As String = "AGT_CONTEXT_MENU_ITEM_EXPAND_ALL"
-    Friend Const menuItemCollapseAll As String = "AGT_CONTEXT_MENU_ITEM_COLLAPSE_ALL"
-    Friend Const menuItemContext As String = "AGT_CONTEXT_MENU"
-
 #Region "IAgtUIContext Interface"
 
+
+    ''' <summary>
+    ''' The host hands in its objects once, right after creating the control; the role features are
+    ''' registered with the host's RSManager here, and the tree's root node is taken from the designer.
+    ''' </summary>
+    Private Sub Init(ByVal lngCookie As Integer, ByVal pAppContext As IAgtAppContext, ByVal pUIContainer As IAgtUIContainer, ByVal pUIFramework As IAgtUIFramework) Implements IAgtUIContext.Init
+        Try
+            cookie = lngCookie
+            appContext = pAppContext
+            uiContainer = pUIContainer
+            uiFramework = pUIFramework
+            dataContextTreeRootNode = DataContextTree.Nodes(0)
+            HtmlHelpControl1.HelpFile = Convert.ToString(GetRegistryValue(ApplicationConstants.REGVAL_STR_HELP))
+
+            dataFeature = New CDataMethodFeatures
+            m_clsUIFWFeature = New CUIFWFeatures
+            If Not appContext.RSManager Is Nothing Then
+                appContext.RSManager.Register(dataFeature)
+                appContext.RSManager.Register(m_clsUIFWFeature)
+            End If
+
+            AddHandler DataContextTree.SelectionChanged, AddressOf DataContextTree_SelectionChanged
+        Catch ex As Exception
+            ApplicationConstants.ShowError(ex)
+        End Try
+    End Sub
 
     Private Sub dataFeature_SetFeatures(ByVal pFSAccess As Interop.RSManager.IFSAccess) Handles dataFeature.SetFeatures
         Try
@@ -134,9 +156,9 @@ Partial Public Class CtrlDataContext
         End Get
     End Property
 
-    Private ReadOnly Property Name() As String Implements IAgtUIContext.Name
+    Private ReadOnly Property ContextName() As String Implements IAgtUIContext.Name
         Get
-            Name = CONTEXT_NAME
+            ContextName = CONTEXT_NAME
         End Get
     End Property
 
@@ -155,39 +177,39 @@ Partial Public Class CtrlDataContext
             ' mixed casing.
             Select Case strProgID
                 Case "agtuicompassayprop.agtassayproperties"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_ASSAY_PROPS
+                    Return DATA_CONTEXT_TAB_ASSAY_PROPERTIES
 
                 Case "agtuicompchipsummary.agtchipsummary"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_CHIPSUMMARY
+                    Return DATA_CONTEXT_TAB_CHIP_SUMMARY
 
                 Case "AgtUICompMethodProps.MethodPropsCtr"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_METHODPROPS
+                    Return DATA_CONTEXT_TAB_METHOD_PROPERTIES
 
                 Case "agtuicomplogbook.agtlogbook"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_LOGBOOK
+                    Return DATA_CONTEXT_TAB_LOGBOOK
 
                 Case "agtuicompdotplot.agtdotplot"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_DOTPLOT
+                    Return DATA_CONTEXT_TAB_CEL_DOTPLOT
 
                 Case "agtuicomphistogram.agthistogram"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_HISTOGRAM
+                    Return DATA_CONTEXT_TAB_CEL_HISTOGRAM
 
                 Case "agtuicomprawdata.agtrawdata", "agtmolrawdata.molrawdatauicomp"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_RAWDATA
+                    Return DATA_CONTEXT_TAB_RAW_DATA
 
                 '############## GEL #################################################
                 Case "agtuicompgelcontrol.agtuicompgel"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_HISTOGRAM
+                    Return DATA_CONTEXT_TAB_MOL_GEL
 
                 Case "agtuicompelectropherogram.agtuicompepg"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_DOTPLOT
+                    Return DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM
 
                 Case "agtuicomprfui.agtrfui"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_RFUI
+                    Return DATA_CONTEXT_TAB_MOL_RFUI
 
                     ' Instrument Expert
                 Case "AgtUICompRecorder.AgtRecorder"
-                    Return ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_DIAGNOSE
+                    Return DATA_CONTEXT_TAB_RECORDER
                 Case Else
                     ' An unknown ProgId is only traced; the property then returns the Integer
                     ' default 0.
@@ -202,22 +224,22 @@ Partial Public Class CtrlDataContext
             Select Case strProgID
                 ' Primary Tabs
                 Case "agtuicompdotplot.agtdotplot"
-                    Return ApplicationConstants.AgtVespucciMenuIds.UIFW_MENU_VIEW_DOTPLOT
+                    Return TALLALOR_CONTEXT_MENU_ITEM_DOTPLOT
 
                 Case "agtuicomphistogram.agthistogram"
-                    Return ApplicationConstants.AgtVespucciMenuIds.UIFW_MENU_VIEW_HISTOGRAM
+                    Return TALLALOR_CONTEXT_MENU_ITEM_HISTOGRAM
 
                 Case "agtuicomprawdata.agtrawdata", "agtmolrawdata.molrawdatauicomp"
-                    Return ApplicationConstants.AgtVespucciMenuIds.UIFW_MENU_VIEW_RAWDATA
+                    Return TALLALOR_CONTEXT_MENU_ITEM_RAWDATA
 
                     '############## GEL #################################################
                 Case "agtuicompgelcontrol.agtuicompgel"
-                    Return ApplicationConstants.AgtVespucciMenuIds.UIFW_MENU_VIEW_GEL
+                    Return TALLALOR_CONTEXT_MENU_ITEM_GEL
                 Case "agtuicompelectropherogram.agtuicompepg"
-                    Return ApplicationConstants.AgtVespucciMenuIds.UIFW_MENU_VIEW_EPG
+                    Return TALLALOR_CONTEXT_MENU_ITEM_ELECTROPHEROGRAM
 
                 Case "AgtUICompMethodProps.MethodPropsCtr"
-                    Return ApplicationConstants.AgtVespucciMenuIds.UIFW_MENU_VIEW_METHOD
+                    Return TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES
 
                 ' Components without a View menu entry, such as logbook or chip summary, map to 0.
                 Case Else
@@ -387,12 +409,12 @@ Partial Public Class CtrlDataContext
                         CurrentDisplayMode = ApplicationConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_SINGLE
                         ' The display mode is set to single before the tab switch so OnTabSwitch
                         ' already sees it.
-                        OnTabSwitch(CInt(ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_DOTPLOT))
+                        OnTabSwitch(CInt(DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM))
 
                         Dim modeArgs As System.Array = System.Array.CreateInstance(GetType(Object), 1)
                         ' The tab id goes to the framework as a Short in a one-element Object
                         ' array.
-                        modeArgs(0) = CShort(ApplicationConstants.AgtVespucciTabIds.UIFW_TAB_DOTPLOT)
+                        modeArgs(0) = CShort(DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM)
                         uiFramework.Update(3, modeArgs)
 
                     End Using

@@ -106,7 +106,7 @@ Partial Public NotInheritable Class CtrlDataContext
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
                 End If
-                Me.ProcessImport(FileTypeConstants.eMINIGEL_FILETYPE)
+                Me.ProcessImport(FileTypeConstants.FILE_TYPE_MINIGEL)
             Case 12
                 Me.LaunchPageSetupDialog()
             Case 29
@@ -176,19 +176,19 @@ Partial Public NotInheritable Class CtrlDataContext
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
                 End If
-                Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.eWF_ESIG_REVIEWED)
+                Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.WF_ESIG_APPROVE)
             Case 80
                 If Not Me.PromptForSaveOfCurrentUIComp("", False, False, False) Then
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
                 End If
-                Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.eWF_ESIG_APPROVED)
+                Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.WF_ESIG_REJECT)
             Case 81
                 If Not Me.PromptForSaveOfCurrentUIComp("", False, False, False) Then
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
                 End If
-                Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.eWF_ESIG_REJECTED)
+                Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.WF_ESIG_REVOKE)
             Case 459
                 Me.OnTabSwitch(0)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
@@ -336,11 +336,11 @@ Partial Public NotInheritable Class CtrlDataContext
                     ' For electropherogram components in the slave mode for a mini gel file,
                     ' set the gel component to a blank file. Then, change the context for
                     ' mini gel to this Chip file.  
-                    If sProgID = "agtuicompelectropherogram.agtuicompepg" And currentChipset.FileType() = FileTypeConstants.eMINIGEL_FILETYPE Then
+                    If sProgID = "agtuicompelectropherogram.agtuicompepg" And currentChipset.FileType() = FileTypeConstants.FILE_TYPE_MINIGEL Then
                         ' For a mini gel file the rfui view gets its context only through the mini
                         ' gel component. Its own invoke below then carries no event arrays.
                         Me.uiContainer.InvokeUIComp("agtuicompminigel.minigel", aEventType, aValue, AgtUIContainerTypes.eCONTAINER_SIMPLE)
-                    ElseIf sProgID = "agtuicomprfui.agtrfui" And currentChipset.FileType() = FileTypeConstants.eMINIGEL_FILETYPE Then
+                    ElseIf sProgID = "agtuicomprfui.agtrfui" And currentChipset.FileType() = FileTypeConstants.FILE_TYPE_MINIGEL Then
                         Me.uiContainer.InvokeUIComp("agtuicompminigel.minigel", aEventType, aValue, AgtUIContainerTypes.eCONTAINER_SIMPLE)
                         aEventType = Nothing
                         aValue = Nothing
@@ -368,10 +368,10 @@ Partial Public NotInheritable Class CtrlDataContext
                     ' No other control currently needs parameters
                     If Len(sProgID) <> 0 Then
                         If sProgID = "agtuicompchipsummary.agtchipsummary" And _
-                            vespucciDC.Chipset().Type() = TypeConstants.eDIRECT And _
-                                    currentChipset.FileType() = FileTypeConstants.eMINIGEL_FILETYPE Then
+                            vespucciDC.Chipset().Type() = TypeConstants.TYPE_DIRECT And _
+                                    currentChipset.FileType() = FileTypeConstants.FILE_TYPE_MINIGEL Then
 
-                            vespucciDC.Chipset().Type() = TypeConstants.eDIRECT
+                            vespucciDC.Chipset().Type() = TypeConstants.TYPE_DIRECT
 
                             ' The corresponding data will be passed in as an array of VT_ARRAY | VT_VARIANT.
                             aValue = CreateOneBasedArray(GetType(Object), 2)
@@ -472,9 +472,9 @@ Partial Public NotInheritable Class CtrlDataContext
             Dim dcInfoObj As DCVersionInfo = New DCVersionInfoClass
             Dim auditTrailNode As Interop.msxml4.IXMLDOMNode
             Dim signatureLogNode As Interop.msxml4.IXMLDOMNode
-            auditTrailNode = dcInfoObj.GetAuditTrail(dc, DC_TYPE.eVDC)
+            auditTrailNode = dcInfoObj.GetAuditTrail(dc, DC_TYPE.DC_TYPE_VESPUCCI_DC)
             logBookInfo.SetAuditTrail("Audit Trail", 500000000, auditTrailNode)
-            signatureLogNode = dcInfoObj.GetSignatureLog(dc, DC_TYPE.eVDC)
+            signatureLogNode = dcInfoObj.GetSignatureLog(dc, DC_TYPE.DC_TYPE_VESPUCCI_DC)
             logBookInfo.SetSignatureLog("Signature Log", 500000000, signatureLogNode)
         End If
         aEventData(0) = logBookInfo
@@ -489,6 +489,56 @@ Partial Public NotInheritable Class CtrlDataContext
             Return
         End If
         Me.ShowTabForSelectedFile(lngTabId)
+    End Sub
+
+
+    ''' <summary>
+    ''' Lets the user choose a data file in the file dialog, with its preview, starting in the last
+    ''' folder opened from; the chosen file is opened as a dropped file is.
+    ''' </summary>
+    Private Sub ProcessOpenFile()
+        fileOpenDialog = New Interop.AgtFileOpenDialog.CAgtFileDialog
+        With fileOpenDialog
+            .Title = "Open"
+            .Filter = appContext.AppName & ApplicationConstants.VESPUCCI_DATA_FILES_FILTER
+            .InitialDir = Convert.ToString(GetRegistryValue(ApplicationConstants.REGVAL_SZ_OPEN_FILE_PATH))
+            If .ShowOpen() Then
+                SetRegistryValue(ApplicationConstants.REGVAL_SZ_OPEN_FILE_PATH, System.IO.Path.GetDirectoryName(.FileName))
+                OpenFiles(New String() {.FileName}, False)
+            End If
+        End With
+        fileOpenDialog = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Imports a data file of the older format: the user picks it, starting in the last import
+    ''' folder, and names the new .xad file; the import writes it as SilentImport does, and it opens.
+    ''' </summary>
+    Private Sub ProcessImport(ByVal fileType As FileTypeConstants)
+        Dim fileDialog As New Interop.AgtFileOpenDialog.CAgtFileDialog
+        Dim strOldFileName As String
+        Dim strNewFileName As String = ""
+
+        With fileDialog
+            .Title = "Import"
+            .Filter = ApplicationConstants.OLD_BIOANALYZER_DATA_FILES_FILTER
+            .InitialDir = Convert.ToString(GetRegistryValue(ApplicationConstants.REGVAL_SZ_IMPORT_FILE_PATH))
+            If Not .ShowOpen() Then Exit Sub
+            strOldFileName = .FileName
+        End With
+        SetRegistryValue(ApplicationConstants.REGVAL_SZ_IMPORT_FILE_PATH, System.IO.Path.GetDirectoryName(strOldFileName))
+
+        If Not SaveFileAs(System.IO.Path.ChangeExtension(strOldFileName, "xad"), strNewFileName) Then Exit Sub
+        SilentImport(strOldFileName, strNewFileName)
+        OpenFile(strNewFileName)
+    End Sub
+
+    ''' <summary>
+    ''' Exports the current file's results without the export dialog, as the silent export event
+    ''' does.
+    ''' </summary>
+    Private Sub ExportToDB()
+        SilentExport(Me.CurrentFileName)
     End Sub
 
 End Class 'CtrlDataContext Class 

@@ -12,7 +12,7 @@ Partial Public NotInheritable Class CtrlDataContext
     Private Sub OpenFile(ByVal strFileName As String, _
                          Optional ByVal blnReadOnly As Boolean = False, _
                          Optional ByVal lVersion As Integer = -1, _
-                         Optional ByVal clsAssay As Interop.TallalorAssayManagement.Assay = Nothing, _
+                         Optional ByVal clsAssay As Interop.AgtAssayManagement.Assay = Nothing, _
                          Optional ByVal blnSilentMode As Boolean = False)
         Try
             Dim strErrMsg As String = ""
@@ -50,10 +50,10 @@ Partial Public NotInheritable Class CtrlDataContext
 
                 'clsAssay should always be Nothing unless this is a method data file
                 If clsAssay Is Nothing Then
-                    clsAssay = New Interop.TallalorAssayManagement.Assay
+                    clsAssay = New Interop.AgtAssayManagement.Assay
                     Using New AssayAnalysisProgress(clsAssay, strFileName, appContext.UIFWInteraction, uiFramework)
                         'Initialize the DC
-                        Dim TallalorDC As Interop.TallalorDataContainer.ITallalorVespucciDC = clsAssay
+                        Dim agtDC As Interop.AgtDataContainer.IAgtVespucciDC = clsAssay
                         clsAssay.SetSDAL(appContext.SDAL)
                         clsAssay.SetCurrentUserID(If(appContext.IsSecureMode, appContext.CurrentUserInfo.UserID, ""))
                         clsAssay.AppVersion = appContext.AppVersion
@@ -68,7 +68,7 @@ Partial Public NotInheritable Class CtrlDataContext
                         ' An empty install or secured root leaves DefaultSavePath as the
                         ' container sets it. Otherwise it becomes the root plus "Data".
                         If sPath.Length > 0 Then
-                            TallalorDC.DefaultSavePath = System.IO.Path.Combine(sPath, CONTEXT_NAME)
+                            agtDC.DefaultSavePath = System.IO.Path.Combine(sPath, CONTEXT_NAME)
                         End If
 
                         ' A file with the read-only flag set is opened read-only even if the
@@ -78,17 +78,17 @@ Partial Public NotInheritable Class CtrlDataContext
 
                         appContext.UIFWInteraction.StatusBar.Text = String.Format("Opening {0}...", TruncatePath(strFileName, 30))
 
-                        TallalorDC.Open(strFileName, blnReadOnly, lVersion)
+                        agtDC.Open(strFileName, blnReadOnly, lVersion)
 
                         appContext.UIFWInteraction.StatusBar.Text = ""
 
                         ' A file changed outside the application is released and closed before
                         ' the assay is dropped. This happens only when the common features
                         ' forbid opening such files.
-                        If TallalorDC.IsFileModified AndAlso Not appContext.CommonFeatures.CanOpenManipulatedFile() Then
+                        If agtDC.IsFileModified AndAlso Not appContext.CommonFeatures.CanOpenManipulatedFile() Then
                             MessageBox.Show(String.Format("Unable to open file as it is manipulated outside {0} application", appContext.AppName), "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             clsAssay.ReleaseDC()
-                            clsAssay.TallalorVespucciDC.Close()
+                            clsAssay.AgtVespucciDC.Close()
                             clsAssay = Nothing
                             Return
                         End If
@@ -97,23 +97,23 @@ Partial Public NotInheritable Class CtrlDataContext
                         ' Only experiment files stay open in this panel. Method, assay,
                         ' comparison and unknown files are reported, traced, released and
                         ' closed.
-                        If (TallalorDC.Chipset.FileType <> Interop.TallalorDataContainer.FileTypeConstants.tallalorVespucciExperimentFile) Then
-                            Select Case TallalorDC.Chipset.FileType
-                                Case Interop.TallalorDataContainer.FileTypeConstants.tallalorVespucciMethodFile
+                        If (agtDC.Chipset.FileType <> Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA) Then
+                            Select Case agtDC.Chipset.FileType
+                                Case Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_ASSAY
                                     If appContext.IsSecureMode Then
                                         strErrMsg = "Method file found. Can not open Method file in data context."
                                     Else
                                         strErrMsg = "Assay file found. Can not open Assay file in data context."
                                     End If
-                                Case Interop.TallalorDataContainer.FileTypeConstants.tallalorVespucciComparisonFile
+                                Case Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_COMPARISON
                                     strErrMsg = "Can not open Comparison file in data context."
-                                Case Interop.TallalorDataContainer.FileTypeConstants.tallalorFileTypeUnknown
+                                Case Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_UNKNOWN
                                     strErrMsg = "Unknown file type."
                             End Select
                             MessageBox.Show(strErrMsg, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Error)
                             Codesite.TraceError(strErrMsg)
                             clsAssay.ReleaseDC()
-                            clsAssay.TallalorVespucciDC.Close()
+                            clsAssay.AgtVespucciDC.Close()
                             clsAssay = Nothing
                             Return
                         End If
@@ -228,7 +228,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
     Private Sub ProcessSaveSelectedSample(ByVal strFileName As String)
 
-        Dim TallalorSaveSelSample As Interop.TallalorSaveSelectSample.SaveSelSample
+        Dim agtSaveSelSample As Interop.AgtSaveSelectSample.SaveSelSample
 
         'Get the file node
         Dim fileNode As DevExpress.XtraTreeList.Nodes.TreeListNode
@@ -239,7 +239,7 @@ Partial Public NotInheritable Class CtrlDataContext
             Exit Sub
         End If
 
-        Dim dcAcqClass As Interop.TallalorDataContainer.ITallalorVespucciDC = fileNode.DataContainer()
+        Dim dcAcqClass As Interop.AgtDataContainer.IAgtVespucciDC = fileNode.DataContainer()
         Dim docState As System.Windows.Forms.DialogResult
         Dim strComment3 As String = ""
 
@@ -266,10 +266,10 @@ Partial Public NotInheritable Class CtrlDataContext
 
         'With 2.1, from 2.0 converted files user can select an experiment file and again
         'save this selected sample to get sdf created
-        TallalorSaveSelSample = New Interop.TallalorSaveSelectSample.SaveSelSample
+        agtSaveSelSample = New Interop.AgtSaveSelectSample.SaveSelSample
 
         ' A failure is only traced. The user gets no message here.
-        If Not TallalorSaveSelSample.SaveSelectSample2(dcAcqClass.Chipset, HtmlHelpControl1.HelpFile, appContext) Then
+        If Not agtSaveSelSample.SaveSelectSample2(dcAcqClass.Chipset, HtmlHelpControl1.HelpFile, appContext) Then
             Codesite.TraceError("SaveSelectSample failed")
         End If
 
@@ -290,16 +290,16 @@ Partial Public NotInheritable Class CtrlDataContext
                 strProgId = "agtuicompchipsummary.agtchipsummary"
 
             Case 0
-                strProgId = "TallalorUICompMethodProps.MethodPropsCtr"
+                strProgId = "AgtUICompMethodProps.MethodPropsCtr"
 
             Case 6
                 strProgId = "agtuicomplogbook.agtlogbook"
 
             Case 8
-                strProgId = "TallalorUICompRecorder.TallalorRecorder"
+                strProgId = "AgtUICompRecorder.AgtRecorder"
 
             Case Else
-                If CurrentType = Interop.TallalorDataContainer.TypeConstants.tallalorAcquisitionFolder Then
+                If CurrentType = Interop.AgtDataContainer.TypeConstants.TYPE_MO Then
                     Select Case lngTabId
                         Case 3
                             strProgId = "agtuicompgelcontrol.agtuicompgel"
@@ -312,7 +312,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
                     End Select
 
-                ElseIf CurrentType = Interop.TallalorDataContainer.TypeConstants.tallalorAcquisitionFolderTypeComparison Then
+                ElseIf CurrentType = Interop.AgtDataContainer.TypeConstants.TYPE_CA Then
                     Select Case lngTabId
                         Case 3
                             strProgId = "agtuicomphistogram.agthistogram"
@@ -363,7 +363,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 .Visible(MAIN_MENU_ID_EXPORT_RAW_TO_TEXT) = False
 
             Else
-                assayControlType = (CurrentType = Interop.TallalorDataContainer.TypeConstants.tallalorAcquisitionFolderTypeComparison)
+                assayControlType = (CurrentType = Interop.AgtDataContainer.TypeConstants.TYPE_CA)
                 .Visible(MAIN_MENU_ID_EXPORT_RESULTS_TO_TEXT) = Not assayControlType
                 .Visible(MAIN_MENU_ID_EXPORT_RESULTS_TO_DB) = Not assayControlType
                 .Visible(MAIN_MENU_ID_EXPORT_HISTO_TO_TEXT) = assayControlType
@@ -405,13 +405,13 @@ Partial Public NotInheritable Class CtrlDataContext
 
             If tempFileRunning Then
 
-                Dim TallalorDC As Interop.TallalorDataContainer.ITallalorVespucciDC
-                TallalorDC = CurrentAssay
+                Dim agtDC As Interop.AgtDataContainer.IAgtVespucciDC
+                agtDC = CurrentAssay
 
                 Dim blnEnable As Boolean
 
-                If TallalorDC Is Nothing = False Then
-                    blnEnable = (TallalorDC.Chipset.FileType = Interop.TallalorDataContainer.FileTypeConstants.tallalorVespucciExperimentFile)
+                If agtDC Is Nothing = False Then
+                    blnEnable = (agtDC.Chipset.FileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA)
 
                 Else
                     blnEnable = False
@@ -452,7 +452,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
     End Sub
 
-    Private Sub UpdateFileRunState(ByVal strFileName As String, ByVal eRunState As TallalorVespucciRunTypes, Optional ByVal ifcSignatureNode As Interop.msxml4.IXMLDOMNode = Nothing)
+    Private Sub UpdateFileRunState(ByVal strFileName As String, ByVal eRunState As AgtVespucciRunTypes, Optional ByVal ifcSignatureNode As Interop.msxml4.IXMLDOMNode = Nothing)
 
 
         Try
@@ -467,7 +467,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
             UpdateTreeViewNodeRunState(fileNode, eRunState)
 
-            If eRunState = TallalorVespucciRunTypes.UIFW_RUNNING Then
+            If eRunState = AgtVespucciRunTypes.UIFW_RUNNING Then
 
                 ' Dictionary.Add throws ArgumentException on a duplicate key. A file must
                 ' therefore not be reported as running again before its run has been aborted
@@ -476,8 +476,8 @@ Partial Public NotInheritable Class CtrlDataContext
 
                 If isCurrentContext Then AcquistionBlinkTimer.Enabled = True
 
-            ElseIf (eRunState = TallalorVespucciRunTypes.UIFW_RUN_ABORTED) Or _
-            (eRunState = TallalorVespucciRunTypes.UIFW_RUN_COMPLETED) Then
+            ElseIf (eRunState = AgtVespucciRunTypes.UIFW_RUN_ABORTED) Or _
+            (eRunState = AgtVespucciRunTypes.UIFW_RUN_COMPLETED) Then
 
                 ' Remove returns False and does not throw when the file was never registered
                 ' as running.
@@ -495,23 +495,23 @@ Partial Public NotInheritable Class CtrlDataContext
 
                 Using New Hourglass(Me)
 
-                    Dim clsAssay As Interop.TallalorAssayManagement.Assay = fileNode.Assay
+                    Dim clsAssay As Interop.AgtAssayManagement.Assay = fileNode.Assay
                     Dim objTransaction As Transaction = fileNode.Transaction
 
                     ' This applies to a signed abort in secure mode only. The logbook entry is
                     ' written, the open transaction is committed with the signature, and a new
                     ' transaction starts on the same assay, so later changes still belong to a
                     ' transaction.
-                    If (eRunState = TallalorVespucciRunTypes.UIFW_RUN_ABORTED) And _
+                    If (eRunState = AgtVespucciRunTypes.UIFW_RUN_ABORTED) And _
         appContext.IsSecureMode AndAlso ifcSignatureNode Is Nothing = False Then
-                        clsAssay.TallalorVespucciDC.BeginCommentBlock(Interop.TallalorDataContainer.LogBookEntryType.tallalorLogbookEntryTypeTool, "Aborted Chip Run")
-                        clsAssay.TallalorVespucciDC.EndCommentBlock(Interop.TallalorDataContainer.LogBookEntryType.tallalorLogbookEntryTypeTool)
+                        clsAssay.AgtVespucciDC.BeginCommentBlock(Interop.AgtDataContainer.LogBookEntryType.agtLogbookEntryTypeTool, "Aborted Chip Run")
+                        clsAssay.AgtVespucciDC.EndCommentBlock(Interop.AgtDataContainer.LogBookEntryType.agtLogbookEntryTypeTool)
                         objTransaction.Commit(ifcSignatureNode)
                         Me.BeginTransaction(clsAssay, objTransaction)
                     End If
 
                     'Indicate that a new version has been created
-                    clsAssay.TallalorVespucciDC.CreateVersion("Run Finished")
+                    clsAssay.AgtVespucciDC.CreateVersion("Run Finished")
 
                     'Save the file
                     Me.ProcessSaveFile(strFileName, False, "")
@@ -541,13 +541,33 @@ Partial Public NotInheritable Class CtrlDataContext
 
     End Sub
 
-    Private Sub UpdateTreeViewNodeRunState(ByVal fileNode As DevExpress.XtraTreeList.Nodes.TreeListNode, ByVal eRunState As TallalorVespucciRunTypes)
+    ''' <summary>
+    ''' At the end of a run the file is printed and exported without dialogs as the registry's
+    ''' AutoPrint, AutoExport and AutoExportDB switches ask; display mode changes wait meanwhile.
+    ''' </summary>
+    Private Sub ProcessEndOfRunAutoFunctions(ByVal fileNode As DevExpress.XtraTreeList.Nodes.TreeListNode)
+        Dim strFileName As String = fileNode.FilePath
+        m_bIsAutoPrintExport = True
+        Try
+            If Val(Convert.ToString(GetRegistryValue(ApplicationConstants.REGVAL_DW_AUTOPRINT))) <> 0 Then
+                SilentPrint(strFileName)
+            End If
+            If Val(Convert.ToString(GetRegistryValue(ApplicationConstants.REGVAL_DW_AUTOEXPORT))) <> 0 _
+                Or Val(Convert.ToString(GetRegistryValue(ApplicationConstants.REGVAL_DW_AUTOEXPORTDB))) <> 0 Then
+                SilentExport(strFileName)
+            End If
+        Finally
+            m_bIsAutoPrintExport = False
+        End Try
+    End Sub
+
+    Private Sub UpdateTreeViewNodeRunState(ByVal fileNode As DevExpress.XtraTreeList.Nodes.TreeListNode, ByVal eRunState As AgtVespucciRunTypes)
 
         ' Tag holds a Boolean that is True only while the run is in progress.
-        fileNode.Tag() = eRunState = TallalorVespucciRunTypes.UIFW_RUNNING
+        fileNode.Tag() = eRunState = AgtVespucciRunTypes.UIFW_RUNNING
 
-        If (eRunState = TallalorVespucciRunTypes.UIFW_RUN_ABORTED) Or _
-        (eRunState = TallalorVespucciRunTypes.UIFW_RUN_COMPLETED) Then
+        If (eRunState = AgtVespucciRunTypes.UIFW_RUN_ABORTED) Or _
+        (eRunState = AgtVespucciRunTypes.UIFW_RUN_COMPLETED) Then
 
             'Remove the run spinner
             fileNode.ImageIndex() = fileNode.StateImageIndex
@@ -556,7 +576,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
             For Each subFileNode As DevExpress.XtraTreeList.Nodes.TreeListNode In fileNode.Nodes
                 'Indicate that the file is no longer running
-                subFileNode.Tag = eRunState = TallalorVespucciRunTypes.UIFW_RUNNING
+                subFileNode.Tag = eRunState = AgtVespucciRunTypes.UIFW_RUNNING
 
             Next subFileNode
 
@@ -571,7 +591,7 @@ Partial Public NotInheritable Class CtrlDataContext
                     ' cleared just as for a file node.
                     If DataContextTree.FocusedNode.Key <> -1 Then
                         appContext.UIFWInteraction.ContextBar.SetChipImage( _
-                        CType(CurrentType, Integer), DataContextTree.FocusedNode.Key, False)
+                        CType(CurrentType, Integer), DataContextTree.FocusedNode.Key + 1, False)
 
                     Else
                         appContext.UIFWInteraction.ContextBar.SetChipImage(0, "", False)
@@ -593,9 +613,9 @@ Partial Public NotInheritable Class CtrlDataContext
 
         Dim strFileName As String
 
-        Dim dcAcqClass As Interop.TallalorDataContainer.ITallalorVespucciDC
+        Dim dcAcqClass As Interop.AgtDataContainer.IAgtVespucciDC
 
-        Dim clsAssay As Interop.TallalorAssayManagement.Assay
+        Dim clsAssay As Interop.AgtAssayManagement.Assay
 
         Dim lngDataFileCount As Integer
 
@@ -623,7 +643,7 @@ Partial Public NotInheritable Class CtrlDataContext
             dcAcqClass = clsAssay
 
             ' Every node is expected to carry an assay whose container exposes a Chipset.
-            If dcAcqClass.Chipset.FileType = Interop.TallalorDataContainer.FileTypeConstants.tallalorVespucciExperimentFile Then
+            If dcAcqClass.Chipset.FileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA Then
 
                 If Not mcollRunningFiles.ContainsKey(strFileName) Then
 
@@ -669,13 +689,13 @@ Partial Public NotInheritable Class CtrlDataContext
         Dim vntEnable As System.Array = System.Array.CreateInstance(GetType(Object), 1)
         Const UIFW_UPDATE_GROUP_STATE_INDEX As Integer = 0
 
-        Dim tempFileType As Interop.TallalorDataContainer.FileTypeConstants = CurrentFileType
+        Dim tempFileType As Interop.AgtDataContainer.FileTypeConstants = CurrentFileType
 
         Dim rawDataTabGroup As Integer
         ' The same pattern holds for each of the three tabs. The group is 6 only when the role
         ' allows the tab and the current file is an experiment file, and 4 otherwise.
         If dataFeature.CanSeeRawDataTab Then
-            rawDataToggle = tempFileType = Interop.TallalorDataContainer.FileTypeConstants.tallalorVespucciExperimentFile
+            rawDataToggle = tempFileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA
             rawDataTabGroup = 4
             If rawDataToggle Then
                 rawDataTabGroup = 6
@@ -687,7 +707,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
         Dim recorderTabGroup As Integer
         If dataFeature.CanSeeRecorderTab Then
-            recorderToggle = tempFileType = Interop.TallalorDataContainer.FileTypeConstants.tallalorVespucciExperimentFile
+            recorderToggle = tempFileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA
             recorderTabGroup = 4
             If recorderToggle Then
                 recorderTabGroup = 6
@@ -699,7 +719,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
         Dim resultFlaggingTabGroup As Integer
         If dataFeature.CanSeeResultFlaggingTab Then
-            resultFlaggingToggle = tempFileType = Interop.TallalorDataContainer.FileTypeConstants.tallalorVespucciExperimentFile
+            resultFlaggingToggle = tempFileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA
             resultFlaggingTabGroup = 4
             If resultFlaggingToggle Then
                 resultFlaggingTabGroup = 6
@@ -730,7 +750,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
         Select Case CurrentType
 
-            Case Interop.TallalorDataContainer.TypeConstants.tallalorAcquisitionFolderTypeComparison
+            Case Interop.AgtDataContainer.TypeConstants.TYPE_CA
 
                 appContext.UIFWInteraction.Menu.Visible(453) = rawDataToggle
 
@@ -748,7 +768,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(8)
                 uiFramework.Update(recorderTabGroup, vntEnable)
 
-            Case Interop.TallalorDataContainer.TypeConstants.tallalorAcquisitionFolder
+            Case Interop.AgtDataContainer.TypeConstants.TYPE_MO
 
                 'Results Flagging tab
                 vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(5)

@@ -83,7 +83,7 @@ Partial Public NotInheritable Class CtrlDataContext
                     Finally
                         ' Released in Finally so the report manager is freed even when GeneratePDF
                         ' throws; it must not be touched after this.
-                        Marshal.FinalReleaseComObject(reportManager)
+                        If reportManager IsNot Nothing AndAlso Marshal.IsComObject(reportManager) Then Marshal.FinalReleaseComObject(reportManager)
                     End Try
                     If bPdfGenerated Then
                         ' The external link for the PDF is added inside a comment block carrying
@@ -91,9 +91,9 @@ Partial Public NotInheritable Class CtrlDataContext
                         vespucciDC.BeginCommentBlock(3, meaning)
                         extLinks = vespucciDC.Chipset.ExternalLinks
                         extLink = extLinks.Add("", , , 3)
-                        extLink.Path(, 3) = pdfPath
-                        extLink.LinkType(, 3) = LinkType_Constants.enumLinkType_Constants_PDF
-                        extLink.Status(, 3) = Status_Constants.enumStatus_Constants_Valid
+                        extLink.Path = pdfPath
+                        extLink.LinkType = LinkType_Constants.enumLinkType_Constants_PDF
+                        extLink.Status = Status_Constants.enumStatus_Constants_Valid
                         extLinks = Nothing
                         vespucciDC.EndCommentBlock(3)
                         ' Only the PDF file name goes into the comment, prefixed with .\ so the
@@ -405,7 +405,7 @@ Partial Public NotInheritable Class CtrlDataContext
         ' Does nothing unless this is the current context.
         If Not isCurrentContext Then Return
         Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
-        If CurrentType = TypeConstants.enumTypeConstants_Cell Then
+        If CurrentType = TypeConstants.TYPE_CA Then
             updateArgs(0) = DATA_CONTEXT_TAB_CAPTION_CELL
             uiFramework.Update(2, updateArgs)
             updateArgs(0) = CShort(5)
@@ -420,7 +420,7 @@ Partial Public NotInheritable Class CtrlDataContext
             updateArgs(0) = CShort(0)
             uiFramework.Update(4, updateArgs)
         End If
-        If CurrentFileType = FileTypeConstants.enumFileTypeConstants_ChipData Then
+        If CurrentFileType = FileTypeConstants.FILE_TYPE_DATA Then
             updateArgs(0) = CShort(6)
             uiFramework.Update(6, updateArgs)
         Else

@@ -35,13 +35,13 @@ Partial Public NotInheritable Class CtrlDataContext
             Else
                 'Select TimeAnalysis AssayManagement Icons based on the analysis class and sub class.
                 Select Case chipset.Chips.First().AssayHeader.Class
-                    Case ClassConstants.FDM_CLASS_1DIMENSION
+                    Case ClassConstants.CLASS_DNA
                         assayType = 3
-                    Case ClassConstants.FDM_CLASS_1DREFERENCE, ClassConstants.FDM_CLASS_1DTARGET
+                    Case ClassConstants.CLASS_RNA, ClassConstants.CLASS_GX
                         assayType = 5
-                    Case ClassConstants.FDM_CLASS_2DIMENSION
+                    Case ClassConstants.CLASS_PROTEIN
                         assayType = 4
-                    Case ClassConstants.FDM_CLASS_1DIMAGE
+                    Case ClassConstants.CLASS_ADULTERATION_ASSAY
                         assayType = 8
                 End Select
 
@@ -49,7 +49,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 ' class-based icon. If no case matches, assayType stays 0. Only the first chip's
                 ' header is checked.
                 If chipset.Chips.First().AssayHeader.SubClass = _
-                    SubClassConstants.FDM_SUBCLASS_1DDATASET_1BEXCITFLU Then
+                    SubClassConstants.SUBCLASS_LIPID_NSC Then
                     assayType = 7
                 End If
             End If
@@ -421,6 +421,27 @@ Partial Public NotInheritable Class CtrlDataContext
         End If
     End Function
 
+    ''' <summary>
+    ''' The Save As dialog for strFileName: it starts in the file's folder with its name and offers
+    ''' the data and the assay file type. Returns True with the chosen name in strNewFileName; on
+    ''' cancel strNewFileName is empty and the result is False.
+    ''' </summary>
+    Private Function SaveFileAs(ByVal strFileName As String, ByRef strNewFileName As String) As Boolean
+        Dim fileDialog As New Interop.AgtFileOpenDialog.CAgtFileDialog
+
+        strNewFileName = ""
+        With fileDialog
+            .Title = "Save As"
+            .Filter = appContext.AppName & ApplicationConstants.VESPUCCI_DATA_FILES_FILTER & "|" & appContext.AppName & ApplicationConstants.VESPUCCI_ASSAY_FILES_FILTER
+            .InitialDir = Path.GetDirectoryName(strFileName)
+            .FileName = Path.GetFileName(strFileName)
+            If .ShowSave() Then
+                strNewFileName = .FileName
+            End If
+        End With
+        Return Len(strNewFileName) > 0
+    End Function
+
     Private Function ProcessSaveFile(ByVal strFileName As String, Optional ByVal bSaveAs As Boolean = False, Optional ByRef strNewFileName As String = "") As Boolean
 
         Dim fileNode As TreeListNode = FindFileNode(strFileName)
@@ -512,9 +533,9 @@ Partial Public NotInheritable Class CtrlDataContext
                         ' compression. Any other value leaves the container's current setting.
                         pCompressionTechnique = Convert.ToString(GetRegistryValue("DataFileFormat"))
                         If StrComp(pCompressionTechnique, "binary", vbTextCompare) = 0 Then
-                            agtVespucciDC.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_TECHNIQUE_DEFAULT
+                            agtVespucciDC.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_BINARY
                         ElseIf StrComp(pCompressionTechnique, "xml", vbTextCompare) = 0 Then
-                            agtVespucciDC.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_TECHNIQUE_NONE
+                            agtVespucciDC.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_NONE
                         End If
                         agtVespucciDC.Save(strNewFileName)
 
@@ -540,9 +561,9 @@ Partial Public NotInheritable Class CtrlDataContext
 
                     ' Data files go into a list of 10 and assays into a list of 5. Other file
                     ' types are not recorded.
-                    If (agtVespucciDC.Chipset.FileType = FileTypeConstants.FDM_FILE_TYPE_DATA) Then
+                    If (agtVespucciDC.Chipset.FileType = FileTypeConstants.FILE_TYPE_DATA) Then
                         AddToRecentFileList(37, "RecentFile", 10, strNewFileName)
-                    ElseIf (agtVespucciDC.Chipset.FileType = FileTypeConstants.FDM_FILE_TYPE_ASSAY) Then
+                    ElseIf (agtVespucciDC.Chipset.FileType = FileTypeConstants.FILE_TYPE_ASSAY) Then
                         AddToRecentFileList(37, "RecentAssay", 5, strNewFileName)
                     End If
 

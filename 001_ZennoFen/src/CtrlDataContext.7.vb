@@ -58,11 +58,11 @@ Partial Public NotInheritable Class CtrlDataContext
         vespucciDC = assayNode.DataContainer()
 
         If (Not vespucciDC Is Nothing) Then
-            If (vespucciDC.Chipset.FileType = FileTypeConstants.CGHFloatFileType) Then
-                ' Only CGH and expression float files go into a recent-file list; any other file
+            If (vespucciDC.Chipset.FileType = FileTypeConstants.FILE_TYPE_DATA) Then
+                ' Only data and assay files go into a recent-file list; any other file
                 ' type is moved without being added.
                 Me.AddToRecentFileList(Interop.AgtUIFramework.UIFMenuID.RecentFile, "RecentFile", 10, strNewFileName, True)
-            ElseIf (vespucciDC.Chipset.FileType = FileTypeConstants.ExpressionFloatFileType) Then
+            ElseIf (vespucciDC.Chipset.FileType = FileTypeConstants.FILE_TYPE_ASSAY) Then
                 Me.AddToRecentFileList(Interop.AgtUIFramework.UIFMenuID.RecentFile, "RecentAssay", 5, strNewFileName, True)
             End If
         End If
@@ -191,7 +191,7 @@ Partial Public NotInheritable Class CtrlDataContext
     ''' The flag is cleared even when UnlockApp throws, so a failed unlock is not retried by a later
     ''' selection change.
     ''' </summary>
-    Private Sub currentSelectedAssay_AnalysisFinished(ByVal WellID As Integer)
+    Private Sub currentSelectedAssay_AnalysisFinished(ByVal WellID As Integer) Handles currentSelectedAssay.AnalysisFinished
         Try
             If m_blnLockedByAssayAnalysisStarted Then
                 appContext.UnlockApp()
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class CtrlDataContext
     ''' The flag is set before LockApp, so if locking throws, a later finish or selection change
     ''' still calls UnlockApp.
     ''' </summary>
-    Private Sub currentSelectedAssay_AnalysisStarted(ByVal WellID As Integer)
+    Private Sub currentSelectedAssay_AnalysisStarted(ByVal WellID As Integer) Handles currentSelectedAssay.AnalysisStarted
         Try
             m_blnLockedByAssayAnalysisStarted = True
             appContext.LockApp()
@@ -222,7 +222,7 @@ Partial Public NotInheritable Class CtrlDataContext
     ''' <summary>
     ''' WellID is 0-based; the chip image shows it plus one.
     ''' </summary>
-    Private Sub currentSelectedAssay_EnterSampleRun(ByVal WellID As Integer)
+    Private Sub currentSelectedAssay_EnterSampleRun(ByVal WellID As Integer) Handles currentSelectedAssay.EnterSampleRun
         Try
 
             Me.appContext.UIFWInteraction.ContextBar.SetChipImage(Convert.ToInt32(Me.CurrentType), _
@@ -304,9 +304,9 @@ Partial Public NotInheritable Class CtrlDataContext
         ' compression in place.
         Dim strDataFileFormat As String = Convert.ToString(GetRegistryValue("DataFileFormat"))
         If (StrComp(strDataFileFormat, "binary", CompareMethod.Text) = 0) Then
-            agtVespDC.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_TECHNIQUES_BINARY
+            agtVespDC.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_BINARY
         ElseIf (StrComp(strDataFileFormat, "xml", CompareMethod.Text) = 0) Then
-            agtVespDC.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_TECHNIQUES_NONE
+            agtVespDC.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_NONE
         End If
 
         'import file
@@ -334,10 +334,10 @@ Partial Public NotInheritable Class CtrlDataContext
 
         Try
             objReporter.Initialize(report, appContext.Registry)
-            objReporter.AutoPrint(Path.GetFileName(Me.CurrentFileName))
+            objReporter.AutoPrint(Path.GetFileName(strFileName))
         Finally
             ' Released in Finally so the COM reporter is freed even if AutoPrint throws.
-            Marshal.FinalReleaseComObject(objReporter)
+            If objReporter IsNot Nothing AndAlso Marshal.IsComObject(objReporter) Then Marshal.FinalReleaseComObject(objReporter)
         End Try
     End Sub
 
@@ -358,12 +358,12 @@ Partial Public NotInheritable Class CtrlDataContext
         Dim clsExporter As Interop.AgtCellularExport.IAgtExport = Nothing
 
         Try
-            ' Only CGH and expression chipsets have an exporter; for any other type nothing is
+            ' Only cellular and molecular chipsets have an exporter; for any other type nothing is
             ' exported.
-            If (vespucciDC.Chipset.Type = TypeConstants.CGHType) Then
+            If (vespucciDC.Chipset.Type = TypeConstants.TYPE_CA) Then
                 'create the AgtExport object
                 clsExporter = New Interop.AgtCellularExport.CAgtCellularExport
-            ElseIf (vespucciDC.Chipset.Type = TypeConstants.ExpressionType) Then
+            ElseIf (vespucciDC.Chipset.Type = TypeConstants.TYPE_MO) Then
                 'create the AgtMolecularExport object
                 clsExporter = New Interop.AgtMolecularExport.CAgtMolecularExport
             End If
@@ -376,7 +376,7 @@ Partial Public NotInheritable Class CtrlDataContext
             End If
         Finally
             'release clsExporter
-            Marshal.FinalReleaseComObject(clsExporter)
+            If clsExporter IsNot Nothing AndAlso Marshal.IsComObject(clsExporter) Then Marshal.FinalReleaseComObject(clsExporter)
         End Try
 
     End Sub
@@ -596,10 +596,10 @@ Partial Public NotInheritable Class CtrlDataContext
 
         Try
             lclsReporter.Initialize(report, appContext.Registry)
-            lclsReporter.ShowPrintDialog(Path.GetFileName(Me.CurrentFileName), lclsDC.Chipset.Chips.First.Files.First.HasData)
+            lclsReporter.ShowPrintDialog(Path.GetFileName(fileNode.FilePath), lclsDC.Chipset.Chips.First.Files.First.HasData)
         Finally
             'release lclsReporter
-            Marshal.FinalReleaseComObject(lclsReporter)
+            If lclsReporter IsNot Nothing AndAlso Marshal.IsComObject(lclsReporter) Then Marshal.FinalReleaseComObject(lclsReporter)
         End Try
 
     End Sub

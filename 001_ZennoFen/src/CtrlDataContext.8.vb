@@ -1,14 +1,14 @@
 Imports System.Text.RegularExpressions
 
-Imports AgtAssayManagement
-Imports AgtAudittrailUtils
-Imports AgtCellularExport
-Imports AgtDCPreview
-Imports AgtDataAccess
-Imports AgtDataContainer
-Imports AgtFSProviderUtils
-Imports AgtFileOpenDialog
-Imports AgtUIFramework
+Imports Interop.AgtAssayManagement
+Imports Interop.AgtAudittrailUtils
+Imports Interop.AgtCellularExport
+Imports Interop.AgtDCPreview
+Imports Interop.AgtDataAccess
+Imports Interop.AgtDataContainer
+Imports Interop.AgtFSProviderUtils
+Imports Interop.AgtFileOpenDialog
+Imports Interop.AgtUIFramework
 Imports BASecurity
 Imports Microsoft.VisualBasic.Compatibility.VB6
 Imports System.Runtime.InteropServices.Marshal
@@ -16,7 +16,6 @@ Imports System.Runtime.InteropServices.ComClassAttribute
 Imports System.Runtime.InteropServices
 
 
-Imports System.Runtime.InteropServices.UCOMITypeInfo
 Imports System.Guid
 
 Partial Public NotInheritable Class CtrlDataContext
@@ -82,7 +81,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
 #Region "UI Components"
 
-       Private Sub fileOpenDialog_OnFileChange(ByVal strNewFileName As String)
+       Private Sub fileOpenDialog_OnFileChange(ByVal strNewFileName As String) Handles fileOpenDialog.OnFileChange
 
            Try
                Dim objDCPreview As CDCPreview = New CDCPreview
@@ -123,7 +122,7 @@ Partial Public NotInheritable Class CtrlDataContext
 			ShowError(ex)
 		Finally
 			' The COM object is released even when Initialize or PageSetup throws.
-			FinalReleaseComObject(objReporter)
+			If objReporter IsNot Nothing AndAlso IsComObject(objReporter) Then FinalReleaseComObject(objReporter)
 		End Try
 	End Sub
 
@@ -149,9 +148,9 @@ Partial Public NotInheritable Class CtrlDataContext
                exporter = Nothing
                Try
                    ' Only cellular and molecular chipsets get an exporter.
-                   If mdc.Chipset.Type = TypeConstants.AssayTypeCellular Then
+                   If mdc.Chipset.Type = TypeConstants.TYPE_CA Then
                        exporter = New AgtCellularExport.CAgtCellularExport
-                   ElseIf mdc.Chipset.Type = TypeConstants.AssayTypeMolecular Then
+                   ElseIf mdc.Chipset.Type = TypeConstants.TYPE_MO Then
                        exporter = New AgtMolecularExport.CAgtMolecularExport
                    End If
 
@@ -176,7 +175,7 @@ Partial Public NotInheritable Class CtrlDataContext
                        End If
                    End If
                Finally
-                   FinalReleaseComObject(exporter)
+                   If exporter IsNot Nothing AndAlso IsComObject(exporter) Then FinalReleaseComObject(exporter)
                End Try
            Finally
                If Not (mclsAnalysisProgress Is Nothing) Then
@@ -222,8 +221,8 @@ Partial Public NotInheritable Class CtrlDataContext
 			Dim arguments As System.Array
 			arguments = Array.CreateInstance(GetType(Object), 1)
 
-			arguments(0) = Me.currentTabId
-               uiFramework.Update(AgtUIFramework.eUIFW_TAB, arguments)
+			arguments(0) = CShort(Me.currentTabId)
+               uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, arguments)
 
                If IsSingleSampleTab Then
                    ' Outside level 2, this selects the file's active sample, or its first child
@@ -258,8 +257,8 @@ Partial Public NotInheritable Class CtrlDataContext
 
 	Private Sub BeginTransaction(ByRef dataContainer As AgtDataContainer.IAgtVespucciDC, ByRef transaction As Transaction)
 		' Begins a UI transaction only if one is not already open on the container.
-		If Not (dataContainer.TransactionStarted(TransactionType.eTransUI)) Then
-			transaction.Begin(dataContainer, TransactionType.eTransUI, appContext.IsSecureMode)
+		If Not (dataContainer.TransactionStarted(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT)) Then
+			transaction.Begin(dataContainer, DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT, appContext.IsSecureMode)
 		End If
 	End Sub
 
@@ -284,6 +283,26 @@ Partial Public NotInheritable Class CtrlDataContext
 		Private context As CtrlDataContext
 
 		Private Shared counter As Integer
+
+		''' <summary>
+		''' Unhooks the tree's selection handler from the context; nested disablers only count, so
+		''' the outermost one decides.
+		''' </summary>
+		Public Sub New(ByVal treeList As DevExpress.XtraTreeList.TreeList, ByVal owner As CtrlDataContext)
+			tree = treeList
+			context = owner
+			counter += 1
+			If counter = 1 Then RemoveHandler tree.SelectionChanged, AddressOf context.DataContextTree_SelectionChanged
+		End Sub
+
+		''' <summary>
+		''' The last disabler to end hooks the selection handler up again.
+		''' </summary>
+		Protected Overrides Sub Finalize()
+			counter -= 1
+			If counter = 0 Then AddHandler tree.SelectionChanged, AddressOf context.DataContextTree_SelectionChanged
+			MyBase.Finalize()
+		End Sub
 
 		Public Sub Dispose() Implements IDisposable.Dispose
 			' SuppressFinalize keeps the finalizer from running a second time after Dispose.
@@ -327,7 +346,7 @@ Class Export
 		If intLogType = ApplicationConstants.eLogBook_All Then
 			mifcAgtLogObject.AddLogItem(strDescription, , , "Export", AgtSaveResultsDB.eventTypes.eventTypeAudit, , AgtSaveResultsDB.eventSources.eventGeneric, , mdc.Chipset.LogBook)
 		ElseIf intLogType = ApplicationConstants.eLogBook_LogBook Then
-			mifcAgtLogObject.AddLogItem(strDescription, , , "Export", AgtSaveResultsDB.eventTypes.eventTypeAudit, , AgtSaveResultsDB.eventSources.eventGeneric, , , AgtLogObject.LogBook.LogBookLogOnly)
+			mifcAgtLogObject.AddLogItem(strDescription, , , "Export", AgtSaveResultsDB.eventTypes.eventTypeAudit, , AgtSaveResultsDB.eventSources.eventGeneric, , , AgtLogObject.LogBook.SystemLogBook)
 		ElseIf intLogType = ApplicationConstants.eLogBook_Method Then
 			mifcAgtLogObject.AddLogItem(strDescription, , , "Export", AgtSaveResultsDB.eventTypes.eventTypeAudit, , AgtSaveResultsDB.eventSources.eventGeneric, , mdc.Chipset.LogBook, AgtLogObject.LogBook.LogBookNone)
 		End If
@@ -382,7 +401,7 @@ Class Export
                    intYVectorSize += 1
                    If intTypeImgCount = typImgStruct.Length - 1 Then
 
-					If arrTypeImg(0).eImageType = AgtCellularExport.enumExportImageType.eEXP_echrome Then
+					If arrTypeImg(0).eImageType = AgtCellularExport.enumExportImageType.eExportImageFluorogram Then
 
 						If imgWorkFlow < 1 Then
 							arrImgWorkFlow = New Object() {Array.CreateInstance(GetType(Object), 0), CopyArray(arrTypeImg)}
@@ -394,7 +413,7 @@ Class Export
 							arrImgWorkFlow(imgWorkFlow) = CopyArray(arrTypeImg)                 'This is to assign epg image to its corresponding dotplot image
 						End If
 
-					ElseIf arrTypeImg(0).eImageType = AgtCellularExport.enumExportImageType.eEXP_epg Then
+					ElseIf arrTypeImg(0).eImageType = AgtCellularExport.enumExportImageType.eExportImageElectropherogram Then
 
 						arrImgWorkFlow = New Object() {CopyArray(arrTypeImg), Array.CreateInstance(GetType(Object), 0)}
 
@@ -408,15 +427,15 @@ Class Export
 
 					Select Case arrTypeImg(0).eImageType
 
-						Case AgtCellularExport.enumExportImageType.eEXP_dotplot
+						Case AgtCellularExport.enumExportImageType.eExportImageDotplot
 							InvokeUIComp("agtuicompdotplot.agtdotplot", Events, Arguments)
-						Case AgtCellularExport.enumExportImageType.eEXP_histogram
+						Case AgtCellularExport.enumExportImageType.eExportImageHistogram
 							InvokeUIComp("agtuicomphistogram.agthistogram", Events, Arguments)
-						Case AgtCellularExport.enumExportImageType.eEXP_gel
+						Case AgtCellularExport.enumExportImageType.eExportImageGel
 							InvokeUIComp("agtuicompgelcontrol.agtuicompgel", Events, Arguments)
-						Case AgtCellularExport.enumExportImageType.eEXP_epg
+						Case AgtCellularExport.enumExportImageType.eExportImageElectropherogram
 							InvokeUIComp("agtuicompelectropherogram.agtuicompepg", Events, Arguments)
-						Case AgtCellularExport.enumExportImageType.eEXP_echrome
+						Case AgtCellularExport.enumExportImageType.eExportImageFluorogram
 							InvokeUIComp("agtuicompelectropherogram.agtuicompepg", Events, Arguments)
 						Case Else
 					End Select
@@ -424,7 +443,7 @@ Class Export
                        ' This is reached only when the entry is not the last, so index + 1 is
                        ' always in range. A run closes when the next entry's type differs.
                        If typImgStruct(intTypeImgCount).eImageType <> typImgStruct(intTypeImgCount + 1).eImageType Then
-						If arrTypeImg(0).eImageType = AgtCellularExport.enumExportImageType.eEXP_echrome Then
+						If arrTypeImg(0).eImageType = AgtCellularExport.enumExportImageType.eExportImageFluorogram Then
 							If imgWorkFlow < 1 Then
 								arrImgWorkFlow = New Object() {Nothing, CopyArray(arrTypeImg)}
 							Else
@@ -433,11 +452,11 @@ Class Export
 								imgWorkFlow += 1
 							End If
 
-						ElseIf arrTypeImg(0).eImageType = AgtCellularExport.enumExportImageType.eEXP_epg Then
+						ElseIf arrTypeImg(0).eImageType = AgtCellularExport.enumExportImageType.eExportImageElectropherogram Then
 							' An epg run followed by echrome is held in slot 0 and not sent
 							' yet. The echrome run then fills slot 1, and the pair goes out
 							' together.
-							If typImgStruct(intTypeImgCount + 1).eImageType <> AgtCellularExport.enumExportImageType.eEXP_echrome Then
+							If typImgStruct(intTypeImgCount + 1).eImageType <> AgtCellularExport.enumExportImageType.eExportImageFluorogram Then
 								arrImgWorkFlow = New Object() {CopyArray(arrTypeImg), Nothing}
 							Else
 								ReDim Preserve arrImgWorkFlow(imgWorkFlow)
@@ -451,29 +470,29 @@ Class Export
 						End If
 
 						Select Case arrTypeImg(0).eImageType
-							Case AgtCellularExport.enumExportImageType.eEXP_dotplot
+							Case AgtCellularExport.enumExportImageType.eExportImageDotplot
                                    Arguments(1) = CopyArray(arrImgWorkFlow)
                                    InvokeUIComp("agtuicompdotplot.agtdotplot", Events, Arguments)
 								imgWorkFlow = 0
 								ReDim arrImgWorkFlow(imgWorkFlow)
-							Case AgtCellularExport.enumExportImageType.eEXP_histogram
+							Case AgtCellularExport.enumExportImageType.eExportImageHistogram
                                    Arguments(1) = CopyArray(arrImgWorkFlow)
                                    InvokeUIComp("agtuicomphistogram.agthistogram", Events, Arguments)
 								imgWorkFlow = 0
 								ReDim arrImgWorkFlow(imgWorkFlow)
-							Case AgtCellularExport.enumExportImageType.eEXP_gel
+							Case AgtCellularExport.enumExportImageType.eExportImageGel
                                    Arguments(1) = CopyArray(arrImgWorkFlow)
                                    InvokeUIComp("agtuicompgelcontrol.agtuicompgel", Events, Arguments)
 								imgWorkFlow = 0
 								ReDim arrImgWorkFlow(imgWorkFlow)
-							Case AgtCellularExport.enumExportImageType.eEXP_epg
-								If typImgStruct(intTypeImgCount + 1).eImageType <> AgtCellularExport.enumExportImageType.eEXP_echrome Then
+							Case AgtCellularExport.enumExportImageType.eExportImageElectropherogram
+								If typImgStruct(intTypeImgCount + 1).eImageType <> AgtCellularExport.enumExportImageType.eExportImageFluorogram Then
                                        Arguments(1) = CopyArray(arrImgWorkFlow)
                                        InvokeUIComp("agtuicompelectropherogram.agtuicompepg", Events, Arguments)
 									imgWorkFlow = 0
 									ReDim arrImgWorkFlow(imgWorkFlow)
 								End If
-							Case AgtCellularExport.enumExportImageType.eEXP_echrome
+							Case AgtCellularExport.enumExportImageType.eExportImageFluorogram
                                    Arguments(1) = CopyArray(arrImgWorkFlow)
                                    InvokeUIComp("agtuicompelectropherogram.agtuicompepg", Events, Arguments)
 								imgWorkFlow = 0

@@ -2,13 +2,13 @@ Option Strict Off
 Option Explicit On
 
 Imports System.ComponentModel
-Imports Interop.TallalorAssayManagement
-Imports Interop.TallalorDataAccess
+Imports Interop.AgtAssayManagement
+Imports Interop.AgtDataAccess
 Imports ZennoFen.ApplicationConstants
-Imports Interop.TallalorDCPreview
-Imports Interop.TallalorFileOpenDialog
-Imports Interop.TallalorFSProviderUtils
-Imports Interop.TallalorLogObject
+Imports Interop.AgtDCPreview
+Imports Interop.AgtFileOpenDialog
+Imports Interop.AgtFSProviderUtils
+Imports Interop.AgtLogObject
 Imports DevExpress.XtraTreeList
 Imports DevExpress.XtraTreeList.Columns
 Imports DevExpress.XtraTreeList.Nodes
@@ -22,7 +22,7 @@ Imports DevExpress.XtraTreeList.Nodes
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public NotInheritable Class CtrlDataContext
     Inherits System.Windows.Forms.UserControl
-    Implements ZennoFen.Interfaces._CtrlDataContext, ZennoFen.Interfaces.__CtrlDataContext_Event, Interop.TallalorUIFramework.ITallalorUIContext
+    Implements ZennoFen.Interfaces._CtrlDataContext, ZennoFen.Interfaces.__CtrlDataContext_Event, Interop.AgtUIFramework.IAgtUIContext
 
     'Required by the Windows Form Designer
     Private components As System.ComponentModel.IContainer
@@ -71,28 +71,6 @@ Partial Public NotInheritable Class CtrlDataContext
     Private Const DATA_CONTEXT_TAB_RAW_DATA As Short = 7
     Private Const DATA_CONTEXT_TAB_RECORDER As Short = 8
 
-    Private Const menuItemSave As String = "TALLALOR_CONTEXT_MENU_ITEM_SAVE"
-    Private Const menuItemClose As String = "TALLALOR_CONTEXT_MENU_ITEM_CLOSE"
-    Private Const menuItemOverlay As String = "TALLALOR_CONTEXT_MENU_ITEM_OVERLAY"
-    Private Const menuItemPrint As String = "TALLALOR_CONTEXT_MENU_ITEM_PRINT"
-
-    Friend Const menuItemExpandAll As String = "TALLALOR_CONTEXT_MENU_ITEM_EXPAND_ALL"
-    Friend Const menuItemCollapseAll As String = "TALLALOR_CONTEXT_MENU_ITEM_COLLAPSE_ALL"
-    Friend Const menuItemContext As String = "TALLALOR_CONTEXT_MENU"
-    Friend Const errorMessageOnCancelChanges As String = "Cannot proceed with desired operation, please save or revert to last saved version."
-
-    ''' <summary>
-    ''' Both caption lists must keep nine entries in the same order as the tab ids. Inserting or
-    ''' removing one shifts every later tab.
-    ''' </summary>
-    Private Const DATA_CONTEXT_TAB_CAPTION_MOLECULAR As String = _
-        "General Properties|Assay Properties|Chip Summary|Gel" _
-        + "|Electropherogram|Result Flagging|Log Book|Raw Data|Recorder"
-
-    Private Const DATA_CONTEXT_TAB_CAPTION_CELL As String = _
-        "General Properties|Assay Properties|Chip Summary|Histogram" _
-        + "|Dot Plot|Dummy|Log Book|Raw Data|Recorder"
-
     'UIFW related
     Private Const TALLALOR_CONTEXT_MENU_ITEM_HISTOGRAM As Short = 451
     Private Const TALLALOR_CONTEXT_MENU_ITEM_DOTPLOT As Short = 452
@@ -104,13 +82,13 @@ Partial Public NotInheritable Class CtrlDataContext
     ' tree list related
     Private Const CONTEXT_NAME As String = "Data"
     Private mcollRunningFiles As System.Collections.Generic.Dictionary(Of String, DevExpress.XtraTreeList.Nodes.TreeListNode)
-    Private WithEvents dataFeature As Interop.TallalorFSProviderUtils.CDataMethodFeatures
+    Private WithEvents dataFeature As Interop.AgtFSProviderUtils.CDataMethodFeatures
 
-    Private m_clsUIFWFeature As Interop.TallalorFSProviderUtils.CUIFWFeatures
+    Private m_clsUIFWFeature As Interop.AgtFSProviderUtils.CUIFWFeatures
     Private isCurrentContext As Boolean
     Private m_blnLockedByAssayAnalysisStarted As Boolean
     Private m_bIsAutoPrintExport As Boolean
-    Private WithEvents fileOpenDialog As Interop.TallalorFileOpenDialog.CTallalorFileDialog
+    Private WithEvents fileOpenDialog As Interop.AgtFileOpenDialog.CAgtFileDialog
 
     Private mclsAnalysisProgress As AssayAnalysisProgress
 
@@ -123,17 +101,17 @@ Partial Public NotInheritable Class CtrlDataContext
     ''' </summary>
     Private lastSelectedSampleTabId As Integer = 4
     Private dataContextTreeRootNode As TreeListNode
-    Private CurrentDisplayMode As ApplicationConstants.TallalorVespucciDisplayModeTypes = ApplicationConstants.TallalorVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_GRID
+    Private CurrentDisplayMode As ApplicationConstants.AgtVespucciDisplayModeTypes = ApplicationConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_GRID
 
     'UI Framework related
-    Private appContext As Interop.TallalorUIFramework.ITallalorAppContext  ' private reference to application context object
-    Private uiFramework As Interop.TallalorUIFramework.ITallalorUIFramework  ' private reference to UI Framework object
-    Private uiContainer As Interop.TallalorUIFramework.ITallalorUIContainer  ' private reference to Container Object
+    Private appContext As Interop.AgtUIFramework.IAgtAppContext  ' private reference to application context object
+    Private uiFramework As Interop.AgtUIFramework.IAgtUIFramework  ' private reference to UI Framework object
+    Private uiContainer As Interop.AgtUIFramework.IAgtUIContainer  ' private reference to Container Object
     Private cookie As Integer                                    'Store Event Cookie
     Private currentProgId As String
 
     Private ignoreDisableOverlayEvent As Boolean
-    Private WithEvents currentSelectedAssay As Interop.TallalorAssayManagement.Assay
+    Private WithEvents currentSelectedAssay As Interop.AgtAssayManagement.Assay
 
     <System.Diagnostics.DebuggerNonUserCode()> _
     Public Sub New()

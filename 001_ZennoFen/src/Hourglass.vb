@@ -15,4 +15,12 @@ Friend Class Hourglass
         Finalize()
         GC.SuppressFinalize(Me)
     End Sub
+
+    ''' <summary>
+    ''' Releasing the hourglass gives the control its default cursor back.
+    ''' </summary>
+    Protected Overrides Sub Finalize()
+        Me.control.Cursor = Cursors.Default
+        MyBase.Finalize()
+    End Sub
 End Class

@@ -51,6 +51,18 @@ Friend Class Reporting
 
 #Region "Methods"
 
+    ''' <summary>
+    ''' Keeps the container to report on and the host's objects that the callbacks use; must run
+    ''' before the report manager is given this callback.
+    ''' </summary>
+    Friend Sub Init(ByVal dc As AgtDataContainer.IAgtVespucciDC, ByVal ifcAgtUIContainer As AgtUIFramework.IAgtUIContainer, ByVal ifcAgtAppContext As AgtUIFramework.IAgtAppContext, ByVal ifcAgtUIFWInteraction As AgtUIFramework.IAgtUIFWInteraction)
+        mdc = dc
+        mifcAgtUIContainer = ifcAgtUIContainer
+        mifcAgtAppContext = ifcAgtAppContext
+        mifcAgtLogObject = mifcAgtAppContext.Log
+        mifcAgtUIFWInteraction = ifcAgtUIFWInteraction
+    End Sub
+
     Private Function IAgtReporterCallBack_GetDC() As Object Implements AgtReportManager._IAgtReporterCallBack.GetDC
         Return mdc
     End Function
@@ -66,11 +78,11 @@ Friend Class Reporting
     ''' </summary>
     Private Sub IAgtReporterCallBack_LogEvent(ByVal strDescription As String, Optional ByVal intLogType As Short = 0) Implements AgtReportManager._IAgtReporterCallBack.LogEvent
         If intLogType = 0 Then
-            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Report Manager", SystemDataAccess.EventType.agtInformation, SystemDataAccess.Source.agtApplicationManager, SystemDataAccess.Category.Interactions, SystemDataAccess.SubCategory.None, mdc.Chipset.LogBook, AgtLogObject.LogBook.agtInstrumentLogBook)
+            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Report Manager", SystemDataAccess.EventType.EventType_Information, SystemDataAccess.Source.srcApplication, SystemDataAccess.Category.Interactions, SystemDataAccess.SubCategory.None, mdc.Chipset.LogBook, AgtLogObject.LogBook.LOGBOOK_Instrument_Log)
         ElseIf intLogType = 1 Then
-            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Report Manager", SystemDataAccess.EventType.agtInformation, SystemDataAccess.Source.agtApplicationManager, SystemDataAccess.Category.Interactions, SystemDataAccess.SubCategory.None, Nothing, AgtLogObject.LogBook.agtProjectLogBook)
+            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Report Manager", SystemDataAccess.EventType.EventType_Information, SystemDataAccess.Source.srcApplication, SystemDataAccess.Category.Interactions, SystemDataAccess.SubCategory.None, Nothing, AgtLogObject.LogBook.LOGBOOK_Run_Log)
         ElseIf intLogType = 2 Then
-            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Report Manager", SystemDataAccess.EventType.agtInformation, SystemDataAccess.Source.agtApplicationManager, SystemDataAccess.Category.Interactions, SystemDataAccess.SubCategory.None, mdc.Chipset.LogBook, AgtLogObject.LogBook.agtSystemLogBook)
+            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Report Manager", SystemDataAccess.EventType.EventType_Information, SystemDataAccess.Source.srcApplication, SystemDataAccess.Category.Interactions, SystemDataAccess.SubCategory.None, mdc.Chipset.LogBook, AgtLogObject.LogBook.SystemLogBook)
         End If
     End Sub
 
@@ -130,19 +142,19 @@ Friend Class Reporting
 
             Select Case eImageType
 
-                Case AgtReportManager.enumUIComponentImageType.Dotplot
+                Case AgtReportManager.enumUIComponentImageType.eAgtReportDotPlotCtrl
                     mifcAgtUIContainer.InvokeUIComp("agtuicompdotplot.agtdotplot", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentImageType.Histogram
+                Case AgtReportManager.enumUIComponentImageType.eAgtReportHistoCtrl
                     mifcAgtUIContainer.InvokeUIComp("agtuicomphistogram.agthistogram", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentImageType.GelCentricView
+                Case AgtReportManager.enumUIComponentImageType.eAgtReportGelCtrl
                     mifcAgtUIContainer.InvokeUIComp("agtuicompgelcontrol.agtuicompgel", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentImageType.ElectropheroGram
+                Case AgtReportManager.enumUIComponentImageType.eAgtReportEPGCtrl
                     mifcAgtUIContainer.InvokeUIComp("agtuicompelectropherogram.agtuicompepg", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentImageType.ChipSummary
+                Case AgtReportManager.enumUIComponentImageType.eAgtReportChipSummaryCtrl
                     mifcAgtUIContainer.InvokeUIComp("agtuicompchipsummary.agtchipsummary", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
                 Case Else
@@ -222,22 +234,22 @@ Friend Class Reporting
 
             Select Case eTableType
 
-                Case AgtReportManager.enumUIComponentTableType.ChipSummary_Table
+                Case AgtReportManager.enumUIComponentTableType.eAgtReportChipSummaryTable
                     mifcAgtUIContainer.InvokeUIComp("agtuicompchipsummary.agtchipsummary", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentTableType.AssayProperties_Table
+                Case AgtReportManager.enumUIComponentTableType.eAgtReportAssayPropertiesTable
                     mifcAgtUIContainer.InvokeUIComp("agtuicompassayprop.agtassayproperties", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentTableType.PeakList_Table
+                Case AgtReportManager.enumUIComponentTableType.eAgtReportOutRangeMarkerTable
                     mifcAgtUIContainer.InvokeUIComp("agtuicompdotplot.agtdotplot", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentTableType.Electropherogram_Data_Table
+                Case AgtReportManager.enumUIComponentTableType.eAgtReportHistogramTable
                     mifcAgtUIContainer.InvokeUIComp("agtuicomphistogram.agthistogram", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentTableType.Electropherogram_Peak_Table
+                Case AgtReportManager.enumUIComponentTableType.eAgtReportEPGPeakTable
                     mifcAgtUIContainer.InvokeUIComp("agtuicompelectropherogram.agtuicompepg", objVarIDs, objVarArgsArray, AgtUIFramework.AgtUIContainerTypes.agtDialogContainer)
 
-                Case AgtReportManager.enumUIComponentTableType.LogBook_Table, AgtReportManager.enumUIComponentTableType.Project_LogBook_Table, AgtReportManager.enumUIComponentTableType.Instrument_LogBook_Table
+                Case AgtReportManager.enumUIComponentTableType.eAgtReportChipLogbookTable, AgtReportManager.enumUIComponentTableType.eAgtReportAssayLogbookTable, AgtReportManager.enumUIComponentTableType.eAgtReportMachineLogbookTable
 
                     'define a specific type for printing the relative path to the reporting plugins
                     'instead of changing the interface in the callback and Vespucci Data Container
@@ -365,9 +377,9 @@ Friend Class Reporting
 
         Dim ifcDAMSavGolayChannel As AgtDataContainer.IDAMSavitzkyGolay_Channel
 
-        If mdc.Chipset.Type = AgtDataContainer.TypeConstants.AgtPico Then
+        If mdc.Chipset.Type = AgtDataContainer.TypeConstants.TYPE_PICO Then
             GetNoOfTablesForAssayDetails = 3
-        ElseIf mdc.Chipset.Type = AgtDataContainer.TypeConstants.AgtRNA Then
+        ElseIf mdc.Chipset.Type = AgtDataContainer.TypeConstants.TYPE_RNA Then
             intCount = 2
             bSelected = False
             ' DAMIntegrator2 takes precedence. DAMIntegrator is read only when DAMIntegrator2

@@ -119,9 +119,9 @@ namespace Host
                 bool cancel = false;
                 if (Current != null && !terminated_)
                     Current.Context.Leave(ref cancel);
-                if (cancel)
-                    e.Cancel = true;
-                else
+                // Only the context may keep the window open (a refused focus change leaves Cancel set under Mono).
+                e.Cancel = cancel;
+                if (!cancel)
                     Terminate();
             };
         }

@@ -9,8 +9,7 @@ Namespace Interfaces
     ''' connection point for the event interface identified in Init.
     ''' </summary>
     Friend NotInheritable Class __CtrlDataContext_EventProvider
-        Inherits __CtrlDataContext_Event
-        Implements IDisposable
+        Implements __CtrlDataContext_Event, IDisposable
         Dim m_aEventSinkHelpers As System.Collections.ArrayList
         Dim m_ConnectionPoint As System.Runtime.InteropServices.ComTypes.IConnectionPoint
         Dim m_ConnectionPointContainer As System.Runtime.InteropServices.ComTypes.IConnectionPointContainer
@@ -25,6 +24,20 @@ Namespace Interfaces
         Public Sub Dispose() Implements IDisposable.Dispose
             Me.Finalize()
             GC.SuppressFinalize(Me)
+        End Sub
+
+        ''' <summary>
+        ''' Disconnects every sink helper that is still advised on the connection point.
+        ''' </summary>
+        Protected Overrides Sub Finalize()
+            If Not m_ConnectionPoint Is Nothing Then
+                For Each helper As __CtrlDataContext_SinkHelper In m_aEventSinkHelpers
+                    m_ConnectionPoint.Unadvise(helper.m_dwCookie)
+                Next
+                m_aEventSinkHelpers.Clear()
+                m_ConnectionPoint = Nothing
+            End If
+            MyBase.Finalize()
         End Sub
 
         Private Sub Init()
@@ -63,7 +76,7 @@ Namespace Interfaces
     ''' </summary>
     <System.Runtime.InteropServices.TypeLibType(System.Runtime.InteropServices.TypeLibTypeFlags.FHidden), System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> _
         Public NotInheritable Class __CtrlDataContext_SinkHelper
-        Inherits __CtrlDataContext
+        Implements __CtrlDataContext
         Public Sub New()
             MyBase.New()
         End Sub
