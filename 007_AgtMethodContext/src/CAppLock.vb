@@ -19,4 +19,12 @@ Friend Class CAppLock
 		Finalize()
 		System.GC.SuppressFinalize(Me)
 	End Sub
+
+	''' <summary>
+	''' Releasing the object unlocks the host application again.
+	''' </summary>
+	Protected Overrides Sub Finalize()
+		mifcAgtAppContext.UnlockApp()
+		MyBase.Finalize()
+	End Sub
 End Class

@@ -636,7 +636,7 @@ errHandler:
             clsAgtDataAccess = New Interop.AgtDataManager.AgtDataAccess
 
             If mifcAppContext.IsSecureMode And Me.FileOpenDlg_ShowVersions Then
-                strPreviewAsHTML = clsDCPreview.HTMLPreview(clsAgtDataAccess.Preview(strNewFileName), Interop.AgtDCPreview.PreviewInfo.agtEntireDocument Xor Interop.AgtDCPreview.PreviewInfo.agtVersionPreview)
+                strPreviewAsHTML = clsDCPreview.HTMLPreview(clsAgtDataAccess.Preview(strNewFileName), Interop.AgtDCPreview.PreviewInfo.agtEntireDocument Xor Interop.AgtDCPreview.PreviewInfo.preAudit)
             Else
                 strPreviewAsHTML = clsDCPreview.HTMLPreview(clsAgtDataAccess.Preview(strNewFileName), Interop.AgtDCPreview.PreviewInfo.agtEntireDocument)
             End If
@@ -839,7 +839,7 @@ errHandler:
         Call m_TreeView.AppendNode(New Object() {System.IO.Path.GetFileName(strFileName), strFileKey}, rootNode.Id, intFileNodeIndex, intFileNodeIndex, -1)
 
         strKey = String.Format("{0}/{1}", strFileKey, "0")
-        Call m_TreeView.AppendNode(New Object() {"All Samples", strKey}, FindNode(m_TreeView, strFileKey).Id, AgtNodeIndexes.SAMPLES_INDEX, AgtNodeIndexes.SAMPLES_INDEX, -1)
+        Call m_TreeView.AppendNode(New Object() {"All Samples", strKey}, FindNode(m_TreeView, strFileKey).Id, Node_IMG_ALL_SAMPLE, Node_IMG_ALL_SAMPLE, -1)
 
         ifcSamples = ifcChipset.Chips.First.Files.First.Samples
         For Each ifcSample In ifcSamples
@@ -848,7 +848,7 @@ errHandler:
             strKey = String.Format("{0}/{1}", strFileKey, ifcSamples.Keys()(lngEBIndex) + 1)
             strSampleName = CreateSampleNodeName(ifcSample)
 
-            Call m_TreeView.AppendNode(New Object() {strSampleName, strKey}, FindNode(m_TreeView, strFileKey).Id, AgtNodeIndexes.SAMPLE_INDEX, AgtNodeIndexes.SAMPLE_INDEX, -1)
+            Call m_TreeView.AppendNode(New Object() {strSampleName, strKey}, FindNode(m_TreeView, strFileKey).Id, Node_IMG_SINGLE_SAMPLE, Node_IMG_SINGLE_SAMPLE, -1)
             lngEBIndex = lngEBIndex + 1
         Next
 
@@ -959,7 +959,7 @@ ErrorHandler:
                     End If
                 End If
             Finally
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
+                If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtRepMgr) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
             End Try
 
         Finally
@@ -967,6 +967,65 @@ ErrorHandler:
                 mclsAnalysisProgress.Disable = False
             End If
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The Save As dialog for strFileName. It starts in the file's folder with its name and offers
+    ''' the assay file type. Returns True with the chosen name in strNewFileName; on cancel
+    ''' strNewFileName is empty and the result is False.
+    ''' </summary>
+    Public Function SaveFileAs(ByVal strFileName As String, ByRef strNewFileName As String) As Boolean
+        Dim clsFileDlg As New CAgtFileDialog
+
+        strNewFileName = ""
+        With clsFileDlg
+            .Title = "Save As"
+            .Filter = modSharedMethodDataContext.VESPUCCI_ASSAY_FILES_FILTER
+            .InitialDir = System.IO.Path.GetDirectoryName(strFileName)
+            .FileName = System.IO.Path.GetFileName(strFileName)
+            If .ShowSave() Then
+                strNewFileName = .FileName
+            End If
+        End With
+        SaveFileAs = Len(strNewFileName) > 0
+    End Function
+
+    ''' <summary>
+    ''' Imports an assay file of the older format. The user picks it in the file dialog, which
+    ''' starts in the last import folder, and names the new .xsy file in the Save As dialog. The
+    ''' import writes the new file as SilentImport does, and the new file then opens here.
+    ''' </summary>
+    Public Sub ProcessImport(ByVal eFileType As FileTypeConstants)
+        Dim clsFileDlg As New CAgtFileDialog
+        Dim vntPath As Object = Nothing
+        Dim strOldFileName As String
+        Dim strNewFileName As String = ""
+
+        mclsAppRegistry.GetValue(modAppConstants.REGVAL_SZ_IMPORT_FILE_PATH, vntPath)
+        With clsFileDlg
+            .Title = "Import"
+            .Filter = modSharedMethodDataContext.OLD_BIOANALYZER_ASSAY_FILES_FILTER
+            .InitialDir = CStr(vntPath)
+            If Not .ShowOpen() Then
+                Exit Sub
+            End If
+            strOldFileName = .FileName
+        End With
+        mclsAppRegistry.SetValue(modAppConstants.REGVAL_SZ_IMPORT_FILE_PATH, System.IO.Path.GetDirectoryName(strOldFileName))
+
+        If Not SaveFileAs(System.IO.Path.ChangeExtension(strOldFileName, "xsy"), strNewFileName) Then
+            Exit Sub
+        End If
+        SilentImport(strOldFileName, strNewFileName)
+        RaiseEvent OpenFile(strNewFileName, False, Nothing, False)
+    End Sub
+
+    ''' <summary>
+    ''' Exports the current file's results without the export dialog, as the silent export event
+    ''' does.
+    ''' </summary>
+    Public Sub ExportToDB()
+        SilentExport(Me.CurrentFileName)
     End Sub
 
     Public Sub LaunchPageSetupDialog()
@@ -982,7 +1041,7 @@ ErrorHandler:
         Catch ex As Exception
             modAppConstants.ShowError(ex)
         Finally
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
+            If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtRepMgr) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
         End Try
     End Sub
 
@@ -1022,7 +1081,7 @@ ErrorHandler:
             Call clsAgtRepMgr.Initialize(clsCallback, mclsAppRegistry)
             clsAgtRepMgr.ShowPrintDialog(System.IO.Path.GetFileName(Me.CurrentFileName), CType(clsAssay.Chipset.Chips.First.Files.First.HasData(), Boolean))
         Finally
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
+            If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtRepMgr) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
         End Try
 
     End Sub
@@ -1630,7 +1689,7 @@ ErrorHandler:
                 End If
             End If
         Finally
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
+            If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtRepMgr) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
         End Try
 
         Me.mlngCurrentFileId = lngFocusFileId
@@ -1692,7 +1751,7 @@ ErrorHandler:
             clsAgtRepMgr.AutoPrint(System.IO.Path.GetFileName(Me.CurrentFileName))
         Finally
             If Not clsAgtRepMgr Is Nothing Then
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
+                If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtRepMgr) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
             End If
             Me.mlngCurrentFileId = lngFocusFileId
         End Try
@@ -1879,7 +1938,7 @@ ErrorHandler:
         ' save path below. The empty transaction is then rolled back instead of committed.
         If Me.IsFileDirty(strFileName) Then
             vChangeInfo = New DCVersionInfo
-            ifcParentSel = vChangeInfo.GetChanges(Me.CurrentAssay.AgtVespucciDC, DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT, DC_TYPE.DC_TYPE_LOCAL)
+            ifcParentSel = vChangeInfo.GetChanges(clsAssay.AgtVespucciDC, DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT, DC_TYPE.DC_TYPE_LOCAL)
 
             'Assume changes need to be committed to avoid leaving DC transaction in
             'active state which will interfere with Excel launch (don't be fooled by fact

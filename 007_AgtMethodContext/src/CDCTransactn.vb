@@ -118,4 +118,9 @@ Exit_Class_Terminate:
         Finalize()
         GC.SuppressFinalize(Me)
     End Sub
+
+    Protected Overrides Sub Finalize()
+        Class_Terminate_Renamed()
+        MyBase.Finalize()
+    End Sub
 End Class

@@ -44,11 +44,11 @@ Friend Class CExport
     ''' </summary>
     Private Sub IAgtExportCallback_LogEvent(ByVal strDescription As String, Optional ByVal intLogType As Short = 0) Implements Interop.AgtCellularExport.IAgtExportCallback.LogEvent
         If intLogType = 0 Then
-            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Export", EventType.advInfo, Source.advExport, Category.advNotification, SubCategory.advNA, mdc.Chipset.LogBook, Interop.AgtLogObject.LogBook.advEventLogAndAuditTrail)
+            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Export", EventType.EventType_Information, Source.advExport, Category.advNotification, SubCategory.None, mdc.Chipset.LogBook, Interop.AgtLogObject.LogBook.LOGBOOK_Both)
         ElseIf intLogType = 1 Then
-            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Export", EventType.advInfo, Source.advExport, Category.advNotification, SubCategory.advNA, Nothing, Interop.AgtLogObject.LogBook.advEventLog)
+            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Export", EventType.EventType_Information, Source.advExport, Category.advNotification, SubCategory.None, Nothing, Interop.AgtLogObject.LogBook.SystemLogBook)
         ElseIf intLogType = 2 Then
-            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Export", EventType.advInfo, Source.advExport, Category.advNotification, SubCategory.advNA, mdc.Chipset.LogBook, Interop.AgtLogObject.LogBook.advAuditTrail)
+            mifcAgtLogObject.AddLogItem(strDescription, 0, 0, "Export", EventType.EventType_Information, Source.advExport, Category.advNotification, SubCategory.None, mdc.Chipset.LogBook, Interop.AgtLogObject.LogBook.LOGBOOK_Run_Log)
         End If
     End Sub
     

@@ -29,6 +29,30 @@ Friend Class CReporting
     Private mbReportStarted As Boolean
     Private mobjProperties As VBRUN.PropertyBag
 
+    ''' <summary>
+    ''' Keeps the container and the framework objects the callbacks use, and fills the property bag
+    ''' that the report manager reads for the report's header: product, assay and the number of
+    ''' assay detail tables.
+    ''' </summary>
+    Public Sub Init(ByVal dc As Interop.AgtDataContainer.IAgtVespucciDC, ByVal ifcAgtUIContainer As Interop.AgtUIFramework.IAgtUIContainer, ByVal ifcAgtAppContext As Interop.AgtUIFramework.IAgtAppContext, ByVal ifcAgtUIFWInteraction As Interop.AgtUIFramework.IAgtUIFWInteraction)
+        mdc = dc
+        mifcAgtUIContainer = ifcAgtUIContainer
+        mifcAgtAppContext = ifcAgtAppContext
+        mifcAgtUIFWInteraction = ifcAgtUIFWInteraction
+        mifcAgtLogObject = mifcAgtAppContext.Log
+        mbReportStarted = False
+
+        mobjProperties = New VBRUN.PropertyBag
+        mobjProperties.WriteProperty(PRODUCT_INFO, mifcAgtAppContext.AppName)
+        mobjProperties.WriteProperty(PRODUCT_VERSION, mifcAgtAppContext.AppVersion)
+        mobjProperties.WriteProperty(COPYRIGHT_INFO, mifcAgtAppContext.CopyrightInfo)
+        mobjProperties.WriteProperty(ASSAY_CLASS, mdc.Chipset.Chips.First.AssayHeader.Class)
+        mobjProperties.WriteProperty(ASSAY_TYPE, mdc.Chipset.Type)
+        mobjProperties.WriteProperty(FILE_TYPE, mdc.Chipset.FileType)
+        mobjProperties.WriteProperty(SMAEAR_SPECIFIED, GetSmearSpecifiedSampleString())
+        mobjProperties.WriteProperty(ASSAY_TABLE_DETAILS, GetNoOfTablesForAssayDetails())
+    End Sub
+
     Function GetDC() As Object Implements Interop.AgtReportManager._IAgtReporterCallBack.GetDC
         GetDC = mdc
     End Function
@@ -45,11 +69,11 @@ Friend Class CReporting
     ''' </summary>
     Sub LogEvent(ByVal strDescription As String, Optional ByVal intLogType As Short = 0) Implements Interop.AgtReportManager._IAgtReporterCallBack.LogEvent
         If intLogType = 0 Then
-            mifcAgtLogObject.AddLogItem((strDescription), 0, 0, "Report Manager", Interop.SystemDataAccess.EventType.TM_EVENT_INFORMATION, Interop.SystemDataAccess.Source.TM_SOURCE_SYSTEM, Interop.SystemDataAccess.Category.TM_CATEGORY_USER_ACTION, Interop.SystemDataAccess.SubCategory.TM_SUBCATEGORY_NONE, mdc.Chipset.LogBook, Interop.AgtLogObject.LogBook.LOG_BOOK_CHIP)
+            mifcAgtLogObject.AddLogItem((strDescription), 0, 0, "Report Manager", Interop.SystemDataAccess.EventType.EventType_Information, Interop.SystemDataAccess.Source.srcApplication, Interop.SystemDataAccess.Category.Interactions, Interop.SystemDataAccess.SubCategory.None, mdc.Chipset.LogBook, Interop.AgtLogObject.LogBook.LOGBOOK_Run_Log)
         ElseIf intLogType = 1 Then
-            mifcAgtLogObject.AddLogItem((strDescription), 0, 0, "Report Manager", Interop.SystemDataAccess.EventType.TM_EVENT_INFORMATION, Interop.SystemDataAccess.Source.TM_SOURCE_SYSTEM, Interop.SystemDataAccess.Category.TM_CATEGORY_USER_ACTION, Interop.SystemDataAccess.SubCategory.TM_SUBCATEGORY_NONE, Nothing, Interop.AgtLogObject.LogBook.LOG_BOOK_MACHINE)
+            mifcAgtLogObject.AddLogItem((strDescription), 0, 0, "Report Manager", Interop.SystemDataAccess.EventType.EventType_Information, Interop.SystemDataAccess.Source.srcApplication, Interop.SystemDataAccess.Category.Interactions, Interop.SystemDataAccess.SubCategory.None, Nothing, Interop.AgtLogObject.LogBook.SystemLogBook)
         ElseIf intLogType = 2 Then
-            mifcAgtLogObject.AddLogItem((strDescription), 0, 0, "Report Manager", Interop.SystemDataAccess.EventType.TM_EVENT_INFORMATION, Interop.SystemDataAccess.Source.TM_SOURCE_SYSTEM, Interop.SystemDataAccess.Category.TM_CATEGORY_USER_ACTION, Interop.SystemDataAccess.SubCategory.TM_SUBCATEGORY_NONE, mdc.Chipset.LogBook, Interop.AgtLogObject.LogBook.LOG_BOOK_ASSAY)
+            mifcAgtLogObject.AddLogItem((strDescription), 0, 0, "Report Manager", Interop.SystemDataAccess.EventType.EventType_Information, Interop.SystemDataAccess.Source.srcApplication, Interop.SystemDataAccess.Category.Interactions, Interop.SystemDataAccess.SubCategory.None, mdc.Chipset.LogBook, Interop.AgtLogObject.LogBook.LOGBOOK_Run_Log)
         End If
     End Sub
 
@@ -303,7 +327,7 @@ GetValueErr:
     End Function
 
     ''' <summary>
-    ''' AT_8 chips always get 3 tables. AT_3 chips get 2 plus 1 each for an applied integrator,
+    ''' Cellular (TYPE_CA) chips always get 3 tables. Molecular (TYPE_MO) chips get 2 plus 1 each for an applied integrator,
     ''' Savitzky-Golay and fragment setpoint, plus 2 when an HDL setpoint exists, giving 2 to 7.
     ''' For example, an applied integrator with HDL present gives 2 + 1 + 2 = 5. Any other chip
     ''' type gives 0.
@@ -321,10 +345,10 @@ GetValueErr:
 
         Dim arg As Object = Nothing
         ParamIntegratorSelected = Nothing
-        If mdc.Chipset.Type = Interop.AgtDataContainer.TypeConstants.AT_8 Then
+        If mdc.Chipset.Type = Interop.AgtDataContainer.TypeConstants.TYPE_CA Then
             iNoOfTables = 3 'For AT8 analysis, NoOfTables = 3
         Else
-            If mdc.Chipset.Type = Interop.AgtDataContainer.TypeConstants.AT_3 Then
+            If mdc.Chipset.Type = Interop.AgtDataContainer.TypeConstants.TYPE_MO Then
 
                 iCount = 2
 

@@ -152,6 +152,33 @@ Imports Microsoft.VisualBasic.Compatibility
 
     End Sub
 
+    ''' <summary>
+    ''' Called once by the framework after it created the control. The context state gets the
+    ''' framework objects, the tree, both ActiveBars (ActiveBar21 holds the tree's popup menu,
+    ''' AxActiveBar21 the context's menus and toolbar, whose tools the framework shows by id) and
+    ''' the node-click timer. The help control gets the registry's help file and the context's topic.
+    ''' </summary>
+    Private Sub Interop_AgtUIFramework_IAgtUIContext_Init(ByVal lngCookie As Integer, ByVal pAppContext As Interop.AgtUIFramework.IAgtAppContext, ByVal pAgtUIContainer As Interop.AgtUIFramework.IAgtUIContainer, ByVal pAgtUIFramework As Interop.AgtUIFramework.IAgtUIFramework) Implements Interop.AgtUIFramework.IAgtUIContext.Init
+        Dim strHelpFile As String = ""
+        Try
+            m_ifcAppContext = pAppContext
+            mclsContextState.UIContextInit(lngCookie, pAppContext, pAgtUIContainer, pAgtUIFramework)
+            mclsContextState.Initialize(pAppContext.hWnd, Interop_AgtUIFramework_IAgtUIContext_Name, treDataContext, ActiveBar21, AxActiveBar21, tmrProcessNodeClick)
+            mclsContextState.InitializeTreeview()
+            m_clsMethodFeatures = New Interop.AgtFSProviderUtils.CDataMethodFeatures
+
+            mclsContextState.mclsAppRegistry.GetValue(modAppConstants.REGVAL_STR_HELP, strHelpFile)
+            HtmlHelpControl1.HelpFile = strHelpFile
+            If pAppContext.IsSecureMode Then
+                HtmlHelpControl1.HelpTopic = CStr(modAppConstants.IDH_UI_FRAMEWORK_METHOD_CONTEXT)
+            Else
+                HtmlHelpControl1.HelpTopic = CStr(modAppConstants.IDH_UI_FRAMEWORK_ASSAY_CONTEXT)
+            End If
+        Catch ex As Exception
+            ShowError(ex)
+        End Try
+    End Sub
+
     Private ReadOnly Property Interop_AgtUIFramework_IAgtUIContext_Image() As Object Implements Interop.AgtUIFramework.IAgtUIContext.Image
         Get
             Dim vntRetVal As Object
@@ -370,9 +397,9 @@ Imports Microsoft.VisualBasic.Compatibility
     Private Sub Interop_AgtUIFramework_IAgtUIContext_Update(ByVal lngEventType As Integer, ByRef args As Array) Implements Interop.AgtUIFramework.IAgtUIContext.Update
         Try
             Select Case lngEventType
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_MENU_ITEM_CLICK
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_MENU_ITEM_CLICKED
                     HandleMenuItemClick(args)
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SAMPLEINFO_CHANGED
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
                     mclsContextState.OnSampleInfoChange()
                 Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
                     mclsContextState.OnDisplayModeChange(CType(args(0), modAppConstants.AgtVespucciDisplayModeTypes))
@@ -390,23 +417,23 @@ Imports Microsoft.VisualBasic.Compatibility
                     mclsContextState.SilentPrint(args(0))
                 Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SILENT_EXPORT
                     mclsContextState.SilentExport(args(0))
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SET_ACTIVE_UICOMP
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_TAB_SWITCH
                     ' args(1) is the requested tab. When the switch is refused, it is overwritten
                     ' with args(0), so the framework keeps the tab given in args(0).
                     If Not OnTabSwitch(CShort(args(1))) Then
                         args(1) = args(0)
                     End If
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_INPROCESS_GET_WINDOWS_LIST
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_WINDOWS_LIST
                     mclsContextState.SendWindowsList(args(0), args(1))
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_GET_CURRENT_FILE_NAME
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_CURRENT_KEY
                     args(0) = mclsContextState.CurrentFileName
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_GET_CURRENT_ASSAY_HANDLE
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_CURRENT_OBJECT
                     args(0) = mclsContextState.CurrentAssay
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SELECT_FILE_IN_CONTEXT
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_ADD_ASSAY_IN_METHOD_CONTEXT
                     AddSelectFileInContext(args(0))
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_HANDLE_OTHER_USER_CHANGED
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_EMERGENCY_USER_SWITCH
                     ProcessUserSwitch()
-                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_GET_MODIFY_STATUS
+                Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_IS_DIRTY
                     args(0) = mclsContextState.IsContextDirty()
                 Case modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_MSGBOX_OPEN
                     ' While a message box is open the tree is disabled, so no node click can start
@@ -575,7 +602,7 @@ Imports Microsoft.VisualBasic.Compatibility
                     End If
                 End If
 
-                mclsContextState.ProcessImport(Interop.AgtDataContainer.FileTypeConstants.ftAgilentBioTechScanUncut)
+                mclsContextState.ProcessImport(Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_ASSAY)
             Case 12
                 '*****************************************************
                 '** Page Setup
@@ -640,7 +667,7 @@ Imports Microsoft.VisualBasic.Compatibility
                     vntArgs(0) = METHOD_CONTEXT_TAB_METHOD_PROPERTIES
                     ' After a switch from the menu, the framework's tab strip is moved to tab 0 to
                     ' match the body.
-                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_SET_ACTIVE_TAB, vntArgs)
+                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, vntArgs)
                 End If
 
             Case 78
@@ -753,11 +780,11 @@ Imports Microsoft.VisualBasic.Compatibility
             '** handle the dialog receiving the sample changed message.
             '****************************************************************************************
             If (strProgID = "agtuicompelectropherogram.agtuicompepg" And _
-                clsChipset.FileType = Interop.AgtDataContainer.FileTypeConstants.ftCellularFile) Then
+                clsChipset.FileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_CELLULAR) Then
                 ' The dialog component is invoked before slot 3 is filled below.
                 mclsContextState.mifcAgtUIContainer.InvokeUIComp("agtuicompminigel.minigel", lngEvents, vntArgs, Interop.AgtUIFramework.AgtUIContainerTypes.UIFW_CONTAINER_TYPE_DIALOG)
             ElseIf (strProgID = "agtuicomprfui.agtrfui" And _
-                clsChipset.FileType = Interop.AgtDataContainer.FileTypeConstants.ftCellularFile) Then
+                clsChipset.FileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_CELLULAR) Then
                 mclsContextState.mifcAgtUIContainer.InvokeUIComp("agtuicompminigel.minigel", lngEvents, vntArgs, Interop.AgtUIFramework.AgtUIContainerTypes.UIFW_CONTAINER_TYPE_DIALOG)
                 'Clear out arg arrays since rfui has no dialog component
                 lngEvents = Nothing
@@ -916,9 +943,9 @@ Imports Microsoft.VisualBasic.Compatibility
             '** should be activated.
             '** First, set the dialog/body default UIComp.
             '************************************************************
-            If mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.ttCellular Then
+            If mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.TYPE_CA Then
                 mclsContextState.mstrDefaultUICompProgIdForCellularFile = strProgID
-            ElseIf mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.ttMolecular Then
+            ElseIf mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.TYPE_MO Then
                 mclsContextState.mstrDefaultUICompProgIdForMolecularFile = strProgID
             End If
 
@@ -1179,7 +1206,8 @@ ErrorExit:
         '** For example, the user has changed zscore threshold value for the log2 ratio dotplot.
         '** Ask the user if he wants to save it.
         '****************************************************************************************
-        If Not mclsContextState.PromptForSaveOfCurrentUIComp(, mclsContextState.mifcAppContext.IsSecureMode) Then
+        ' Outside secure mode the save-all dialog below offers every changed file, the current one too.
+        If mclsContextState.mifcAppContext.IsSecureMode AndAlso Not mclsContextState.PromptForSaveOfCurrentUIComp(, True) Then
             MessageBox.Show(mclsContextState.m_strErrMsgOnCancelChanges, "2100 Expert", _
                                     MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Function
@@ -1480,23 +1508,23 @@ ErrorExit:
 
                 vntArrValues = Array.CreateInstance(GetType(Object), 1)
 
-                If mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.ttCellular Then
+                If mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.TYPE_CA Then
                     vntArrValues(0) = METHOD_CONTEXT_TAB_CAPTION_CELL
-                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_SET_TAB_TEXTS_AND_HOTKEYS, vntArrValues)
+                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SET_TAB_CAPTION, vntArrValues)
 
                     vntArrValues(0) = METHOD_CONTEXT_TAB_CELL_DUMMY
-                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_HIDE_TAB, vntArrValues)
-                ElseIf mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.ttMolecular Then
+                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_HIDE_TAB, vntArrValues)
+                ElseIf mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.TYPE_MO Then
                     If lngClass = Interop.AgtDataContainer.ClassConstants.clsAssay2500AutoExpert Then
                         vntArrValues(0) = METHOD_CONTEXT_TAB_CAPTION_MOLECULAR_2500_EXPERT
-                        mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_SET_TAB_TEXTS_AND_HOTKEYS, vntArrValues)
+                        mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SET_TAB_CAPTION, vntArrValues)
                     Else
                         vntArrValues(0) = METHOD_CONTEXT_TAB_CAPTION_MOLECULAR
-                        mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_SET_TAB_TEXTS_AND_HOTKEYS, vntArrValues)
+                        mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SET_TAB_CAPTION, vntArrValues)
                     End If
 
                     vntArrValues(0) = METHOD_CONTEXT_TAB_MOL_RFUI
-                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_SHOW_TAB, vntArrValues)
+                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SHOW_TAB, vntArrValues)
                 End If
 
                 ' Method Properties and Log Books are shown only in secure mode.
@@ -1505,18 +1533,18 @@ ErrorExit:
                     '** Hide Method Properties and Log Books tabs
                     '****************************************************************************************
                     vntArrValues(0) = METHOD_CONTEXT_TAB_METHOD_PROPERTIES
-                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_HIDE_TAB, vntArrValues)
+                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_HIDE_TAB, vntArrValues)
 
                     vntArrValues(0) = METHOD_CONTEXT_TAB_LOGBOOK
-                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_HIDE_TAB, vntArrValues)
+                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_HIDE_TAB, vntArrValues)
                 Else
                     '****************************************************************************************
                     '** Show Method Properties and Log Books tabs
                     '****************************************************************************************
                     vntArrValues(0) = METHOD_CONTEXT_TAB_METHOD_PROPERTIES
-                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_SHOW_TAB, vntArrValues)
+                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SHOW_TAB, vntArrValues)
                     vntArrValues(0) = METHOD_CONTEXT_TAB_LOGBOOK
-                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_SHOW_TAB, vntArrValues)
+                    mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SHOW_TAB, vntArrValues)
                 End If
             End If
 
@@ -1547,10 +1575,10 @@ ErrorExit:
                     '*** User clicked on a specific window
                     '********************************************************
                     ' New node defaults to the last known active UIComp for the file.
-                    If mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.ttCellular Then
+                    If mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.TYPE_CA Then
                         strProgID = mclsContextState.mstrDefaultUICompProgIdForCellularFile
                     Else
-                        If mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.ttMolecular Then
+                        If mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.TYPE_MO Then
                             strProgID = mclsContextState.mstrDefaultUICompProgIdForMolecularFile
                         End If
                     End If
@@ -1579,7 +1607,7 @@ ErrorExit:
             '********************************************************************************
             vntTabValues = Array.CreateInstance(GetType(Object), 1)
             vntTabValues(0) = ProgIdToTabId(strProgID)
-            mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciUIFrameworkTypes.UIFW_SET_ACTIVE_TAB, vntTabValues)
+            mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, vntTabValues)
 
             '********************************************************************************
             '** Change display mode all UIComps are notified
@@ -1663,11 +1691,11 @@ ErrorHandler:
             strRetVal = "AgtUICompMethodProps.MethodPropsCtr"
         ElseIf (lngTabId = METHOD_CONTEXT_TAB_LOGBOOK) Then
             strRetVal = "agtuicomplogbook.agtlogbook"
-        ElseIf (mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.ttMolecular) Then
+        ElseIf (mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.TYPE_MO) Then
             If (lngTabId = METHOD_CONTEXT_TAB_MOL_RFUI) Then
                 strRetVal = "agtuicomprfui.agtrfui"
             End If
-        ElseIf (mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.ttCellular) Then
+        ElseIf (mclsContextState.meCurrType = Interop.AgtDataContainer.TypeConstants.TYPE_CA) Then
             '********************************************************
             '** Intentional COde
             '********************************************************
@@ -1735,7 +1763,7 @@ ErrorHandler:
             '*****************************************************
             If blnEnabled Then
                 clsAssay = mclsContextState.CurrentAssay
-                blnCellTypeEnabled = blnEnabled And clsAssay.Chipset.FileType = Interop.AgtDataContainer.FileTypeConstants.ftCellularFile
+                blnCellTypeEnabled = blnEnabled And clsAssay.Chipset.FileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_CELLULAR
 
                 .Enable(11) = blnCellTypeEnabled
                 .Enable(54) = blnCellTypeEnabled
@@ -1754,6 +1782,35 @@ ErrorHandler:
         ' Only the uncommitted changes of the current file are discarded; other open files keep
         ' theirs.
         mclsContextState.RollbackChanges(mclsContextState.CurrentFileId)
+    End Sub
+
+    ''' <summary>
+    ''' Lets the user choose an assay file in the file dialog, which previews the selected file
+    ''' through CContextState, and opens it as the named-file command 13001 does. The dialog starts
+    ''' in the folder of the last file opened this way.
+    ''' </summary>
+    Private Sub ProcessOpenFile()
+        Dim vntPath As Object = Nothing
+        Dim strFileName As String
+
+        mclsContextState.mclsAppRegistry.GetValue(modAppConstants.REGVAL_SZ_INST_CONTEXT_OPEN_FILE_PATH, vntPath)
+        mclsContextState.mclsFileOpenDlg = New Interop.AgtFileOpenDialog.CAgtFileDialog
+        Try
+            With mclsContextState.mclsFileOpenDlg
+                .Title = "Open"
+                .Filter = modSharedMethodDataContext.VESPUCCI_ASSAY_FILES_FILTER
+                .InitialDir = CStr(vntPath)
+                If Not .ShowOpen() Then
+                    Exit Sub
+                End If
+                strFileName = .FileName
+            End With
+        Finally
+            mclsContextState.mclsFileOpenDlg = Nothing
+        End Try
+
+        mclsContextState.mclsAppRegistry.SetValue(modAppConstants.REGVAL_SZ_INST_CONTEXT_OPEN_FILE_PATH, System.IO.Path.GetDirectoryName(strFileName))
+        HandleMenuItemClick(New Object() {modAppConstants.AGT_UI_FW_MENU_ITEM_ASSAYFILE, strFileName})
     End Sub
 
     Private Sub ProcessUndoSave()

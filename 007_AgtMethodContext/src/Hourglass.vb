@@ -1,7 +1,7 @@
 Partial Public Class Hourglass
     Implements IDisposable
     ''' <summary>
-    ''' Sets the wait cursor; nothing in this class restores the previous one.
+    ''' Sets the wait cursor; Dispose sets the default cursor again.
     ''' </summary>
     Public Sub New()
         Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
@@ -10,5 +10,10 @@ Partial Public Class Hourglass
     Public Sub Dispose() Implements IDisposable.Dispose
         Finalize()
         GC.SuppressFinalize(Me)
+    End Sub
+
+    Protected Overrides Sub Finalize()
+        Cursor.Current = System.Windows.Forms.Cursors.Default
+        MyBase.Finalize()
     End Sub
 End Class

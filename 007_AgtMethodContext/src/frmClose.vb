@@ -139,7 +139,7 @@ eh:
 		
 		Dim lngCtr As Integer
 		Dim sngCurWidth As Single
-		' The extent sent is sngMaxWidth / 15 + 5; a widest item of 300 gives 25.
+		' The extent is the widest item in pixels plus 5; a widest item of 300 gives 305.
 		Dim sngMaxWidth As Integer
 		
 		For lngCtr = 0 To lst.Items.Count - 1
@@ -147,11 +147,27 @@ eh:
 			If sngCurWidth > sngMaxWidth Then sngMaxWidth = CInt(sngCurWidth)
 		Next 
 		
-		'Add horizontal scroll bar to listbox(see beginning of file for API declaration)
-		Call SendMessageByNum(lst.Handle.ToInt32, LB_SETHORIZONTALEXTENT, sngMaxWidth / 15 + 5, 0)
+		'Add horizontal scroll bar to listbox (the list box's own LB_SETHORIZONTALEXTENT)
+		lst.HorizontalScrollbar = True
+		lst.HorizontalExtent = sngMaxWidth + 5
 	End Sub
 	
+    ''' <summary>
+    ''' An answer queued for the shell (Yes, No or Cancel) presses that button once the dialog
+    ''' shows, as the shell's message box takes its queued answer.
+    ''' </summary>
     Private Sub frmClose_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+        Dim strAnswer As String = Nothing
         Me.HtmlHelpControl1.HelpTopic = CStr(100090020)
+        If Stubs.AnswerQueue.TryDequeue(strAnswer) Then
+            Select Case CType([Enum].Parse(GetType(DialogResult), strAnswer, True), DialogResult)
+                Case System.Windows.Forms.DialogResult.Yes
+                    cmdYes_Click(cmdYes, EventArgs.Empty)
+                Case System.Windows.Forms.DialogResult.No
+                    cmdNo_Click(cmdNo, EventArgs.Empty)
+                Case Else
+                    cmdCancel_Click(cmdCancel, EventArgs.Empty)
+            End Select
+        End If
     End Sub
 End Class

@@ -78,6 +78,8 @@ Module modAppConstants
     eUIFW_EVENT_LOCKUI_FOR_EXPORT_PRINT = 1009
     eUIFW_EVENT_UNLOCKUI_FOR_EXPORT_PRINT = 1010
     eUIFW_EVENT_ADD_ASSAY_IN_METHOD_CONTEXT = 1015
+    ' Sent to the app context with {False, True} when the current file changes.
+    eUIFW_EVENT_SET_COMPARISON_CONTEXT_MODE = 1019
 
     eUIFW_EVENT_DISPLAYMODE_CHANGED = 2001
     eUIFW_EVENT_WINDOWS_LIST = 2008
@@ -107,6 +109,9 @@ Module modAppConstants
     eUIFW_EVENT_SAMPLE_CHANGED = 4003
     eUIFW_EVENT_IS_DIRTY = 4005
     eUIFW_EVENT_EMERGENCY_USER_SWITCH = 4006
+    ' The framework's lock and unlock of its UI around a message box (the other contexts' 4009, 4010).
+    eUIFW_EVENT_MSGBOX_OPEN = 4009
+    eUIFW_EVENT_MSGBOX_CLOSE = 4010
   End Enum
 
   Public Enum AgtVespucciDisplayModeTypes

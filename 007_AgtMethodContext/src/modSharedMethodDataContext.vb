@@ -19,6 +19,18 @@ Module modSharedMethodDataContext
   ''' </summary>
   Public Const Node_IMG_LIPID As Integer = 9
 
+  ''' <summary>
+  ''' Tree images of file nodes by chip type and assay class (CContextState.CreateTreeView).
+  ''' </summary>
+  Public Enum AgtNodeIndexes
+    FILE_INDEX_CA_ASSAY = Node_IMG_CELL
+    FILE_INDEX_CA_PROTOCOL = Node_IMG_CELL
+    FILE_INDEX_GX_PROTOCOL = Node_IMG_RNA
+    FILE_INDEX_GX_INSTRUMENT = Node_IMG_RNA
+    FILE_INDEX_DP_ASSAY = Node_IMG_PROTEIN
+    FILE_INDEX_QT_ASSAY = Node_IMG_DNA
+  End Enum
+
   Public Const OLD_BIOANALYZER_DATA_FILES_FILTER As String = "Old Bioanalyzer Files (*.cld,*.cad)|*.cld;*.cad"
   Public Const OLD_BIOANALYZER_ASSAY_FILES_FILTER As String = "Old Bioanalyzer Files (*.asy,*.csy)|*.asy;*.csy"
   Public Const VESPUCCI_BINARY_ASSAY_FILES_FILTER As String = " Assay Files in binary format (*.xsy)|*.xsy"

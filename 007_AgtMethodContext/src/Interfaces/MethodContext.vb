@@ -4,6 +4,24 @@ Option Explicit On
 Namespace Interfaces
 
     ''' <summary>
+    ''' The control's COM source interface. The control raises no events, so it declares none.
+    ''' </summary>
+    <System.Runtime.InteropServices.InterfaceType(System.Runtime.InteropServices.ComInterfaceType.InterfaceIsIDispatch)> Public Interface __CtrMethodContext
+    End Interface
+
+    ''' <summary>
+    ''' The control's class interface; the control adds no public members of its own.
+    ''' </summary>
+    Public Interface _CtrMethodContext
+    End Interface
+
+    ''' <summary>
+    ''' The .NET event interface of __CtrMethodContext, with the same (empty) set of events.
+    ''' </summary>
+    <System.Runtime.InteropServices.ComVisible(False)> Public Interface __CtrMethodContext_Event
+    End Interface
+
+    ''' <summary>
     ''' Hidden in type libraries and given no class interface, so COM sees only __CtrMethodContext.
     ''' </summary>
     <System.Runtime.InteropServices.TypeLibType(System.Runtime.InteropServices.TypeLibTypeFlags.FHidden), System.Runtime.InteropServices.ClassInterface(System.Runtime.InteropServices.ClassInterfaceType.None)> Public NotInheritable Class __CtrMethodContext_SinkHelper
