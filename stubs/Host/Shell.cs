@@ -102,7 +102,8 @@ namespace Host
             toolTip_ = new AgtMenuItemValues<string>(null, (id, v) => ForItems(id, i => i.ToolTipText = v));
 
             Form = new Form { Text = AppName, Size = new Size(1100, 760), StartPosition = FormStartPosition.CenterScreen };
-            var split = new SplitContainer { Dock = DockStyle.Fill, SplitterDistance = 280 };
+            var split = new SplitContainer { Dock = DockStyle.Fill, FixedPanel = FixedPanel.Panel1 };
+            Form.Load += (s, e) => split.SplitterDistance = 300;
             split.Panel1.Controls.Add(contextPane_);
             split.Panel1.Controls.Add(contextSwitch_);
             split.Panel2.Controls.Add(body_);
