@@ -585,7 +585,7 @@ namespace Host
 
         public string DocumentState { get { return documentState_; } set { documentState_ = value ?? ""; ShowContextBar(); } }
 
-        public void SetEventState(AgtEventLevel level, string text, string toolTip, object helpId = null)
+        public void SetEventState(AgtEventLevel level, string text, string toolTip = "", object helpId = null)
         {
             eventText_ = string.IsNullOrEmpty(text) ? "" : level + ": " + text;
             ShowContextBar();

@@ -22,7 +22,8 @@ namespace Stubs.Servers
         private const int StepMilliseconds = 250;
         private const int ReplyOK = 1;
         private readonly Dictionary<int, Connection> connections = new Dictionary<int, Connection>();
-        private int lastSimulationHandle;
+        // -1 is the contexts' "no connection" (INVALID_CONNECTION): simulation handles start at -2.
+        private int lastSimulationHandle = -1;
 
         private class Connection
         {

@@ -65,10 +65,13 @@ namespace Interop.AgtRegAccess
             File.WriteAllText(file, text.ToString());
         }
 
-        public void GetValue(string name, ref object value)
+        /// <summary>True when the setting exists; otherwise value is "".</summary>
+        public bool GetValue(string name, ref object value)
         {
             string text;
-            value = values_.TryGetValue(name, out text) ? text : "";
+            bool exists = values_.TryGetValue(name, out text);
+            value = exists ? text : "";
+            return exists;
         }
 
         public void SetValue(string name, object value)

@@ -128,7 +128,7 @@ namespace Interop.AgtUIFramework
     {
         string Context { get; set; }
         string DocumentState { get; set; }
-        void SetEventState(AgtEventLevel level, string text, string toolTip, object helpId = null);
+        void SetEventState(AgtEventLevel level, string text, string toolTip = "", object helpId = null);
         void SetChipImage(int chipType, string well, bool blnHighlight = false);
     }
 
