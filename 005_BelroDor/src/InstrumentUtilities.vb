@@ -61,7 +61,7 @@ Friend Class InstrumentUtilities
         End If
 
         ' The data-file right matters only when the chipset was loaded from a data file.
-        If ifcChipset.FileType = FileTypeConstants.agtFileTypeData Then
+        If ifcChipset.FileType = FileTypeConstants.FILE_TYPE_DATA Then
             If Not m_clsInstrFeat.CanRunDataFile Then
                 Return modInstrumentUtility.enumInstConfigError.INST_CONFIG_ERROR_NOT_ALLOWED_TO_RUN_DATA_FILE
             End If
@@ -201,7 +201,7 @@ Friend Class InstrumentUtilities
                 strPath = System.IO.Path.Combine(strDir, System.IO.Path.GetFileNameWithoutExtension(dc.Chipset.Chips.First.AssayHeader.FileName()))
 
                 If String.Compare(dc.Chipset.Method.CurrentWorkflowLevelID, "B58C0EC662DC48b8ABFCD7755016B679", False) = 0 Then
-                    strRootDir = System.IO.Path.Combine(strPath, "Development")
+                    strPath = System.IO.Path.Combine(strPath, "Development")
                 End If
 
             End If
@@ -289,18 +289,18 @@ Friend Class InstrumentUtilities
 
             Case modInstrumentUtility.enumInstConfigError.INST_CONFIG_ERROR_CLAMSHELL
                 strErrString = "Invalid clamshell selected."
-                If lngAssayType = TypeConstants.agtMICROFLUIDIC Then
+                If lngAssayType = TypeConstants.TYPE_CA Then
                     strErrorToolTip = "Selected clamshell is invalid for a flow cytometry run."
-                ElseIf lngAssayType = TypeConstants.agtGELELECTROPHORESIS Then
+                ElseIf lngAssayType = TypeConstants.TYPE_MO Then
                     strErrorToolTip = "Selected clamshell is invalid for a electrophoresis run."
                 End If
 
             Case modInstrumentUtility.enumInstConfigError.INST_CONFIG_ERROR_LICENSE
                 strErrString = "License not available."
 
-                If lngAssayType = TypeConstants.agtMICROFLUIDIC Then
+                If lngAssayType = TypeConstants.TYPE_CA Then
                     strErrorToolTip = "License not available to run a flow cytometry assay"
-                ElseIf lngAssayType = TypeConstants.agtGELELECTROPHORESIS Then
+                ElseIf lngAssayType = TypeConstants.TYPE_MO Then
                     strErrorToolTip = "License not available to run a electrophoresis assay"
                 End If
 
@@ -374,21 +374,21 @@ Friend Class InstrumentUtilities
         Dim blnFound As Boolean = False
 
         ' Assay types other than these two leave strTemp as Nothing.
-        If eAssayType = TypeConstants.agtMICROFLUIDIC Then
+        If eAssayType = TypeConstants.TYPE_CA Then
             strTemp = Convert.ToString(GetRegistryValue("MolecluarClamShells"))
-        ElseIf eAssayType = TypeConstants.agtGELELECTROPHORESIS Then
+        ElseIf eAssayType = TypeConstants.TYPE_MO Then
             strTemp = Convert.ToString(GetRegistryValue("CellularClamShells"))
         End If
 
-        ' If strTemp is empty or Nothing, Split yields a single empty entry. An empty entry,
-        ' including one left by a trailing comma, matches any non-empty cs because InStr
-        ' returns the start position for an empty search string.
+        ' If strTemp is empty or Nothing, Split yields a single empty entry. Empty entries,
+        ' including one left by a trailing comma, are skipped: InStr would find an empty search
+        ' string in any non-empty cs.
         strArr = Split(strTemp, ",")
 
         For i = 0 To strArr.Length - 1
             ' This is a case-insensitive substring test, so a list entry matches any clamshell
             ' name that contains it.
-            If InStr(1, cs, strArr(i), CompareMethod.Text) > 0 Then
+            If strArr(i) <> "" AndAlso InStr(1, cs, strArr(i), CompareMethod.Text) > 0 Then
                 blnFound = True
                 Exit For
             End If
@@ -580,11 +580,11 @@ Friend Class InstrumentUtilities
         ' Microfluidic assays need the cell module and gel electrophoresis assays need the
         ' molecular module. Any other type never passes on license alone.
         If UpgradeSupport.AgtLicenseAccessCProductId_definst.IsSoftwareModuleLicensed() Then
-            If eAssayType = TypeConstants.agtMICROFLUIDIC Then
+            If eAssayType = TypeConstants.TYPE_CA Then
                 If UpgradeSupport.AgtLicenseAccessCProductId_definst.IsCellModuleLicensed() Then
                     Return True
                 End If
-            ElseIf eAssayType = TypeConstants.agtGELELECTROPHORESIS Then
+            ElseIf eAssayType = TypeConstants.TYPE_MO Then
                 If UpgradeSupport.AgtLicenseAccessCProductId_definst.IsMolecularModuleLicensed() Then
                     Return True
                 End If
@@ -625,13 +625,13 @@ Friend Class InstrumentUtilities
         ' Folder layout: microfluidic uses Data\<AssayTypeName>\<SubClassName>, gel
         ' electrophoresis uses Data\<ClassName>\<SubClassName>, and other types use
         ' Data\<SubClassName>.
-        If dc.Chipset.Type = TypeConstants.agtMICROFLUIDIC Then
+        If dc.Chipset.Type = TypeConstants.TYPE_CA Then
             strDir = System.IO.Path.Combine(System.IO.Path.Combine(strRootDir, "Data"), AssayTypeName(dc))
         Else
             strDir = System.IO.Path.Combine(strRootDir, "Data")
         End If
 
-        If dc.Chipset.Type = TypeConstants.agtGELELECTROPHORESIS Then
+        If dc.Chipset.Type = TypeConstants.TYPE_MO Then
             strDir = System.IO.Path.Combine(strDir, ClassName(dc))
         End If
 

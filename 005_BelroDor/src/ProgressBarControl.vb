@@ -77,7 +77,7 @@ Public Class ProgressBarControl
             ' The range is checked first because the ProgressBar rejects a Value outside
             ' Minimum..Maximum. A report with maxVal equal to minVal is ignored, so a zero-width
             ' range is never applied.
-            If TaskID = Interop.BioReader.DAQ_ProgressTaskIds.ProgressTask_ETC_Molecular_Imaging And maxVal > minVal And actVal >= minVal And actVal <= maxVal Then
+            If TaskID = Interop.BioReader.DAQ_ProgressTaskIds.DAQ_PTID_SCRIPT_EXECUTION And maxVal > minVal And actVal >= minVal And actVal <= maxVal Then
                 prgRunProgress.Minimum = minVal
                 prgRunProgress.Maximum = maxVal
                 ' Value is set last so it is checked against the new range, e.g. min 0, max 200,

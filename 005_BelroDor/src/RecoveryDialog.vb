@@ -7,7 +7,7 @@ Friend Class RecoveryDialog
     Inherits System.Windows.Forms.Form
     Implements IDAQInstrumentControlNotify
 
-    Private appRegistry As Interop.TallalorRegAccess.CRegAccess
+    Private appRegistry As Interop.AgtRegAccess.CRegAccess
 
     Private daq As InstrumentControl
     Private instrumentState As IDAQInstrumentState
@@ -93,8 +93,8 @@ Friend Class RecoveryDialog
                     recoveryInfo.DataFileName = dataFileName
                     recoveryInfo.SerialNumber = serialNum
                     recoveryInfo.RunState = DAQS_RUN_STATE.DAQS_Aborted
-                    recoveryFileInfos.Add(index, recoveryInfo)
-                    Call FillForm(recoveryInfo, index, isRunning)
+                    recoveryFileInfos.Add(recoveryFileInfos.Count, recoveryInfo)
+                    Call FillForm(recoveryInfo, recoveryFileInfos.Count - 1, isRunning)
                 End If
             End If
         Next
@@ -141,7 +141,7 @@ Friend Class RecoveryDialog
     ''' Must be called before the dialog is shown. It builds the list of interrupted runs right
     ''' away.
     ''' </summary>
-    Public Sub Init(clsRegAccess As Interop.TallalorRegAccess.CRegAccess, ByVal pDAQ As InstrumentControl, blnDAQcrashed As Boolean)
+    Public Sub Init(clsRegAccess As Interop.AgtRegAccess.CRegAccess, ByVal pDAQ As InstrumentControl, blnDAQcrashed As Boolean)
         appRegistry = clsRegAccess
         daq = pDAQ
         instrumentState = CType(daq, IDAQInstrumentState)
@@ -188,7 +188,7 @@ Friend Class RecoveryDialog
                               state, runningDataFile, readerMain)
             ' An instrument that is not acquiring, or is acquiring a different file, means the
             ' saved run already ended, so the record is cleared.
-            If instrumentState.GetRunState(hConn) = Interop.DataAcqServer.DAQS_RUN_STATE.DAQS_Acquiring Then
+            If instrumentState.GetRunState(hConn) = Interop.DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING Then
                 If String.IsNullOrEmpty(runningDataFile) Or StrComp(strDataFile, runningDataFile, CompareMethod.Text) <> 0 Then
                     Call DoCleanUp()
                     Return hConn
@@ -239,7 +239,9 @@ MakeConnectionVbErr:
             ' Connections were only opened when the DAQ had not crashed.
             If Not daqCrashed Then
                 For Each recoveryInfo In recoveryFileInfos.Values
-                    If recoveryInfo.ConnectionHandle <> 0 Then
+                    ' Only positive handles were connected by MakeConnection; demo entries keep
+                    ' their negative port and have no connection.
+                    If recoveryInfo.ConnectionHandle > 0 Then
                         daq.UnAdvise(recoveryInfo.ConnectionHandle, Me)
                         daq.TerminateConnection(recoveryInfo.ConnectionHandle)
                     End If
@@ -269,6 +271,22 @@ MakeConnectionVbErr:
             Call ShowError(ex)
         End Try
 
+    End Sub
+
+    Private answeredOk As Boolean
+
+    ''' <summary>
+    ''' An answer OK queued for the shell presses OK as soon as it is enabled, that is once every
+    ''' still-running run has ended, as the shell's message box takes its queued answer.
+    ''' </summary>
+    Private Sub RecoveryDialog_Shown(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles Me.Shown
+        Dim answer As String = Nothing
+        If Stubs.AnswerQueue.TryDequeue(answer) Then answeredOk = (StrComp(answer, "OK", CompareMethod.Text) = 0)
+        If answeredOk And cmdOk.Enabled Then cmdOK_Click(cmdOk, System.EventArgs.Empty)
+    End Sub
+
+    Private Sub cmdOk_EnabledChanged(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdOk.EnabledChanged
+        If answeredOk And cmdOk.Enabled And Me.Visible Then cmdOK_Click(cmdOk, System.EventArgs.Empty)
     End Sub
 
     ''' <summary>

@@ -8,5 +8,5 @@ Friend Module UpgradeSupport
 	''' <summary>
 	''' The following object is for compatibility with VB6 code.
 	''' </summary>
-	Friend TallalorLicenseAccessCProductId_definst As Interop.TallalorLicenseAccess.CProductId = New Interop.TallalorLicenseAccess.CProductIdClass
+	Friend AgtLicenseAccessCProductId_definst As Interop.AgtLicenseAccess.CProductId = New Interop.AgtLicenseAccess.CProductIdClass
 End Module

@@ -65,7 +65,7 @@ ErrHandler:
             clsInstInfo.IsOnGoingInstRun = False
             StartRun = False
             Codesite.TraceError("StartRun failed, code=0x" & Hex$(Err.Number) & Environment.NewLine & "(" & Err.Description & ")")
-            AddLogItem(AgtLogObject.LogBook.InstrumentLogBook, enumRunLogItemType.LogEvent, _
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_ERROR_IN_STARING_RUN, _
                 clsInstInfo.ConnectionHandle, , strErrDescription)
             HandleRunComplete(clsInstInfo.ConnectionHandle)
             MessageBox.Show(strErrDescription, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Stop)
@@ -101,7 +101,7 @@ StartRunErr:
                 ' Connections with a run in progress or still downloading firmware stay open;
                 ' only idle ones are closed. Handles of 0 or below are never touched.
                 If (Not clsInstPaneInfo.IsOnGoingInstRun) And (m_ifcInstrumentState.GetRunState(clsInstPaneInfo.ConnectionHandle) _
-                    <> DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_CONNECTING_DOWNLOADFW) Then
+                    <> DataAcqServer.DAQS_RUN_STATE.DAQS_DOWNLOADING_FIRMWARE) Then
                     TerminateConnection(clsInstPaneInfo)
                 End If
             End If
@@ -128,7 +128,7 @@ StartRunErr:
             If blnFlag Then
                 ' Notification 3027 is sent only when this context is visible, in single
                 ' display mode, with the single-instrument component as default.
-                If (m_blnIsCurrentContext) And (m_lngDisplayMode = AgtUIFramework.UI_DISPLAY_MODE.UI_SINGLE) And (StrComp(m_strDefaultUIComp, "agtuicompsingleinstrument.agtsingleinst", vbTextCompare) = 0) Then
+                If (m_blnIsCurrentContext) And (m_lngDisplayMode = TALLALOR_SINGLE_MODE) And (StrComp(m_strDefaultUIComp, "agtuicompsingleinstrument.agtsingleinst", vbTextCompare) = 0) Then
                     Call m_ifcAgtUIContainer.NotifyUIComp(m_lngContextCookie, 3027, lngMode)
                 End If
             End If
@@ -142,10 +142,10 @@ StartRunErr:
                     If clsInstInfo.IAssayPtr.AgtVespucciDC.Chipset.Chips.First().AssayHeader.DemoMode() Then
                         Call UpdateInstNodeImage(clsInstInfo, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE_DEMO)
                     Else
-                        Call UpdateInstNodeImage(clsInstInfo, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE)
+                        Call UpdateInstNodeImage(clsInstInfo, DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
                     End If
                 Else
-                    Call UpdateInstNodeImage(clsInstInfo, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE)
+                    Call UpdateInstNodeImage(clsInstInfo, DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
                 End If
 
                 ' This overwrites the text UpdateInstNodeImage has just written, so a
@@ -153,9 +153,9 @@ StartRunErr:
                 .TreeNode(VisibleTextColumn.AbsoluteIndex) = "Demo"
             End If
             If blnFlag Then
-                Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE)
+                Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
                 Call UpdateContextBarText()
-                Call UpdateContextBarEvent(DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE)
+                Call UpdateContextBarEvent(DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
                 'terminating the current instrument handle
                 'if not on diagnostic tab, disable it
                 If DisableDiagTab(True) Then
@@ -233,7 +233,7 @@ StartRunErr:
                         ' Severity 2 shows as a warning only while a run is performing;
                         ' otherwise SetEventState is not called and the bar keeps its previous
                         ' state.
-                        If m_ifcInstrumentState.GetRunState(m_clsCurrentInstPaneInfo.ConnectionHandle) = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_PERFORMING Then
+                        If m_ifcInstrumentState.GetRunState(m_clsCurrentInstPaneInfo.ConnectionHandle) = DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING Then
                             m_ifcAgtUIFWInteraction.ContextBar.SetEventState(AgtUIFramework.AgtEventLevel.AGTEV_WARNING, strErrDesc, strErrDesc, lngHelpID)
                         End If
                     Case Else
@@ -242,24 +242,24 @@ StartRunErr:
             End If
         Else
             Select Case lngRunState
-                Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_CONNECTING_DOWNLOADFW
+                Case DataAcqServer.DAQS_RUN_STATE.DAQS_DOWNLOADING_FIRMWARE
                     lngEventLevel = AgtUIFramework.AgtEventLevel.AGTEV_NORMAL
                     strStatusMessage = "Downloading Firmware ..."
                     strTooltipMsg = "Downloading Firmware """ & Path.GetFileName(m_clsCurrentInstPaneInfo.DownloadedFW) & """..."
 
-                Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE
+                Case DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED
                     lngEventLevel = AgtUIFramework.AgtEventLevel.AGTEV_NORMAL
                     strStatusMessage = "Run Complete"
                     strTooltipMsg = "Successfully completed run"
-                Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED
+                Case DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED
                     lngEventLevel = AgtUIFramework.AgtEventLevel.AGTEV_ERROR
                     strStatusMessage = "Run aborted"
                     strTooltipMsg = "Run has been aborted"
-                Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_PERFORMING
+                Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING
                     lngEventLevel = AgtUIFramework.AgtEventLevel.AGTEV_NORMAL
                     strStatusMessage = "Running"
                     strTooltipMsg = "Running"
-                Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_CONNECTED_STANDBY, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_STOPPING
+                Case DataAcqServer.DAQS_RUN_STATE.DAQS_ONLINE, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_STOPPING
                     If m_clsCurrentInstPaneInfo.ConnectionHandle > 0 Then
                         lngEventLevel = AgtUIFramework.AgtEventLevel.AGTEV_NORMAL
                         strStatusMessage = "Online"
@@ -274,7 +274,7 @@ StartRunErr:
                 Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE_DEMO
                     ' Do nothing
 
-                Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_CONNECTING
+                Case DataAcqServer.DAQS_RUN_STATE.DAQS_INITIALIZING
                     If m_clsCurrentInstPaneInfo.ConnectionHandle > 0 Then
                         lngEventLevel = AgtUIFramework.AgtEventLevel.AGTEV_NORMAL
                         strStatusMessage = "Connecting to instrument ..."
@@ -347,7 +347,7 @@ StartRunErr:
         If m_ifcAppContext.IsSecureMode Then
             If Not m_clsCurrentInstPaneInfo.IAssayPtr Is Nothing Then
                 ifcVespucciDC = m_clsCurrentInstPaneInfo.IAssayPtr
-                If ifcVespucciDC.IsVersioned And m_lngDisplayMode = AgtUIFramework.UI_DISPLAY_MODE.UI_SINGLE Then
+                If ifcVespucciDC.LastVersion > 0 And m_lngDisplayMode = TALLALOR_SINGLE_MODE Then
                     'do not apply state if user is restricted and the method has not been released for use
                     blnIsReleasedForUse = (ifcVespucciDC.Chipset.Method().CurrentWorkflowLevelID <> "B58C0EC662DC48b8ABFCD7755016B679")
                     strStatus = IIf(blnIsReleasedForUse, "Released for Use", "Not Released for Use") & " (Version " & ifcVespucciDC.Version & " of " & ifcVespucciDC.LastVersion & ")"
@@ -387,10 +387,10 @@ StartRunErr:
         ' The assay image is needed only for these states; if the assay or its data container
         ' is missing, the node is left untouched.
         If lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE_DEMO Or _
-            lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE Or _
-            lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_CONNECTING_DOWNLOADFW Or _
+            lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED Or _
+            lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_DOWNLOADING_FIRMWARE Or _
             lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ANALYZING Or _
-            lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_PERFORMING Then
+            lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING Then
 
             If Not clsInstPaneInfo.IAssayPtr Is Nothing Then
                 If Not clsInstPaneInfo.IAssayPtr.AgtVespucciDC Is Nothing Then
@@ -412,26 +412,26 @@ StartRunErr:
         ' key 0 gives "Instrument 1".
         lngImageKey = CInt(ifcTreeNode(KeyColumn.AbsoluteIndex))
         Select Case lngRunState
-            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE
                 lngKey = 3
-            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_CONNECTED_STANDBY, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_STOPPING
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_ONLINE, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_STOPPING
                 If lngConnHandle > 0 Then
                     lngKey = 4
                 End If
-            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_CONNECTING_CHIP_DETECTION
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_CHIP_DETECTED
                 If lngConnHandle > 0 Then
                     lngKey = 0
                 End If
-            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_CONNECTING
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_INITIALIZING
                 If lngConnHandle > 0 Then
                     lngKey = 5
                 End If
             Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE_DEMO 'enmDAQS_RUN_OFFLINE_DEMO
                 lngKey = lngImageType
-            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ANALYZING, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_PERFORMING
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ANALYZING, DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING
                 lngKey = lngImageType ' INST_ANALYZING
                 blnBold = True
-            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED
                 If lngConnHandle > 0 Then
                     ' An open lid takes precedence over chip detection.
                     If m_clsInstUtils.IsLidOpen(lngConnHandle) Then
@@ -444,7 +444,7 @@ StartRunErr:
                 ElseIf lngConnHandle < 0 Then
                     lngKey = lngImageType
                 End If
-            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED
                 lngKey = lngImageType
         End Select
         Call SetImageKey(ifcTreeNode, lngKey)
@@ -458,7 +458,7 @@ StartRunErr:
         End If
         ' While performing or analyzing, the data file name is appended and the node is drawn
         ' bold.
-        If lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_PERFORMING Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ANALYZING Then
+        If lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ANALYZING Then
             strVisText &= ": " & Path.GetFileName(clsInstPaneInfo.DataFile)
             blnBold = True
         End If
@@ -479,8 +479,8 @@ StartRunErr:
             ifcMenu.Visible(503) = True
             ifcMenu.Visible(504) = True
         End If
-        ifcMenu.Checked(503) = CBool(m_lngDisplayMode = AgtUIFramework.UI_DISPLAY_MODE.UI_SINGLE)
-        ifcMenu.Checked(504) = CBool(m_lngDisplayMode = AgtUIFramework.UI_DISPLAY_MODE.UI_MULTI)
+        ifcMenu.Checked(503) = CBool(m_lngDisplayMode = TALLALOR_SINGLE_MODE)
+        ifcMenu.Checked(504) = CBool(m_lngDisplayMode = TALLALOR_GRID_MODE)
 
         ifcMenu = Nothing
 
@@ -553,7 +553,7 @@ StartRunErr:
             lngRunState = m_ifcInstrumentState.GetRunState(m_clsCurrentInstPaneInfo.ConnectionHandle)
 
             'in this context we don't care about the terminating states...which are handled in another function
-            If lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE Then
+            If lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED Then
                 ' Aborted and completed runs are not redrawn here.
                 Exit Sub
             End If
@@ -566,7 +566,7 @@ StartRunErr:
             ' UpdateUIOnSampleChange reads the selected pane's assay, which must be set at
             ' this point.
             If Not m_Assay Is Nothing Then
-                If lngRunState <> DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED Then
+                If lngRunState <> DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Then
                     Call UpdateUIOnSampleChange(lngRunState, m_Assay.WellIDAcquiring)
                 End If
             End If
@@ -576,16 +576,16 @@ StartRunErr:
 
     Private Function HandleStopRun() As Boolean
 
-        Dim ifcVersionInfo As AgtAuditTrailUtils.DCVersionInfo
+        Dim ifcVersionInfo As Interop.ObvaLin.DCVersionInfo
         Dim ifcDOMNode As MSXML2.IXMLDOMNode
         Dim ifcSignDOMNode As MSXML2.IXMLDOMNode = Nothing
         Dim booRetVal As Boolean
         Dim ifcESigDiag As AgtESigDialog.CAgtESigDialog
         Dim lngResult As System.Windows.Forms.DialogResult
-        Dim laPort As System.Array
+        Dim laPort() As Object
         'get the ESig from user.
         If m_ifcAppContext.IsSecureMode Then
-            ifcVersionInfo = New AgtAuditTrailUtils.DCVersionInfoClass
+            ifcVersionInfo = New Interop.ObvaLin.DCVersionInfoClass
             ifcDOMNode = ifcVersionInfo.GetChangesForAbortRun()
 
             ifcESigDiag = New AgtESigDialog.CAgtESigDialogClass
@@ -666,7 +666,7 @@ StartRunErr:
 
         ' -1 means no sample yet and leaves the UI as it is; at run completion it is replaced
         ' by the well count.
-        If lngWellID = -1 And lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE Then 'enmDAQS_RUN_COMPLETE  ' for protein assays special hack
+        If lngWellID = -1 And lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED Then 'enmDAQS_RUN_COMPLETE  ' for protein assays special hack
             lngWellID = lngTotalWells
         ElseIf lngWellID = -1 Then
             Exit Sub
@@ -675,7 +675,7 @@ StartRunErr:
         enmTypeConstants = ifcChip.AssayHeader.Type()
 
         ' A separation assay uses the one-chip image; any other type uses two.
-        lngTotalChips = IIf(enmTypeConstants = AgtDataContainer.TypeConstants.TYPE_SEPARATION, 1, 2)
+        lngTotalChips = IIf(enmTypeConstants = AgtDataContainer.TypeConstants.TYPE_MO, 1, 2)
 
         'for protein assays there is that 11th well
         strWellLabel = System.Convert.ToString(lngWellID + 1)

@@ -284,11 +284,11 @@ DefaultRunBlank:
                     .DefaultPort = lngConnHandle
                     .DefaultAssay = .AssayFile
                     Dim vntContextTabName(0) As Object
-                    vntContextTabName(0) = ContextTabConstants.TAB_SINGLE_INSTRUMENT
-                    m_ifcAgtUIFramework.Update(UIF_CMDID_DISABLEALLTABS, vntContextTabName)
+                    vntContextTabName(0) = ContextTabConstants.TAB_SINGLE
+                    m_ifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_DISABLE_TAB, vntContextTabName)
 
                     vntContextTabName(0) = False
-                    m_ifcAgtUIFramework.Update(UIF_CMDID_DISABLERUNCOMMAND, vntContextTabName)
+                    m_ifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_START_BUTTON, vntContextTabName)
                 End If
 
 
@@ -323,15 +323,15 @@ DefaultRunBlank:
             ' True re-enables the run command that the started handler disabled.
             vntContextTabName(0) = True
 
-            m_ifcAgtUIFramework.Update(UIF_CMDID_DISABLERUNCOMMAND, vntContextTabName)
+            m_ifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_START_BUTTON, vntContextTabName)
 
-            vntContextTabName(0) = ContextTabConstants.TAB_SINGLE_INSTRUMENT
+            vntContextTabName(0) = ContextTabConstants.TAB_SINGLE
 
             'On Multi Document level any of the connections doing a run
             If Not IsAnyOnGoingDiagRun() Then
                 ' The single-instrument tab comes back only when no pane still has a diagnostics
                 ' run going.
-                m_ifcAgtUIFramework.Update(UIF_CMDID_ENABLEDISABLETAB, vntContextTabName)
+                m_ifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_TAB, vntContextTabName)
             End If
 
         Catch ex As Exception
@@ -454,10 +454,10 @@ DefaultRunBlank:
                 objDAQBR = Nothing
 
 
-                ' Without an opened assay, a pane on a port above 1 goes online directly. With an
+                ' Without an opened assay, a pane on a real port goes online directly. With an
                 ' assay, the port is written into the first chip's settings so that InitConnection
                 ' uses it.
-                If m_clsCurrentInstPaneInfo.IAssayPtr Is Nothing And m_clsCurrentInstPaneInfo.Port > 1 Then
+                If m_clsCurrentInstPaneInfo.IAssayPtr Is Nothing And m_clsCurrentInstPaneInfo.Port > 0 Then
                     ret = m_DAQ.TryGoingOnline(strFirmwareVersion, strReqdFirmware, False, m_clsCurrentInstPaneInfo.Port, intProcessID, True, Nothing, dbgErrCode, strErrorMsg, objDAQBR)
                 Else
 
@@ -476,7 +476,7 @@ DefaultRunBlank:
                         ret = m_DAQ.InitConnection(strFirmwareVersion, strReqdFirmware, blnIsPort, False, m_clsCurrentInstPaneInfo.IAssayPtr.AgtVespucciDC.Chipset, intProcessID, dbgErrCode, strErrorMsg)
                     End If
                 End If
-                If Err.Number Then
+                If Err.Number Or ret = 0 Then
                     Codesite.TraceError("InitConnection " & Err.Description & System.Environment.NewLine & "(0x" & Hex(Err.Number) & ")")
                     GoTo TerminateLine
                 Else
@@ -487,15 +487,15 @@ DefaultRunBlank:
                     ' notifications; the diagnostics handlers undo and redo this.
                     m_DAQ.Advice(ret, Me)
                     ' load an icon and text description indicating the sample is Online
-                    UpdateContextBarEvent(DAQS_RUN_STATE.STATE_ONLINE_RUN_IDLE, 0, False)
-                    UpdateStatusBarText(DAQS_RUN_STATE.STATE_ONLINE_RUN_IDLE)
-                    UpdateInstNodeImage(m_clsCurrentInstPaneInfo, DAQS_RUN_STATE.STATE_ONLINE_RUN_IDLE)
+                    UpdateContextBarEvent(DAQS_RUN_STATE.DAQS_ONLINE, 0, False)
+                    UpdateStatusBarText(DAQS_RUN_STATE.DAQS_ONLINE)
+                    UpdateInstNodeImage(m_clsCurrentInstPaneInfo, DAQS_RUN_STATE.DAQS_ONLINE)
 
                     HandleInitConnectionEvent = True
                     Exit Function
                 End If
 
-' Reached for a busy port or a reported error. The Using block still disposes the hourglass on
+' Reached for a busy port, a reported error or no handle returned. The Using block still disposes the hourglass on
 ' these exits.
 TerminateLine:
                 HandleInitConnectionEvent = False
@@ -519,7 +519,7 @@ TerminateLine:
         'It is initconnection error, hence handled only if there is error
         If lngInstConfigError <> modInstrumentUtility.enumInstConfigError.INST_CONFIG_ERROR_NO Then
             'The actual assay is taking time to open,so check whether the assay has been impacted and the cureent assay pane
-            If m_lngDisplayMode = SINGLE_SAMPLE_VIEW And clsInstPaneInfo.ConnectionHandle = m_clsCurrentInstPaneInfo.ConnectionHandle Then
+            If m_lngDisplayMode = TALLALOR_SINGLE_MODE And clsInstPaneInfo.ConnectionHandle = m_clsCurrentInstPaneInfo.ConnectionHandle Then
                 ' The message box appears only in single-sample view for the pane currently
                 ' displayed. The tree icon is set to init-failed for any pane.
                 InstrumentUtilities.GetErrorString(lngInstConfigError,
@@ -528,12 +528,12 @@ TerminateLine:
 
                 If Not String.IsNullOrEmpty(strErrorMsg) Then
                     ' 64 is the information icon style.
-                    m_ifcAppContext.Msgbox(strErrorMsg, APP_NAME, 64)
+                    m_ifcAppContext.Msgbox(strErrorMsg, m_ifcAppContext.AppName, 64)
                 End If
             End If
 
             nodeInstrument = clsInstPaneInfo.TreeNode
-            SetImageKey(nodeInstrument, Interop.DataAcqServer.DAQS_RUN_STATE.STATE_INIT_FAILED)
+            SetImageKey(nodeInstrument, modAppConstants.Image_error)
         End If
 
     End Sub
@@ -569,22 +569,22 @@ TerminateLine:
             'Which UI to open e.g. Instrumnent, Source file or Collection
 
             Select Case intCommand
-                Case UIF_COMMAND_OPEN
+                Case modAppConstants.AGT_UI_FW_MENU_ITEM_OPEN
                     HandleOpenAssay()
                     Exit Sub
 
-                Case UIF_COMMAND_RUN
+                Case modAppConstants.AGT_UI_FW_MENU_ITEM_START
                     HandleStartRun()
                     Exit Sub
 
-                Case UIF_CMDID_DISPLAY_MODE_INSTRUMENT
+                Case TALLALOR_CONTEXT_MENU_ITEM_SINGLEVIEW
                     HandleDisplayModeChangeEvent(CType(NODE_TYPE_INSTRUMENT, Integer))
 
-                Case UIF_CMDID_DISPLAY_MODE_FILE
+                Case TALLALOR_COMPONENT_MENU_ITEM_GRIDVIEW
 
                     HandleDisplayModeChangeEvent(CType(NODE_TYPE_ROOT, Integer))
 
-                Case UIF_CMDID_WINDOW_LIST
+                Case modAppConstants.AGT_UI_FW_MENU_ITEM_ASSAYFILE
                     HandleOpenAssay(Convert.ToString(args(1)), True)
 
                 Case UIF_COMMAND_SELECT_COLLECTION
@@ -677,11 +677,11 @@ TerminateLine:
                     ' detected chip, and both take precedence over the run state the instrument
                     ' reports.
                     If (.ConnectionHandle <= 0) Then
-                        clsCurrentRunState = CType(IIf(blnDemoMode, DAQS_RUN_STATE.STATE_OFFLINE_RUN_IDLE, 0), DAQS_RUN_STATE)
+                        clsCurrentRunState = CType(IIf(blnDemoMode, DAQS_RUN_STATE.DAQS_RUN_OFFLINE_DEMO, 0), DAQS_RUN_STATE)
                     ElseIf m_clsInstUtils.IsLidOpen(.ConnectionHandle) Then
-                        clsCurrentRunState = DAQS_RUN_STATE.STATE_OPEN_LID
+                        clsCurrentRunState = DAQS_RUN_STATE.DAQS_LID_OPEN
                     ElseIf m_clsInstUtils.IsChipDetected(.ConnectionHandle) Then
-                        clsCurrentRunState = DAQS_RUN_STATE.STATE_OFFLINE_RUN_IDLE
+                        clsCurrentRunState = DAQS_RUN_STATE.DAQS_RUN_OFFLINE_DEMO
                     Else
                         clsCurrentRunState = m_ifcInstrumentState.GetRunState(.ConnectionHandle)
                     End If
@@ -792,9 +792,9 @@ TerminateLine:
         ReDim vntTabIndex(0)
         vntTabIndex(0) = lngTab
         If blnIsEnable Then
-            m_ifcAgtUIFramework.Update(UIF_CMDID_ENABLEDISABLETAB, vntTabIndex)
+            m_ifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_TAB, vntTabIndex)
         Else
-            m_ifcAgtUIFramework.Update(UIF_CMDID_DISABLEALLTABS, vntTabIndex)
+            m_ifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_DISABLE_TAB, vntTabIndex)
         End If
     End Sub
 

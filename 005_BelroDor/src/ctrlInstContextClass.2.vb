@@ -33,9 +33,9 @@ Partial Public NotInheritable Class ctrlInstContextClass
         Try
 
             Select Case lngEventType
-                Case EventID.UIFW_TABSWITCH_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_TAB_SWITCH
                     Call HandleTabSwitchEvent(CInt(args(1)))
-                Case EventID.DISPLAY_WELL_CHANGED
+                Case AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
                     ' The framework sends the connection handle one higher than the value used
                     ' here. For example, 3 becomes 2, and 0 or a negative value is ignored.
                     lngHconn = CInt(args(0))
@@ -43,16 +43,16 @@ Partial Public NotInheritable Class ctrlInstContextClass
                         Call HandleSampleChangeEvent(lngHconn - 1)
                     End If
 
-                Case EventID.DISPLAY_MODE_CHANGED
+                Case AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
                     ' The display mode index is shifted down by one in the same way, so 1 becomes
                     ' 0.
                     Call HandleDisplayModeChangeEvent(1, CInt(args(0)) - 1)
 
-                Case EventID.UIFW_MENU_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_MENU_ITEM_CLICKED
                     Call HandleMenuItemClick(args)
-                Case EventID.UIFW_OPEN_ASSAY_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_FILE_OPEN_IN_INSTCONTEXT
                     args(1) = HandleOpenAssay(CStr(args(0)), True)
-                Case EventID.UIFW_INIT_CONNECTION_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_INIT_CONNECTION
                     ' Node clicks are ignored while the connection is being set up, and the wait
                     ' message stays on the status bar until the handler returns.
                     m_blnIsIgnoreNodeClick = True
@@ -60,46 +60,46 @@ Partial Public NotInheritable Class ctrlInstContextClass
                     args(1) = HandleInitConnectionEvent(CBool(args(0)))
                     m_ifcAgtUIFWInteraction.StatusBar.Text = ""
                     m_blnIsIgnoreNodeClick = False
-                Case EventID.UIFW_START_RUN_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_START_RUN
                     args(0) = ProcessStartRun(CInt(args(1)))
 
-                Case EventID.UIFW_DOWNLOAD_FIRMWARE_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_DOWNLOAD_FIRMWARE
                     Call HandleDownloadFirmwareEvent(CStr(args(0)))
-                Case EventID.UIFW_SELECT_NODE_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_SELECT_NODE_IN_CONTEXT
                     Call HandleSelectNodeInWindowsMenu(CInt(args(0)))
-                Case EventID.SEND_WINDOWS_LIST_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_WINDOWS_LIST
                     Call HandleSendWindowsListEvent(args(0), args(1))
-                Case EventID.UIFW_GET_ONLINE_INSTRUMENTS_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_GET_ONLINE_INSTRUMENTS
                     Call HandleGetOnlineInstrumentsEvent(args(0))
-                Case EventID.SECURITY_REQUEST_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_ARE_FILES_BEING_ACQUIRED
                     args(0) = IsAnyOnGoingInstRun()
-                Case EventID.MENU_BAND_OPEN_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_MENU_BAND_OPEN
                     ' The value is converted to Integer and then to Short. Anything outside the
                     ' Short range throws and ends up in ShowError.
                     Call HandleMenuBandOpenEvent(CShort(CInt(args(0))))
-                Case EventID.DIAG_RUN_STARTED_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_DIAGNOSTICS_RUN_STARTED
                     Call HandleDiagnosticsRunStartedEvent(CInt(args(0)))
-                Case EventID.DIAG_RUN_STOPPED_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_DIAGNOSTICS_RUN_STOPPED
                     Call HandleDiagnosticsRunStoppedEvent(CInt(args(0)))
-                Case EventID.UIFW_GET_INSTRUMENTCONTEXT_COOKIE_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_GET_INSTRUMENTCONTEXT_COOKIE
                     ' The cookie request is always answered with the same fixed GUID.
                     args(0) = DUMMY_GUID
-                Case EventID.UIFW_GET_ONGOINGRUN_EXISTENCE_STATUS_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_STOP_RUN
                     args(0) = HandleStopRun()
-                Case EventID.APP_IS_EXITING_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_TERMINATE_CONNECTION
                     TerminateConnection(m_clsCurrentInstPaneInfo)
-                Case EventID.REFRESH_INSTRUMENT_LIST_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_REFRESH_INSTRUMENT_LIST
 
-                Case EventID.UIFW_FILE_NAME_CHANGED
+                Case AgtVespucciEventTypes.eUIFW_EVENT_CHANGE_FILENAME_IN_DATACONTEXT
                     Call HandleFileNameChanged(CStr(args(0)), CStr(args(1)))
-                Case EventID.ON_BEFOREUNLOAD_EVENT
-                Case EventID.STOP_ALL_INSTRUMENTS
+                Case AgtVespucciEventTypes.eUIFW_EVENT_BEFORE_LEAVING_MAIN
+                Case AgtVespucciEventTypes.eUIFW_EVENT_STOP_ALL_INSTRUMENTS
 
-                Case EventID.DISABLE_CONTEXT_TREE_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_LOCK_INSTRUMENT_CONTEXT_TREE
                     instrumentsTree.Enabled = False
-                Case EventID.ENABLE_CONTEXT_TREE_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_UNLOCK_INSTRUMENT_CONTEXT_TREE
                     instrumentsTree.Enabled = True
-                Case EventID.DOUBLE_CLICK_PROFILE_FILE_EVENT
+                Case AgtVespucciEventTypes.eUIFW_EVENT_DOUBLE_CLICK_PROFILE_FILE
                     instrumentsTree.Focus()
             End Select
         Catch ex As Exception
@@ -175,7 +175,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 .Max = Max
                 .Value = Value
             End With
-            Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_INITIALIZING)
+            Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_INITIALIZING)
         Catch ex As Exception
             Codesite.TraceWarning(ex.ToString)
         End Try
@@ -202,10 +202,10 @@ Partial Public NotInheritable Class ctrlInstContextClass
             ' hconn is 0.
             If hconn > 0 Then
 
-                AddLogItem(AgtLogObject.LogBook.enum_CHIP_STATUS_LOG, enumRunLogItemType.enum_INSTRUMENT_OFFLINE, hconn, Nothing, String.Format("Instrument offline on port: {0}", hconn), 0, Nothing, 0)
+                AddLogItem(AgtLogObject.LogBook.LOGBOOK_Run_Log, enumRunLogItemType.enum_INSTRUMENT_OFFLINE, hconn, Nothing, String.Format("Instrument offline on port: {0}", hconn), 0, Nothing, 0)
             End If
 
-            Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_UNPLUGGED)
+            Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
 
             EnableDisableLogbookTab()
         Catch ex As Exception
@@ -222,7 +222,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
             If hconn > 0 Then
                 Dim strDesc As String = String.Format("Instrument online on port: {0}, Serial#:{1}, Firmware Version:{2}", hconn, serialNum, fw)
-                AddLogItem(AgtLogObject.LogBook.enum_CHIP_STATUS_LOG, enumRunLogItemType.enum_INSTRUMENT_OFFLINE, hconn, Nothing, strDesc, 0, Nothing, 0)
+                AddLogItem(AgtLogObject.LogBook.LOGBOOK_Run_Log, enumRunLogItemType.enum_INSTRUMENT_ONLINE, hconn, Nothing, strDesc, 0, Nothing, 0)
             End If
             ' Passes on to the two-argument overload with just the handle and serial number.
             OnInstrumentWentOnline(hconn, serialNum)
@@ -269,7 +269,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 If ucPineInfo Is Nothing Then Exit Sub
 
 
-                If (currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE Or currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED) AndAlso ucPineInfo.IsOnGoingInstRun Then
+                If (currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED Or currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED) AndAlso ucPineInfo.IsOnGoingInstRun Then
                     If IsCurrentConnectionUIAndContext(hconn) Then
                         Using New Hourglass
                             ' The UI is frozen only when the finished run belongs to the
@@ -286,14 +286,14 @@ Partial Public NotInheritable Class ctrlInstContextClass
                     Call UpdateCrashRecoveryRegEntries(ucPineInfo)
 
 
-                    If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_COMPLETE Then
+                    If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED Then
                         enumEventType = enumRunLogItemType.enum_RUN_COMPLETE
                         enumVespucciRunType = AgtVespucciRunTypes.UIFW_RUN_COMPLETED
-                        AddLogItem(AgtLogObject.LogBook.enum_RUN_SUMMARY_LOG, enumEventType, hconn, Nothing, "", 0, Nothing, 0)
-                    ElseIf currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED Then
+                        AddLogItem(AgtLogObject.LogBook.LOGBOOK_Run_Log, enumEventType, hconn, Nothing, "", 0, Nothing, 0)
+                    ElseIf currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Then
                         enumEventType = enumRunLogItemType.enum_RUN_ABORTED
                         enumVespucciRunType = AgtVespucciRunTypes.UIFW_RUN_ABORTED
-                        AddLogItem(AgtLogObject.LogBook.enum_RUN_SUMMARY_LOG, enumEventType, hconn, Nothing, "", 0, Nothing, 0)
+                        AddLogItem(AgtLogObject.LogBook.LOGBOOK_Run_Log, enumEventType, hconn, Nothing, "", 0, Nothing, 0)
                     End If
 
                     CheckRawDataLimit()
@@ -302,7 +302,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                         ' The signature node goes out only for a manual stop that aborted in
                         ' secure mode; every other finished file is queued with two arguments and
                         ' no signature.
-                        If m_ifcAppContext.IsSecureMode And ucPineInfo.IsManualStopRun And currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_ABORTED Then
+                        If m_ifcAppContext.IsSecureMode And ucPineInfo.IsManualStopRun And currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Then
                             arrEventArgs3 = Array.CreateInstance(GetType(Object), 3)
                             arrEventArgs3(0) = ucPineInfo.DataFile
                             arrEventArgs3(1) = enumVespucciRunType
@@ -327,14 +327,14 @@ Partial Public NotInheritable Class ctrlInstContextClass
                     If ucPineInfo.ErrorAcknowledgeRequired And
                       ucPineInfo.Port > 0 And
                       m_blnIsCurrentContext And
-                      IsCurrentConnectionUIAndContext(ucPineInfo.ConnectionHandle) AndAlso m_lngDisplayMode = DisplayMode.SINGLE_RUNNING_MODE Then
+                      IsCurrentConnectionUIAndContext(ucPineInfo.ConnectionHandle) AndAlso m_lngDisplayMode = TALLALOR_SINGLE_MODE Then
 
                         ' The UI is unfrozen before the logbook tab is enabled and shown, so the
                         ' user can act on the error acknowledgement.
                         If freezeUI.IsFrozen Then freezeUI.UnFreeze()
 
                         arrEventArgs1 = Array.CreateInstance(GetType(Object), 1)
-                        arrEventArgs1(0) = get_ProgIdToTabId("agtuicomplogbook.agtlogbook")
+                        arrEventArgs1(0) = ProgIdToTabId("agtuicomplogbook.agtlogbook")
                         m_ifcAgtUIFramework.Update(AgtUIFramework.EventID.UIFW_DO_NOT_PROCESS_PRIORITY_ENABLE_TAB_EVENT, arrEventArgs1)
 
                         ' Bug Id:4572
@@ -374,14 +374,14 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 ' Bug ID:4557
                 ' If there is no ongoing instrument run and user is logged in under research mode then only turn on the Autorun functionality.
 
-                If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_IDLE And hconn > 0 And Not m_ifcAppContext.IsSecureMode Then
+                If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ONLINE And hconn > 0 And Not m_ifcAppContext.IsSecureMode Then
                     ' Auto-run starts only from IDLE on a real port, outside secure mode, and with
                     ' no run still marked ongoing.
                     If Not ucPineInfo.IsOnGoingInstRun Then
                         ' The registry value goes through CInt and then CBool, so any nonzero
                         ' number turns auto-run on. A non-numeric value throws and is only traced
                         ' by the outer Catch.
-                        If CBool(CInt(GetRegistryValue(RegEntries.REG_STR_AUTO_RUN))) Then
+                        If CBool(CInt(GetRegistryValue(modRegKeys.REGVAL_DW_AUTORUN))) Then
                             Call StartAutoRun(hconn)
                         End If
                     End If
@@ -408,10 +408,10 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
     Private Sub ReplyTimeout(ByVal hconn As Integer, ByVal reply As String) Implements DataAcqServer.IDAQInstrumentControlNotify.ReplyTimeout
     End Sub
-    Private Sub UserInteractionRequired(ByVal hconn As Integer, ByVal strPrompt As String, Optional ByVal nButtons As Integer = 0, Optional ByVal strTitle As String = "Data Acquisition Server", Optional ByVal strHelpFile As String = "", Optional ByVal lContext As Integer = ContextConstants.LC_FORM_HELP_DEFAULT) Implements DataAcqServer.IDAQInstrumentControlNotify.UserInteractionRequired
+    Private Sub UserInteractionRequired(ByVal hconn As Integer, ByVal strPrompt As String, Optional ByVal nButtons As Integer = 0, Optional ByVal strTitle As String = "Data Acquisition Server", Optional ByVal strHelpFile As String = "", Optional ByVal lContext As Integer = 1000) Implements DataAcqServer.IDAQInstrumentControlNotify.UserInteractionRequired
         Me.Invoke(New UserInteractionRequiredEvent(AddressOf OnUserInteractionRequired), New Object() {hconn, strPrompt, nButtons, strTitle, strHelpFile, lContext})
     End Sub
-    Private Sub OnUserInteractionRequired(ByVal hconn As Integer, ByVal strPrompt As String, Optional ByVal nButtons As Integer = 0, Optional ByVal strTitle As String = "Data Acquisition Server", Optional ByVal strHelpFile As String = "", Optional ByVal lContext As Integer = ContextConstants.LC_FORM_HELP_DEFAULT)
+    Private Sub OnUserInteractionRequired(ByVal hconn As Integer, ByVal strPrompt As String, Optional ByVal nButtons As Integer = 0, Optional ByVal strTitle As String = "Data Acquisition Server", Optional ByVal strHelpFile As String = "", Optional ByVal lContext As Integer = 1000)
         Try
             Dim rslt As DialogResult
             ' The user's answer is passed straight back to the server for this connection.

@@ -1,14 +1,14 @@
 Partial Public NotInheritable Class ctrlInstContextClass
     Inherits System.Windows.Forms.UserControl
 
-    Private Overloads Sub m_Assay_EnterSampleRun(ByVal WellID As Integer)
+    Private Overloads Sub m_Assay_EnterSampleRun(ByVal WellID As Integer) Handles m_Assay.EnterSampleRun
         Try
             ' Counters are reset even when this is not the current context; only the UI update is
             ' skipped.
             m_lngOldNumDataPoints = 0
             m_lngOldNumEvents = 0
             If Not m_blnIsCurrentContext Then Exit Sub
-            UpdateUIOnSampleChange(Interop.DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_STATE_SAMPLE_RUN, WellID)
+            UpdateUIOnSampleChange(Interop.DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING, WellID)
         Catch ex As Exception
             Codesite.TraceWarning(ex.ToString)
         End Try
@@ -17,7 +17,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
     Private Overloads Sub m_Assay_EnterSampleVisibleRange(ByVal WellID As Integer)
     End Sub
 
-    Private Overloads Sub m_Assay_ExitSampleRun(ByVal WellID As Integer)
+    Private Overloads Sub m_Assay_ExitSampleRun(ByVal WellID As Integer) Handles m_Assay.ExitSampleRun
         Try
             ' Ignores wells from connections that are not shown in the current UI and context.
             If Not IsCurrentConnectionUIAndContext(m_clsCurrentInstPaneInfo.ConnectionHandle) Then Exit Sub
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
     Private Overloads Sub m_Assay_ProgessTask(ByVal Value As Integer, ByVal Max As Integer)
     End Sub
 
-    Private Sub m_clsAssayInstrument_ScriptStepChanged(ByRef pVal As Interop.AgtAssayManagement.ScriptStep)
+    Private Sub m_clsAssayInstrument_ScriptStepChanged(ByRef pVal As Interop.AgtAssayManagement.ScriptStep) Handles m_clsAssayInstrument.ScriptStepChanged
         Try
             If m_blnIsCurrentContext Then
                 m_ifcAgtUIFWInteraction.StatusBar.Text = pVal.Description
@@ -65,13 +65,13 @@ Partial Public NotInheritable Class ctrlInstContextClass
             ShowError(ex)
         End Try
     End Sub
-    Private Sub m_clsFileOpenDlg_OnFileChange(ByVal strNewFileName As String)
+    Private Sub m_clsFileOpenDlg_OnFileChange(ByVal strNewFileName As String) Handles m_clsFileOpenDlg.OnFileChange
         Try
             Dim clsDCPreview As New Interop.AgtDCPreview.CDCPreview
             Dim ifcAgtDataAccess As New Interop.AgtDataManager.AgtDataAccess
             Dim strPreview As String = clsDCPreview.HTMLPreview(
                                                 ifcAgtDataAccess.Preview(strNewFileName),
-                                                Interop.AgtDCPreview.PreviewInfo.enum_PREV_RUNSTARTED)
+                                                Interop.AgtDCPreview.PreviewInfo.agtEntireDocument)
             Dim ifcHTMLDoc As Interop.mshtml.IHTMLDocument2 = m_clsFileOpenDlg.HTMLDoc
             If ifcHTMLDoc Is Nothing Then
                 Codesite.TraceWarning("No HTMLDocument available. Preview will not be created!")
@@ -89,13 +89,13 @@ Partial Public NotInheritable Class ctrlInstContextClass
         End Try
     End Sub
 
-    Private Sub m_clsInstFeature_SetFeatures(ByVal pFSAccess As Interop.RSManager.IFSAccess)
+    Private Sub m_clsInstFeature_SetFeatures(ByVal pFSAccess As Interop.RSManager.IFSAccess) Handles m_clsInstFeature.SetFeatures
         Try
             Dim canSeeDiagnosticsTab As Boolean = m_clsInstFeature.CanSeeDiagnosticsTab()
             If Not canSeeDiagnosticsTab Then
                 'Disable and switch from Active DiagTab to Config tab
                 If StrComp(m_strCurrentProgId, "agtuicompinstrdiag.agtinstrdiag", CompareMethod.Text) = 0 Then
-                    HandleTabSwitchEvent(modConst.enumToolbarType.enum_CONFIG_TOOLBAR)
+                    HandleTabSwitchEvent(ContextTabConstants.TAB_SINGLE)
                 End If
             End If
             DisableDiagTab(True)
@@ -126,13 +126,13 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
 
         Dim blnIsApplicationClosing As Boolean
-        CreateDAQ(False)
+        CreateDAQ(True)
 
         ' The context update expects an object array; here it holds the single DAQ reference.
         Dim arrItem As System.Array = System.Array.CreateInstance(GetType(System.Object), 1)
         arrItem(0) = m_DAQ
 
-        m_ifcAppContext.Update(m_lngContextCookie, enumAppContextUpdate.enum_UPDATE_INST_CONN, arrItem)
+        m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_NEW_DAQ_CREATED, arrItem)
 
         m_clsInstUtils.Init(m_DAQ, m_ifcAppContext, m_clsInstFeature)
 
@@ -167,11 +167,12 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 ' type.
                 arrItem = System.Array.CreateInstance(GetType(System.Object), 2)
                 arrItem(0) = clsInstPaneInfo.DataFile
-                arrItem(1) = enumRunLogItemType.enum_RUN_ABORTED
+                arrItem(1) = AgtVespucciRunTypes.UIFW_RUN_ABORTED
 
-                m_ifcAppContext.Update(m_lngContextCookie, enumAppContextUpdate.enum_UPDATE_RUNLOG_COUNTER, arrItem)
+                m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_UPDATE_FILE_RUN_STATE, arrItem)
             End If
 
+            clsInstPaneInfo.DAQ = m_DAQ
             ' Runs for every pane, not only for panes whose run was aborted.
             ResetUIAfterDAQCrash(clsInstPaneInfo)
         Next
@@ -331,7 +332,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                     If lngCurentChannel <> -1 Then
                         ' On a dual chip the last channel maps to subcategory 13. Otherwise
                         ' channels are numbered from 1, so well 2 gives subcategory 3.
-                        If lngChipType = Interop.AgtDataContainer.TypeConstants.TYPECHIP_DUAL And lngCurentChannel + 1 = lngTotalChannels Then
+                        If lngChipType = Interop.AgtDataContainer.TypeConstants.TYPE_CA And lngCurentChannel + 1 = lngTotalChannels Then
                             esChannelSubCategory = 13
                         Else
                             esChannelSubCategory = lngCurentChannel + 1

@@ -30,22 +30,22 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
         'Update the status bar
         Select Case lngRunState
-            Case DataAcqServer.DAQS_RUN_STATE.DEVICE_STATUS_NOT_CONNECTED
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE
                 strActiveProgressText = String.Format("Offline  (Serial port set to {0} )", strActivePortText)
 
-            Case DataAcqServer.DAQS_RUN_STATE.DEVICE_STATUS_CONNECTING
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_INITIALIZING
                 strActiveProgressText = String.Format("Connecting to instrument at COM {0}", strActivePortText)
 
-            Case DataAcqServer.DAQS_RUN_STATE.DAQ_STATE_DOWNLOADING_SCRIPT
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_DOWNLOADING_SCRIPT
                 strStatusText = "Downloading script... "
 
-            Case DataAcqServer.DAQS_RUN_STATE.DAQ_STATE_RUNNING_SCRIPT_NOEVENT
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING
                 If Not IsNothing(m_clsAssayInstrument) Then
                     strStatusText = m_clsAssayInstrument.CurrentScriptStep.Description
                 End If
                 m_ifcAgtUIFWInteraction.ProgressBar.Value = 0
 
-            Case DataAcqServer.DAQS_RUN_STATE.DAQ_STATE_STOPPED
+            Case DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE
                 strActiveProgressText = String.Format("Offline  (Serial port set to {0} )", strActivePortText)
 
         End Select
@@ -64,7 +64,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 ' With no connection handle the model name stays empty, giving "Connected to  at
                 ' COM 5".
                 If Not m_clsCurrentInstPaneInfo.ConnectionHandle = 0 Then
-                    m_ifcInstrumentState.GetDetails(m_clsCurrentInstPaneInfo.ConnectionHandle, String.Empty, String.Empty, String.Empty, strModelName, String.Empty, String.Empty)
+                    m_ifcInstrumentState.GetDetails(m_clsCurrentInstPaneInfo.ConnectionHandle, String.Empty, String.Empty, String.Empty, String.Empty, strModelName, String.Empty)
                 End If
 
                 strActiveProgressText = "Connected to " & strModelName & " at COM " & strActivePortText
@@ -173,7 +173,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 If Not .RecoveryInfo Is Nothing AndAlso .RecoveryInfo.Count > 0 Then
                     .ShowDialog()
 
-                    AddLogItem(AgtLogObject.LogBook.SystemLogBook, enumRunLogItemType.LOGITEM_TYPE_INFO, 0, Nothing, "INST:CRASH_RECOVERED", 0, Nothing, 0)
+                    AddLogItem(AgtLogObject.LogBook.SystemLogBook, enumRunLogItemType.enum_CRASH_RECOVERY_STARTED, 0, Nothing, "INST:CRASH_RECOVERED", 0, Nothing, 0)
 
                     ' After a DAQ crash the data files are not opened or saved. Only the system
                     ' logbook start and end entries are written.
@@ -191,14 +191,14 @@ Partial Public NotInheritable Class ctrlInstContextClass
                                 m_clsChipSet = m_VespucciDC.Chipset
 
                                 ' update assay after run completed
-                                m_strRunCompleteStatus = CType(IIf(clsInfo.RunState = DataAcqServer.DAQS_RUN_STATE.DEVICE_STATUS_ERROR, "Run Aborted after ", "Run Completed after"), String)
+                                m_strRunCompleteStatus = CType(IIf(clsInfo.RunState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED, "Run Aborted after ", "Run Completed after "), String)
                                 m_strTerminatedMessage = CType(IIf(m_blnDAQcrashed = True, "DAQ crashed on port ", "UI crashed on port "), String)
                                 ' Inside this branch m_blnDAQcrashed is always False, so the text
                                 ' always reads "UI crashed on port". A run left in
-                                ' DEVICE_STATUS_ERROR on port 3 gives "Run Aborted after UI
+                                ' DAQS_ABORTED on port 3 gives "Run Aborted after UI
                                 ' crashed on port 3".
                                 m_strCombinedRunStatus = String.Format("{0}{1}{2}", m_strRunCompleteStatus, m_strTerminatedMessage, clsInfo.Port)
-                                AddLogItem(AgtLogObject.LogBook.ProtocolLogBook, enumRunLogItemType.LOGITEM_TYPE_RUN_START_END, clsInfo.ConnectionHandle, m_clsChipSet, m_strCombinedRunStatus, 0, Nothing, 0)
+                                AddLogItem(AgtLogObject.LogBook.LOGBOOK_Both, enumRunLogItemType.enum_CRASH_RECOVERY_RUN_OVER, clsInfo.ConnectionHandle, m_clsChipSet, m_strCombinedRunStatus, 0, Nothing, 0)
                                 m_clsAssay.AgtVespucciDC.Save()
                                 m_arrOpenInfo = Array.CreateInstance(GetType(Object), 2)
                                 m_arrOpenInfo(0) = clsInfo.DataFileName
@@ -209,9 +209,9 @@ Partial Public NotInheritable Class ctrlInstContextClass
                             End If
                         Next
                     End If
-                    AddLogItem(AgtLogObject.LogBook.SystemLogBook, enumRunLogItemType.LOGITEM_TYPE_CRASH_RECOVERY_END, 0, Nothing, "INST:CRASH_RECOVER_END", 0, Nothing, 0)
+                    AddLogItem(AgtLogObject.LogBook.SystemLogBook, enumRunLogItemType.enum_CRASH_RECOVERY_ENDED, 0, Nothing, "INST:CRASH_RECOVER_END", 0, Nothing, 0)
 
-                    strRcvryFileName = .RecoveryInfo(0).DataFileName
+                    strRcvryFileName = System.Linq.Enumerable.First(.RecoveryInfo.Values).DataFileName
                 End If  ' Form Nothing
                 .Close()
             End With
@@ -257,9 +257,9 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
             ' Demo Mode
             If clsInstPane.IAssayPtr.AgtVespucciDC.Chipset.Chips.First.AssayHeader.DemoMode Then
-                UpdateInstNodeImage(clsInstPane, DataAcqServer.DAQS_RUN_STATE.DEVICE_STATUS_OFFLINE)
+                UpdateInstNodeImage(clsInstPane, DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
             Else
-                UpdateInstNodeImage(clsInstPane, DataAcqServer.DAQS_RUN_STATE.DEVICE_STATUS_NOT_CONNECTED)
+                UpdateInstNodeImage(clsInstPane, DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
             End If
 
             clsInstPane.TreeNode.Item(Me.VisibleTextColumn.AbsoluteIndex) = "Demo"
@@ -318,7 +318,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
         If Not blnIsAnError Then
             ' The logbook and the context bar use the same event id, errorCode plus 1000000000.
             ' For example, 559 becomes 1000000559.
-            AddLogItem(AgtLogObject.LogBook.ProtocolLogBook, enumRunLogItemType.LOGITEM_TYPE_STATUS, hconn, Nothing, desc, errorCode, errorLevel, 1000000000 + errorCode)
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Both, enumRunLogItemType.enum_ERROR_INSTRUMENT, hconn, Nothing, desc, errorCode, errorLevel, 1000000000 + errorCode)
         End If
         If IsCurrentConnectionUIAndContext(hconn) Then
             UpdateContextBarEvent(0, 1000000000 + errorCode, True)
@@ -326,7 +326,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
         lngRunState = m_ifcInstrumentState.GetRunState(hconn)
 
-        If (lngRunState <> DataAcqServer.DAQS_RUN_STATE.DAQ_STATE_RUNNING_SCRIPT_NOEVENT) And (errorLevel = 3) Then
+        If (lngRunState <> DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING) And (errorLevel = 3) Then
             'if program is stoped by operator, then do not set any indicator
             With clsInstPaneInfo
                 ' Image 7 is set only for level 3 errors while no script is running.
@@ -336,7 +336,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
         End If
 
-        If (errorLevel = 3 Or errorLevel = 2) And (lngRunState = DataAcqServer.DAQS_RUN_STATE.DEVICE_STATUS_ERROR Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DEVICE_STATUS_STOPPED Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQ_STATE_RUNNING_SCRIPT_NOEVENT Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQ_STATE_DOWNLOADING_SCRIPT) Then
+        If (errorLevel = 3 Or errorLevel = 2) And (lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUNNING Or lngRunState = DataAcqServer.DAQS_RUN_STATE.DAQS_DOWNLOADING_SCRIPT) Then
             'if program encountered an error, then write event to log books only if not already acknowledged by UI
 
             If Not (clsInstPaneInfo.IsManualStopRun) Then
@@ -505,7 +505,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
             clsInstInfo.IsManualStopRun = False
 
-            If IsCurrentConnectionUIAndContext(hconn) Then
+            If IsCurrentConnectionUIAndContext(clsInstInfo.ConnectionHandle) Then
                 m_ifcAgtUIFWInteraction.StatusBar.Text = "Please wait! starting run ..."
                 'freeze the UI
 
@@ -563,7 +563,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
             freezeObj.UnFreeze()
 
             args = New Object(0) {}
-            If m_clsCurrentInstPaneInfo.ConnectionHandle = hconn Then
+            If m_clsCurrentInstPaneInfo.ConnectionHandle = clsInstInfo.ConnectionHandle Then
                 m_ifcAgtUIContainer.NotifyUIComp(m_lngContextCookie, 3012, args)
             End If
         End Using
@@ -625,20 +625,20 @@ ErrorHandler:
                             String.Empty, m_strFWRevision, m_strType, _
                             m_strSerialNumber, m_strModelName, m_strProductNumber)
             'update logbook 
-            AddLogItem(AgtLogObject.LogBook.DiagnosticLogBook, enumRunLogItemType.LOGITEM_TYPE_RUN_PARAM, m_lngConnectionHandle, Nothing, _
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
                         CStr(String.Format("Cartridge : {0}", m_clsInstUtils.GetCartridgeName(m_strType))), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.DiagnosticLogBook, enumRunLogItemType.LOGITEM_TYPE_RUN_PARAM, m_lngConnectionHandle, Nothing, _
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
                        CStr(String.Format("Firmware  : {0}", m_strFWRevision)), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.DiagnosticLogBook, enumRunLogItemType.LOGITEM_TYPE_RUN_PARAM, m_lngConnectionHandle, Nothing, _
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
                       CStr(String.Format("Serial# : {0}", m_strSerialNumber)), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.DiagnosticLogBook, enumRunLogItemType.LOGITEM_TYPE_RUN_PARAM, m_lngConnectionHandle, Nothing, _
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
                        CStr("Vendor : Agilent Technologies"), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.DiagnosticLogBook, enumRunLogItemType.LOGITEM_TYPE_RUN_PARAM, m_lngConnectionHandle, Nothing, _
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
                       CStr(String.Format("Name : {0}", m_strModelName)), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.DiagnosticLogBook, enumRunLogItemType.LOGITEM_TYPE_RUN_PARAM, m_lngConnectionHandle, Nothing, _
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
                       CStr(String.Format("Product Number : {0}", m_strProductNumber)), Nothing, Nothing, Nothing)
         End If
-        AddLogItem(AgtLogObject.LogBook.ProtocolLogBook, enumRunLogItemType.LOGITEM_TYPE_SEPARATOR, m_lngConnectionHandle, Nothing, " ", Nothing, Nothing, Nothing)
+        AddLogItem(AgtLogObject.LogBook.LOGBOOK_Both, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, " ", Nothing, Nothing, Nothing)
 
     End Sub
     Private Function OnAfterRunStart(ByVal clsInstInfo As CInstPaneInfoClass, ByVal ifcSignatureDOMNode As Interop.msxml4.IXMLDOMNode) As Boolean
@@ -648,21 +648,21 @@ ErrorHandler:
             ' Secure mode adds a comment block and commits the data transaction with the signature
             ' node, opening a transaction first if none is open.
             If m_ifcAppContext.IsSecureMode() Then
-                If (Not (.TransactionStarted(enumTransactionLayer.TRANSACTION_LAYER_DATA))) Then
-                    .BeginTransaction(enumTransactionLayer.TRANSACTION_LAYER_DATA, True)
+                If (Not (.TransactionStarted(3))) Then
+                    .BeginTransaction(3, True)
                 End If
-                .BeginCommentBlock(enumTransactionLayer.TRANSACTION_LAYER_DATA, "Started Chip Run")
-                .EndCommentBlock(enumTransactionLayer.TRANSACTION_LAYER_DATA)
-                .CommitTransaction(enumTransactionLayer.TRANSACTION_LAYER_DATA, ifcSignatureDOMNode)
+                .BeginCommentBlock(3, "Started Chip Run")
+                .EndCommentBlock(3)
+                .CommitTransaction(3, ifcSignatureDOMNode)
 
                 .Save()
             Else
                 ' Any open transaction is committed unsigned and saved, then a fresh one is
                 ' opened, so a transaction stays open after the run starts.
-                If .TransactionStarted(enumTransactionLayer.TRANSACTION_LAYER_DATA) Then
-                    .CommitTransaction(enumTransactionLayer.TRANSACTION_LAYER_DATA, Nothing)
+                If .TransactionStarted(3) Then
+                    .CommitTransaction(3, Nothing)
                     .Save()
-                    .BeginTransaction(enumTransactionLayer.TRANSACTION_LAYER_DATA, False)
+                    .BeginTransaction(3, False)
                 Else
                     .Save()
                 End If
@@ -693,7 +693,7 @@ ErrorHandler:
                     If .Type = 1 Then
                         'This should just be applied to the Analysis object
                         'and then it will self-record?
-                        m_Assay.RealTimeAnalysisIntersect = AgtAnalysisIntersectType.AgtCircleNewTrace
+                        m_Assay.RealTimeAnalysisIntersect = AgtAssayManagement.AgtAnalysisIntersectType.AgtCircleNewTrace
                     End If
                 End With
 

@@ -14,8 +14,6 @@ Partial Public NotInheritable Class ctrlInstContextClass
     Inherits System.Windows.Forms.UserControl
     Implements BelroDor.Interfaces._ctrlInstContext
     Implements BelroDor.Interfaces.__ctrlInstContext_Event
-    Implements Interop.DataAcqServer.IDAQInstrumentControlNotify
-    Implements Interop.TallalorUIFramework.ITallalorUIContext
 
 #Region "Windows Form Designer generated code "
 
@@ -186,12 +184,9 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
 #Region "Private Variables"
 
-    Private m_ifcTallalorUIContainer As Interop.TallalorUIFramework.ITallalorUIContainer
-    Private m_ifcTallalorUIFramework As Interop.TallalorUIFramework.ITallalorUIFramework
-    Private m_ifcTallalorUIFWInteraction As Interop.TallalorUIFramework.ITallalorUIFWInteraction
 
 
-    Private m_clsAppRegistry As Interop.TallalorRegAccess.CRegAccess
+    Private m_clsAppRegistry As Interop.AgtRegAccess.CRegAccess
 
     Private m_strContextName As String
     Private m_strTabCaption As String
@@ -206,8 +201,8 @@ Partial Public NotInheritable Class ctrlInstContextClass
     Private m_lngOldNumDataPoints As Integer
     Private m_lngOldNumEvents As Integer
 
-    Private WithEvents m_clsFileOpenDlg As Interop.TallalorFileOpenDialog.CTallalorFileDialog
-    Private WithEvents m_clsEDSListner As Interop.TallalorEDSListener.clsEDSListener
+    Private WithEvents m_clsFileOpenDlg As Interop.AgtFileOpenDialog.CAgtFileDialog
+    Private WithEvents m_clsEDSListner As Interop.AgtEDSListener.clsEDSListener
     Private m_blnHasEnteredFirstTime As Boolean
     Private m_blnDAQcrashed As Boolean
     Private m_lDAQPID As Integer
@@ -243,7 +238,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
 #Region "ITallalorUIContext Methods"
 
-    Private Sub Enter() Implements Interop.TallalorUIFramework.ITallalorUIContext.Enter
+    Private Sub Enter() Implements Interop.AgtUIFramework.IAgtUIContext.Enter
         Dim blnCancel As Boolean
         Try
             Dim blnIsFirstTime As Boolean
@@ -281,7 +276,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
             ' With no panes the warning is posted, but entering still completes.
             If m_lngPaneCount < 1 Then
-                m_ifcTallalorUIFWInteraction.ContextBar.SetEventState(Interop.TallalorUIFramework.TallalorEventLevel.PRIORITY_LOW, "No available COM Port detected!", String.Format("No available COM Port detected!{0}Please check your hardware.", Environment.NewLine))
+                m_ifcAgtUIFWInteraction.ContextBar.SetEventState(Interop.AgtUIFramework.AgtEventLevel.PRIORITY_LOW, "No available COM Port detected!", String.Format("No available COM Port detected!{0}Please check your hardware.", Environment.NewLine))
             End If
 
             instrumentsTree.Focus()
@@ -292,11 +287,11 @@ Partial Public NotInheritable Class ctrlInstContextClass
         End Try
     End Sub
 
-    Private Sub Leave(ByRef blnCancel As Boolean) Implements Interop.TallalorUIFramework.ITallalorUIContext.Leave
+    Private Sub Leave(ByRef blnCancel As Boolean) Implements Interop.AgtUIFramework.IAgtUIContext.Leave
         Try
             ' While a diagnostics run is active, Leave is cancelled and nothing is torn down.
             If IsAnyOnGoingDiagRun() Then
-                m_ifcTallalorUIFWInteraction.ContextBar.SetEventState(Interop.TallalorUIFramework.TallalorEventLevel.PRIORITY_HIGH, "Cannot leave context", "Diagnostics Run is being performed in the Instrument Context")
+                m_ifcAgtUIFWInteraction.ContextBar.SetEventState(Interop.AgtUIFramework.AgtEventLevel.PRIORITY_HIGH, "Cannot leave context", "Diagnostics Run is being performed in the Instrument Context")
                 blnCancel = True
                 Exit Sub
             Else
@@ -308,7 +303,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
 
                 'Set the default menu caption
-                m_ifcTallalorUIFWInteraction.Menu.Caption(Interop.TallalorUIFramework.TallalorMenuUIComponents.TALLALOR_MENU_UICOMP_OPEN) = "&Open..."
+                m_ifcAgtUIFWInteraction.Menu.Caption(modAppConstants.AGT_UI_FW_MENU_ITEM_OPEN) = "&Open..."
 
                 'Deactivate Diagnostics tab if active
                 Dim aryActiveUIComp As System.Array
@@ -316,7 +311,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 aryActiveUIComp = System.Array.CreateInstance(GetType(System.Object), 1)
                 aryActiveUIComp(0) = ContextTabConstants.TAB_DIAGNOSTICS
 
-                m_ifcTallalorUIFramework.Update(Interop.TallalorUIFramework.TallalorFrameworkMethodIDs.TABS_SET_ACTIVE, aryActiveUIComp)
+                m_ifcAgtUIFramework.Update(Interop.AgtUIFramework.AgtFrameworkMethodIDs.TABS_SET_ACTIVE, aryActiveUIComp)
 
                 m_blnIsCurrentContext = False
 
@@ -334,7 +329,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 '   when this context is loaded in next time.
                 Dim m_aryInt As System.Array = System.Array.CreateInstance(GetType(Integer), 0)
                 Dim m_aryObj As System.Array = System.Array.CreateInstance(GetType(Object), 0)
-                m_ifcTallalorUIContainer.InvokeUIComp("", m_aryInt, m_aryObj)
+                m_ifcAgtUIContainer.InvokeUIComp("", m_aryInt, m_aryObj)
 
             End If
 
@@ -345,39 +340,39 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
     End Sub
 
-    Private ReadOnly Property Image() As Object Implements Interop.TallalorUIFramework.ITallalorUIContext.Image
+    Private ReadOnly Property Image() As Object Implements Interop.AgtUIFramework.IAgtUIContext.Image
         Get
             ' The COM host expects an OLE picture, so the .NET image is converted.
             Image = VB6.ImageToIPicture(contextImageList.Images(0))
         End Get
     End Property
 
-    Private ReadOnly Property MenuItems() As Object Implements Interop.TallalorUIFramework.ITallalorUIContext.MenuItems
+    Private ReadOnly Property MenuItems() As Object Implements Interop.AgtUIFramework.IAgtUIContext.MenuItems
         Get
             Dim objSubBands As Object = Nothing
             ' ActiveBar21 is hidden. It is only the source of the context's menu bands, which are
             ' passed by reference and returned.
-            GetSubBands(ActiveBar21, "TALLALOR_CONTEXT_MENU", objSubBands)
+            GetSubBands(ActiveBar21, "AGT_CONTEXT_MENU", objSubBands)
             MenuItems = objSubBands
         End Get
     End Property
 
-    Private ReadOnly Property ITallalorUIContext_Name() As String Implements Interop.TallalorUIFramework.ITallalorUIContext.Name
+    Private ReadOnly Property IAgtUIContext_Name() As String Implements Interop.AgtUIFramework.IAgtUIContext.Name
         Get
-            ITallalorUIContext_Name = m_strContextName
+            IAgtUIContext_Name = m_strContextName
         End Get
     End Property
 
-    Private ReadOnly Property ToolBarItems() As Object Implements Interop.TallalorUIFramework.ITallalorUIContext.ToolBarItems
+    Private ReadOnly Property ToolBarItems() As Object Implements Interop.AgtUIFramework.IAgtUIContext.ToolBarItems
         Get
             Dim objSubBands As Object = Nothing
             ' Same source as the menu, but a different band name.
-            GetSubBands(ActiveBar21, "TALLALOR_CONTEXT_TOOLBAR", objSubBands)
+            GetSubBands(ActiveBar21, "AGT_CONTEXT_TOOLBAR", objSubBands)
             ToolBarItems = objSubBands
         End Get
     End Property
 
-    Private Sub Terminate() Implements Interop.TallalorUIFramework.ITallalorUIContext.Terminate
+    Private Sub Terminate() Implements Interop.AgtUIFramework.IAgtUIContext.Terminate
 
         Dim clsInstPaneInfo As CInstPaneInfoClass
 
@@ -397,7 +392,8 @@ Partial Public NotInheritable Class ctrlInstContextClass
             ' The features are cleared while still registered, then unregistered before the
             ' reference is dropped.
             m_clsInstFeature.Clear()
-            m_clsRSManager.UnRegister(m_clsInstFeature)
+            ' The manager is registered on the first Enter; a context never entered has none.
+            If Not m_clsRSManager Is Nothing Then m_clsRSManager.UnRegister(m_clsInstFeature)
             m_clsRSManager = Nothing
             m_clsInstFeature = Nothing
             m_clsDialogMgr = Nothing

@@ -18,7 +18,7 @@ Module modAppConstants
 
     ''' <summary>
     ''' Codes fall in blocks 0-13, 1002-1018, 2001-2029, 3001-3039 and 4001-4011, with unassigned
-    ''' gaps such as 2004, 2014, 2026-2027 and 4008. Every value is explicit, so adding a member
+    ''' gaps such as 2014. Every value is explicit, so adding a member
     ''' shifts no other code.
     ''' </summary>
     Public Enum AgtVespucciEventTypes
@@ -58,6 +58,7 @@ Module modAppConstants
         eUIFW_EVENT_DISPLAYMODE_CHANGED = 2001
         eUIFW_EVENT_OPEN_FILE_FOR_RUN = 2002
         eUIFW_EVENT_START_RUN = 2003
+        eUIFW_EVENT_DOUBLE_CLICK_PROFILE_FILE = 2004
         eUIFW_EVENT_INIT_CONNECTION = 2005
         eUIFW_EVENT_CHANGE_FILENAME_IN_DATACONTEXT = 2006
         eUIFW_EVENT_DOWNLOAD_FIRMWARE = 2007
@@ -82,6 +83,8 @@ Module modAppConstants
         ''' </summary>
         eUIFW_EVENT_LICENSE_INFO_CHANGED = 2024
         eUIFW_EVENT_STOP_RUN = 2025
+        eUIFW_EVENT_GET_INSTRUMENTCONTEXT_COOKIE = 2026
+        eUIFW_EVENT_REFRESH_INSTRUMENT_LIST = 2027
         eUIFW_EVENT_TERMINATE_CONNECTION = 2028
         eUIFW_EVENT_CLOSING_FILE = 2029
 
@@ -132,6 +135,7 @@ Module modAppConstants
         eUIFW_EVENT_IS_DIRTY = 4005
         eUIFW_EVENT_EMERGENCY_USER_SWITCH = 4006
         eUIFW_EVENT_VIEW_SETPOINTS = 4007
+        eUIFW_EVENT_STOP_ALL_INSTRUMENTS = 4008
         eUIFW_EVENT_AFTER_LOCK_UI = 4009
         eUIFW_EVENT_BEFORE_UNLOCK_UI = 4010
         eUIFW_EVENT_BEFORE_LEAVING_MAIN = 4011
@@ -324,6 +328,7 @@ Module modAppConstants
 
     'Context-sensitive help IDs for this project: 
     'Prefix: IDH_
+    Public Const NO_CONNECTION As Integer = 0
     Public Const IDH_INSTRUMENT_CONTEXT_GENERAL = 700000000
     Public Const IDH_LOGBOOK_RUN_LOGBOOK = 500010010
     Public Const IDH_ERROR_BASE_HELP_ID = 1000000000

@@ -96,9 +96,9 @@ Module modInstrumentUtility
     Public Function IsAnyPackInstalled() As Boolean
         ' Requires the software module plus at least one of the cell or molecular modules. And and
         ' Or do not short-circuit, so all three license queries run on every call.
-        Return CType(UpgradeSupport.AgtLicenseAccessCProductId_definst(), Interop.AgtLicenseAccess._CProductId).IsSoftwareModuleLicensed() _
-            And (CType(UpgradeSupport.AgtLicenseAccessCProductId_definst(), Interop.AgtLicenseAccess._CProductId).IsCellModuleLicensed() _
-            Or CType(UpgradeSupport.AgtLicenseAccessCProductId_definst(), Interop.AgtLicenseAccess._CProductId).IsMolecularModuleLicensed())
+        Return CType(UpgradeSupport.AgtLicenseAccessCProductId_definst, Interop.AgtLicenseAccess._CProductId).IsSoftwareModuleLicensed() _
+            And (CType(UpgradeSupport.AgtLicenseAccessCProductId_definst, Interop.AgtLicenseAccess._CProductId).IsCellModuleLicensed() _
+            Or CType(UpgradeSupport.AgtLicenseAccessCProductId_definst, Interop.AgtLicenseAccess._CProductId).IsMolecularModuleLicensed())
     End Function
 
     Public Enum enumInstConfigError

@@ -12,7 +12,7 @@ Namespace Interfaces
     Property ConnectionHandle() As Integer
     <DispId(1745027090)> Property Port() As Integer
     <DispId(1745027089)> Property LastClickedTab() As Integer
-    <DispId(1745027087)> Property IAssayPtr() As <MarshalAs(UnmanagedType.Interface)> Interop.TallalorAssayManagement.IAssay
+    <DispId(1745027087)> Property IAssayPtr() As <MarshalAs(UnmanagedType.Interface)> Interop.AgtAssayManagement.Assay
     <DispId(1745027085)> Property AssayFile() As <MarshalAs(UnmanagedType.BStr)> String
     <DispId(1745027084)> Property DataFile() As <MarshalAs(UnmanagedType.BStr)> String
     <DispId(1745027083)> Property DownloadedFW() As <MarshalAs(UnmanagedType.BStr)> String
