@@ -5,12 +5,12 @@ Imports System.IO
 Imports System.Runtime.InteropServices
 Imports Interop.msxml4
 Imports Interop.LtXmlComLib4
-Imports Interop.TallalorUIFramework
-Imports Interop.TallalorLogObject
-Imports Interop.TallalorReportManager
+Imports Interop.AgtUIFramework
+Imports Interop.AgtLogObject
+Imports Interop.AgtReportManager
 Imports Interop.SystemDataAccess
 Imports VB = Microsoft.VisualBasic
-Imports Interop.TallalorDiagDCCont
+Imports Interop.AgtDiagDCCont
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 Imports System.Runtime.CompilerServices
 
@@ -20,11 +20,11 @@ Imports System.Runtime.CompilerServices
 ''' must run before any callback, since they all read mCValidFileInfo or the bag.
 ''' </summary>
 Friend Class CReporting
-    Implements ITallalorReporterCallBack
+    Implements IAgtReporterCallBack
     Implements IDisposable
-    Private mifcTallalorUIContainer As ITallalorUIContainer
-    Private mifcTallalorAppContext As ITallalorAppContext
-    Private mifcTallalorUIFWInteraction As ITallalorUIFWInteraction
+    Private mifcTallalorUIContainer As IAgtUIContainer
+    Private mifcTallalorAppContext As IAgtAppContext
+    Private mifcTallalorUIFWInteraction As IAgtUIFWInteraction
     Private mifcTallalorLogObject As IEventLog
     Private mCValidFileInfo As CValidFileInfo
     Private m_tvNodes As DevExpress.XtraTreeList.TreeList
@@ -46,9 +46,9 @@ Friend Class CReporting
 
     Public Overloads Sub Init(ByVal clsValidFileInfo As CValidFileInfo, _
                               ByVal tvNodes As DevExpress.XtraTreeList.TreeList, _
-                              ByVal ifcTallalorUIContainer As ITallalorUIContainer, _
-                              ByVal ifcTallalorApContext As ITallalorAppContext, _
-                              ByVal ifcTallalorUIFWInteraction As ITallalorUIFWInteraction)
+                              ByVal ifcTallalorUIContainer As IAgtUIContainer, _
+                              ByVal ifcTallalorApContext As IAgtAppContext, _
+                              ByVal ifcTallalorUIFWInteraction As IAgtUIFWInteraction)
         Dim intIQSW As Integer
         Dim intIQHW As Integer
         Dim intOQSW As Integer
@@ -243,17 +243,22 @@ Friend Class CReporting
 
     End Sub
 
-    Private Function GetDiagDC() As Object Implements ITallalorReporterCallBack.GetDC
+    ''' <summary>A verification report has no chip tests.</summary>
+    Private Function GetTests(ByRef objVarTestArray As Array) As Integer Implements IAgtReporterCallBack.GetTests
+        Return -1
+    End Function
+
+    Private Function GetDiagDC() As Object Implements IAgtReporterCallBack.GetDC
         Return mCValidFileInfo.DiagDC
     End Function
 
-    Private Sub LogEvent(ByVal strDescription As String, Optional ByVal intLogType As Short = 0) Implements ITallalorReporterCallBack.LogEvent
+    Private Sub LogEvent(ByVal strDescription As String, Optional ByVal intLogType As Short = 0) Implements IAgtReporterCallBack.LogEvent
     End Sub
 
     ''' <summary>
     ''' Hands out the bag that Init built. Before Init it is Nothing.
     ''' </summary>
-    Private ReadOnly Property ITallalorReporterCallBack_ReadProperties() As VBRUN.PropertyBag Implements ITallalorReporterCallBack.ReadProperties
+    Private ReadOnly Property ITallalorReporterCallBack_ReadProperties() As VBRUN.PropertyBag Implements IAgtReporterCallBack.ReadProperties
         Get
             ITallalorReporterCallBack_ReadProperties = mobjProperties
         End Get
@@ -263,7 +268,7 @@ Friend Class CReporting
     ''' Marks a report as started so that ReportEnd will close it. Errors are shown, not passed back
     ''' to the engine.
     ''' </summary>
-    Private Sub ReportStart() Implements ITallalorReporterCallBack.ReportStart
+    Private Sub ReportStart() Implements IAgtReporterCallBack.ReportStart
         Const ProcName As String = "OnReportStarted"
 
         Try
@@ -277,7 +282,7 @@ Friend Class CReporting
         End Try
     End Sub
 
-    Private Sub ReportEnd() Implements ITallalorReporterCallBack.ReportEnd
+    Private Sub ReportEnd() Implements IAgtReporterCallBack.ReportEnd
 
         Const ProcName As String = "OnReportEnded"
         Dim strDescription As String
@@ -296,7 +301,7 @@ Friend Class CReporting
 
             'Log a readable string to Service Log
             strDescription = "Verification file " & mCValidFileInfo.FileName & " printed."
-            mifcTallalorLogObject.AddLogItem(strDescription, , , "Verification Context", EventType.eLogInformation, _
+            mifcTallalorLogObject.AddLogItem(strDescription, , , "Verification Context", EventType.EventType_Information, _
                 Source.CliFramework, Category.eLogVerification, SubCategory.None)
 
         Catch ex As Exception
@@ -310,7 +315,7 @@ Friend Class CReporting
     ''' </summary>
     Private Function GetImages(ByVal eImageType As enumUIComponentImageType, _
                        ByRef objVarImageArray As Array, _
-                       ByVal blnAsInGridMode As Boolean) As Boolean Implements ITallalorReporterCallBack.GetImages
+                       ByVal blnAsInGridMode As Boolean) As Boolean Implements IAgtReporterCallBack.GetImages
         Dim objVariantImageArray As Array
         Dim objOldVariantImageArray() As Object
         Dim i As Integer
@@ -346,13 +351,13 @@ Friend Class CReporting
 
     End Function
 
-    Private Function ITallalorReporterCallBack_GetSamplesRun(ByRef bSamplesRun As Array) As Short Implements ITallalorReporterCallBack.GetSamplesRun
+    Private Function ITallalorReporterCallBack_GetSamplesRun(ByRef bSamplesRun As Array) As Short Implements IAgtReporterCallBack.GetSamplesRun
         'No report TED exist will call this method
     End Function
 
     Private Function GetTables(ByVal eTableType As enumUIComponentTableType, _
                        ByRef objVarTableArray As Array, _
-                       Optional ByRef bExcludeMarker As Boolean = False) As Boolean Implements ITallalorReporterCallBack.GetTables
+                       Optional ByRef bExcludeMarker As Boolean = False) As Boolean Implements IAgtReporterCallBack.GetTables
 
         'Note no Array parameter directly supported in this delegate.  So this structure is a means
         ' of passing these while still passing a single entry point in the infrastructure.
@@ -366,7 +371,7 @@ Friend Class CReporting
             Dim objOldVariantTableArray() As Object
             Dim i As Integer
 
-            iSummaryInfoTable(1) = TallalorVespucciEventTypes.eUIFW_EVENT_GET_TABLE_FOR_PRINT
+            iSummaryInfoTable(1) = AgtVespucciEventTypes.eUIFW_EVENT_GET_TABLE_FOR_PRINT
             ReDim objOldVariantTableArray(UBound(objVarTableArray))
 
             For i = 0 To UBound(objVarTableArray)
@@ -395,7 +400,7 @@ Friend Class CReporting
                     objVariantTableArray(1) = VB6.CopyArray(objOldVariantTableArray)
                     ' The log table is filled by another UI component, not here. It receives the
                     ' event code array and the extended data array, both one-based.
-                    mifcTallalorUIContainer.InvokeUIComp("TallalorUICompValidResults.TallalorUICompValidLog", iSummaryInfoTable, objVariantTableArray)
+                    mifcTallalorUIContainer.InvokeUIComp("AgtUICompValidResults.AgtUICompValidLog", iSummaryInfoTable, objVariantTableArray)
                 Case Else
                     Codesite.TraceError("Invalid table type in GetTables()")
                     Return False
@@ -411,7 +416,7 @@ Friend Class CReporting
 
     End Function
 
-    Private Function GetValue(ByVal strAccessString As String) As Object Implements ITallalorReporterCallBack.GetValue
+    Private Function GetValue(ByVal strAccessString As String) As Object Implements IAgtReporterCallBack.GetValue
         'This function will be called with a command in AccessString like VALUE. The AccessString will be like value[*HRULE]
         ' This function will get the data from the data model and change the format to "0.00" or use "-" respectively.
         'The "-" is for the HRULE command.
@@ -438,7 +443,7 @@ Friend Class CReporting
         End Try
     End Function
 
-    Private Sub ProgressTask(ByVal Value As Integer, ByVal Max As Integer) Implements ITallalorReporterCallBack.ProgressTask
+    Private Sub ProgressTask(ByVal Value As Integer, ByVal Max As Integer) Implements IAgtReporterCallBack.ProgressTask
         Try
             With mifcTallalorUIFWInteraction
                 .StatusBar.Text = "Printing Report..."
@@ -461,7 +466,7 @@ Friend Class CReporting
 
     End Sub
 
-    Private Shared Function GetValueUsingAccessString(ByVal dc As TallalorVespucciDiagDC, _
+    Private Shared Function GetValueUsingAccessString(ByVal dc As AgtVespucciDiagDC, _
                                ByVal strAccessString As String) As Object
 
         ' this method is called to return data directly from the data model by
@@ -470,7 +475,7 @@ Friend Class CReporting
         Try
             ' An access-string failure is shown here and yields Nothing, which GetValue returns
             ' unformatted.
-            GetValueUsingAccessString = dc.TallalorDataAccess.Get(strAccessString)
+            GetValueUsingAccessString = dc.AgtDataAccess.Get(strAccessString)
         Catch ex As Exception
             ShowError(ex)
             Return Nothing
@@ -1201,7 +1206,7 @@ Friend Class CReporting
     ''' </summary>
     Private Function GetSignalImage(ByVal ifcTest As ITest, ByVal lngExecutionNo As Integer, ByVal lngWidth As Integer, ByVal lngHeight As Integer) As Drawing.Image
         Dim frmSignals As frmSignals
-        Dim ifcGraph As Interop.TallalorGraphInterface.ITallalorGraph
+        Dim ifcGraph As Interop.AgtGraphInterface.IAgtGraph
         Dim strImageFilename As String
         Dim ifcResult As IResult
         Dim ifcSignals As ISignals

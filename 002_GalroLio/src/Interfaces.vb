@@ -6,7 +6,7 @@ Partial Public Class Interfaces
 	<ClassInterfaceAttribute(ClassInterfaceType.None), _
 	 TypeLibType(TypeLibTypeFlags.FHidden)> _
 	 Public NotInheritable Class __ctrlValidation_SinkHelper
-		Inherits Interfaces.__ctrlValidation
+		Implements Interfaces.__ctrlValidation
 
 		Friend Sub New()
 		End Sub

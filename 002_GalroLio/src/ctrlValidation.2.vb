@@ -14,7 +14,7 @@ Partial Public NotInheritable Class ctrlValidation
     'in case of an instrument run this flag is used from stopping the run
     'Preview XML and XSL as strings
 
-    Private Sub mclsFileOpenDlg_OnFileChange(ByVal strNewFileName As String)
+    Private Sub mclsFileOpenDlg_OnFileChange(ByVal strNewFileName As String) Handles mclsFileOpenDlg.OnFileChange
 
         Dim objXMLDoc As MSXML4.DOMDocument40
         Dim objNode As MSXML4.IXMLDOMNode
@@ -146,7 +146,7 @@ Partial Public NotInheritable Class ctrlValidation
                 ' Only the current file's run state is checked, so a leave request is refused only
                 ' while that file is running.
                 If mcollOpenFiles.Item(mlngCurrentFileID).IsRunning = True Then
-                    System.Windows.Forms.MessageBox.Show("Run is going on hence cannot leave the context.", "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    MessageBox.Show("Run is going on hence cannot leave the context.", "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     blnCancel = True
                     Exit Sub
                 End If
@@ -309,7 +309,7 @@ Partial Public NotInheritable Class ctrlValidation
     End Sub
 
 
-    Private Sub m_clsFSProvider_SetFeatures(ByVal pFSAccess As RSManager.IFSAccess)
+    Private Sub m_clsFSProvider_SetFeatures(ByVal pFSAccess As RSManager.IFSAccess) Handles m_clsFSProvider.SetFeatures
 
         Dim znet_ArgumentsNode_SelectionChange() As Object
 

@@ -122,15 +122,15 @@ Partial Public NotInheritable Class ctrlValidation
         For Each theTest In clsAgtVespucciDiagDC.TestSet.Tests
             'Find the categories that have tests
             Select Case theTest.AssayClass
-                Case AgtDiagDCCont.AssayClassType_Constants.AGT_DNACLASS
+                Case AgtDiagDCCont.AssayClassType_Constants.atDNA
                     blnHasElectrophoresisDNA = True
-                Case AgtDiagDCCont.AssayClassType_Constants.AGT_RNACLASS
+                Case AgtDiagDCCont.AssayClassType_Constants.atRNA
                     blnHasElectrophoresisRNA = True
-                Case AgtDiagDCCont.AssayClassType_Constants.AGT_PROTEINCLASS
+                Case AgtDiagDCCont.AssayClassType_Constants.atProtein
                     blnHasElectrophoresisProtein = True
-                Case AgtDiagDCCont.AssayClassType_Constants.AGT_FLOWCYTOMETRYCLASS
+                Case AgtDiagDCCont.AssayClassType_Constants.atLabelChip
                     blnHasFlowCytometry = True
-                Case AgtDiagDCCont.AssayClassType_Constants.AGT_CARDIOVASCULARCLASS
+                Case AgtDiagDCCont.AssayClassType_Constants.atMdx
                     blnHasSRD = True
             End Select
         Next
@@ -211,33 +211,33 @@ Partial Public NotInheritable Class ctrlValidation
 
                     'The results for each test are added to the verification trees
                     Select Case theTest.Qualification
-                        Case AgtDiagDCCont.QualificationType_Constants.AGT_QUALIFSUCCESS_VERIFIED
+                        Case AgtDiagDCCont.QualificationType_Constants.ctQualIQSW
                             blnNoVerifiedTest = False
                             theTmpNode = FindNode(treValidationContext, theVerifiedNode.GetKey & "/0")
-                        Case AgtDiagDCCont.QualificationType_Constants.AGT_QUALIFFAILED_NOTVERIFIED
+                        Case AgtDiagDCCont.QualificationType_Constants.ctQualIQHW
                             blnNoNotVerifiedTest = False
                             theTmpNode = FindNode(treValidationContext, thePartOKTestNode.GetKey & "/0")
-                        Case AgtDiagDCCont.QualificationType_Constants.AGT_QUALIFFAILED_VALIDATED
+                        Case AgtDiagDCCont.QualificationType_Constants.ctQualOQSW
                             blnNoValidatedTest = False
                             Select Case theTest.AssayClass
-                                Case AgtDiagDCCont.AssayClassType_Constants.AGT_CARDIOVASCULARCLASS
+                                Case AgtDiagDCCont.AssayClassType_Constants.atMdx
                                     blnNoSRDTest = False
                                     theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/05")
-                                Case AgtDiagDCCont.AssayClassType_Constants.AGT_FLOWCYTOMETRYCLASS
+                                Case AgtDiagDCCont.AssayClassType_Constants.atLabelChip
                                     blnNoFCTest = False
                                     theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/04")
-                                Case AgtDiagDCCont.AssayClassType_Constants.AGT_DNACLASS
+                                Case AgtDiagDCCont.AssayClassType_Constants.atDNA
                                     blnNoDNATest = False
                                     theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/00")
-                                Case AgtDiagDCCont.AssayClassType_Constants.AGT_PROTEINCLASS
+                                Case AgtDiagDCCont.AssayClassType_Constants.atProtein
                                     blnNoProteinTest = False
                                     theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/02")
-                                Case AgtDiagDCCont.AssayClassType_Constants.AGT_RNACLASS
+                                Case AgtDiagDCCont.AssayClassType_Constants.atRNA
                                     blnNoRNATest = False
                                     theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/01")
-                                Case AgtDiagDCCont.AssayClassType_Constants.AGT_SMALLRNACLASS
+                                Case AgtDiagDCCont.AssayClassType_Constants.atOther
                                     theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/03")
-                                Case AgtDiagDCCont.AssayClassType_Constants.AGT_NONECLASS
+                                Case AgtDiagDCCont.AssayClassType_Constants.atUndefined
                                     theTmpNode = Nothing
                                     ' Tests with no assay class go straight under the computer
                                     ' node, keyed by test ID. theTmpNode stays Nothing so the
@@ -246,10 +246,10 @@ Partial Public NotInheritable Class ctrlValidation
                                     theChildNode.Tag = theTest.ID
                                     Me.UpdateTestResultInTree(theChildNode, theTest.Status, NodeImageType.imgNoTestSelected, False)
                             End Select
-                        Case AgtDiagDCCont.QualificationType_Constants.AGT_QUALIFFAILED_NOTVALIDATED
+                        Case AgtDiagDCCont.QualificationType_Constants.ctQualOQHW
                             blnNoNotValidatedTest = False
                             theTmpNode = FindNode(treValidationContext, theNotValidatedNode.GetKey & "/0")
-                        Case AgtDiagDCCont.QualificationType_Constants.AGT_NOQUALIFRESULT
+                        Case AgtDiagDCCont.QualificationType_Constants.QUALIFICATION_TYPE_UNDEFINED
                             theTmpNode = Nothing
                     End Select
 
@@ -325,30 +325,30 @@ Partial Public NotInheritable Class ctrlValidation
 
                 'The tests are added to the verification trees
                 Select Case theTest.Qualification
-                    Case AgtDiagDCCont.QualificationType_Constants.AGT_QUALIFSUCCESS_VERIFIED
+                    Case AgtDiagDCCont.QualificationType_Constants.ctQualIQSW
                         theTmpNode = FindNode(treValidationContext, theVerifiedNode.GetKey & "/0")
-                    Case AgtDiagDCCont.QualificationType_Constants.AGT_QUALIFFAILED_VALIDATED
+                    Case AgtDiagDCCont.QualificationType_Constants.ctQualOQSW
                         Select Case theTest.AssayClass
-                            Case AgtDiagDCCont.AssayClassType_Constants.AGT_CARDIOVASCULARCLASS
+                            Case AgtDiagDCCont.AssayClassType_Constants.atMdx
                                 theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/05")
-                            Case AgtDiagDCCont.AssayClassType_Constants.AGT_FLOWCYTOMETRYCLASS
+                            Case AgtDiagDCCont.AssayClassType_Constants.atLabelChip
                                 theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/04")
-                            Case AgtDiagDCCont.AssayClassType_Constants.AGT_DNACLASS
+                            Case AgtDiagDCCont.AssayClassType_Constants.atDNA
                                 theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/00")
-                            Case AgtDiagDCCont.AssayClassType_Constants.AGT_PROTEINCLASS
+                            Case AgtDiagDCCont.AssayClassType_Constants.atProtein
                                 theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/02")
-                            Case AgtDiagDCCont.AssayClassType_Constants.AGT_RNACLASS
+                            Case AgtDiagDCCont.AssayClassType_Constants.atRNA
                                 theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/01")
-                            Case AgtDiagDCCont.AssayClassType_Constants.AGT_SMALLRNACLASS
+                            Case AgtDiagDCCont.AssayClassType_Constants.atOther
                                 theTmpNode = FindNode(treValidationContext, theValidatedNode.GetKey & "/0/03")
-                            Case AgtDiagDCCont.AssayClassType_Constants.AGT_NONECLASS
+                            Case AgtDiagDCCont.AssayClassType_Constants.atUndefined
                                 theTmpNode = Nothing
                                 theChildNode = Me.AddAtFirstPosition(FindNode(treValidationContext, theValidatedNode.GetKey & "/0"), theValidatedNode.GetKey & "/0/" & CStr(theTest.ID), theTest.NiceName)
                                 theChildNode.Tag = theTest.ID
                                 theChildNode.SetImageIndices(2)
                         End Select
 
-                    Case AgtDiagDCCont.QualificationType_Constants.AGT_NOQUALIFRESULT
+                    Case AgtDiagDCCont.QualificationType_Constants.QUALIFICATION_TYPE_UNDEFINED
                         theTmpNode = Nothing
                 End Select
 
@@ -504,7 +504,7 @@ Partial Public NotInheritable Class ctrlValidation
     '*
     '*  Create:      March 2009
     '******************************************************************************************************
-    Private Shared Function GetArrayBound(ByRef arrVariant As Object) As Short
+    Friend Shared Function GetArrayBound(ByRef arrVariant As Object) As Short
 
         ' Any error, such as arrVariant holding no array, returns -1. That is the same value
         ' UBound gives for an empty array, so callers can treat -1 as having no elements.

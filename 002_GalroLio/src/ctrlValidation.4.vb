@@ -467,11 +467,11 @@ Partial Public NotInheritable Class ctrlValidation
                     ' qualification tests under the selected child of "Root/<id>/1/1". Undefined
                     ' tests get no node.
                     Select Case itestLoop.Qualification()
-                        Case Interop.AgtDiagDCCont.QualificationType_Constants.QUALIFICATION_TYPE_CONFIGURATION
+                        Case Interop.AgtDiagDCCont.QualificationType_Constants.ctQualIQHW
                             ' Instrument configuration or cartridge configuration
                             bIsFilterSatisfied = FilterSatisfied(itestLoop)
                             nodeToAdd = nodeTestLevel
-                        Case Interop.AgtDiagDCCont.QualificationType_Constants.QUALIFICATION_TYPE_QUALIFICATION
+                        Case Interop.AgtDiagDCCont.QualificationType_Constants.ctQualOQHW
                             ' Instrument qualification or cartridge qualification
                             bIsFilterSatisfied = FilterSatisfied(itestLoop)
                             nodeToAdd = nodeTestSubLevelCfg
@@ -503,10 +503,10 @@ Partial Public NotInheritable Class ctrlValidation
                 Next
 
                 ' Update selection images of the tree
-                UpdateTestSelectionInTree(nodeTestLevel, Interop.AgtDiagDCCont.QualificationType_Constants.QUALIFICATION_TYPE_CONFIGURATION)
+                UpdateTestSelectionInTree(nodeTestLevel, Interop.AgtDiagDCCont.QualificationType_Constants.ctQualIQHW)
                 ' Both selected combination nodes are passed in only after their tests are added,
                 ' since each one's image is derived from its children.
-                UpdateTestSelectionInTree(nodeTestSubLevelCfg, Interop.AgtDiagDCCont.QualificationType_Constants.QUALIFICATION_TYPE_QUALIFICATION)
+                UpdateTestSelectionInTree(nodeTestSubLevelCfg, Interop.AgtDiagDCCont.QualificationType_Constants.ctQualOQHW)
 
             End If
 
@@ -948,7 +948,7 @@ Partial Public NotInheritable Class ctrlValidation
 
     End Sub
 
-    Private Sub UpdateTestResultInTree(ByVal testNode As DevExpress.XtraTreeList.Nodes.TreeListNode, Optional ByVal eTestStatus As Interop.AgtDiagDCCont.TestStatus_Constants = Interop.AgtDiagDCCont.TestStatus_Constants.TEST_STATUS_NOTEXECUTED, Optional ByRef eTestStatusImage As NodeImageType = NodeImageType.imgNoTestSelected, Optional ByVal blnRunning As Boolean = False)
+    Private Sub UpdateTestResultInTree(ByVal testNode As DevExpress.XtraTreeList.Nodes.TreeListNode, Optional ByVal eTestStatus As Interop.AgtDiagDCCont.TestStatus_Constants = Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusNotRun, Optional ByRef eTestStatusImage As NodeImageType = NodeImageType.imgNoTestSelected, Optional ByVal blnRunning As Boolean = False)
         ' eTestStatusImage [in/out]. Specifies to which image (and test status) the given test node should be set, depending on 
         ' its acutal test result. 
         ' When "eTestStatus" is requested, it equals to the Test Result of the Validation Test, 
@@ -959,7 +959,7 @@ Partial Public NotInheritable Class ctrlValidation
             ' eTestStatusImage is ByRef, so the chosen image is returned to the caller. A status
             ' not listed keeps the caller's value, imgNoTestSelected by default, as the node
             ' image. A verified test shows imgRunPending while blnRunning is True.
-            Case Interop.AgtDiagDCCont.TestStatus_Constants.TEST_STATUS_EXECUTED_VERIFIED
+            Case Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusPassed
                 ' All measurements in Pass
                 ' Set the test result image according to test state (if it is in progress or already finished)
                 If blnRunning Then

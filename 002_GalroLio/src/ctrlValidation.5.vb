@@ -59,7 +59,7 @@ Partial Public NotInheritable Class ctrlValidation
     Private Sub OnStartValidationRun()
         Dim objIDs() As Object
         Dim objValidFileInfo As CValidFileInfo
-        Dim arrIDs As Array
+        Dim arrIDs() As Object
 
 
         objValidFileInfo = mcollOpenFiles.Item(mlngCurrentFileID)
@@ -94,6 +94,7 @@ Partial Public NotInheritable Class ctrlValidation
 
                 Dim objRootNode As DevExpress.XtraTreeList.Nodes.TreeListNode = FindNode(CType(treValidationContext, DevExpress.XtraTreeList.TreeList), "Root/" & CStr(mlngCurrentFileID) & "/0")
                 UpdateTestNodesWRTRun(objRootNode, True)
+                mclsDiagnose.DiagDC = objValidFileInfo.DiagDC
                 ' A connection entry of -1 means no instrument connection, so only the software
                 ' diagnosis runs and no connection events are sent.
                 If marrInstruConn(mintSelectedInstruNo) = -1 Then
@@ -160,12 +161,12 @@ Partial Public NotInheritable Class ctrlValidation
             If m_blnRunAborted = True Then Exit Sub
 
             If m_blnInstrunetOfflineDuringRun Then
-                System.Windows.Forms.MessageBox.Show("Verification run aborted due to connection termination. Verification file will no longer be active." & ControlChars.CrLf & "All results up to the last run will be saved as a read only file.", "2100 Expert", Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show("Verification run aborted due to connection termination. Verification file will no longer be active." & ControlChars.CrLf & "All results up to the last run will be saved as a read only file.", "2100 Expert", Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Information)
                 mifcAgtUIFWInteraction.ContextBar.SetEventState(Interop.AgtUIFramework.AgtEventLevel.AGTEVENT_INFO, "Verification Run Aborted.", "Verification Run Aborted.")
                 mifcAgtUIFWInteraction.StatusBar.Text = "Verification Run Aborted."
                 m_blnDisplayedOpenInReadOnlyMsgbox = True
             Else
-                System.Windows.Forms.MessageBox.Show("Verification Run Complete.", "2100 Expert", Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show("Verification Run Complete.", "2100 Expert", Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Information)
                 mifcAgtUIFWInteraction.ContextBar.SetEventState(Interop.AgtUIFramework.AgtEventLevel.AGTEVENT_INFO, "Verification Run Complete.", "Verification Run Complete.")
                 mifcAgtUIFWInteraction.StatusBar.Text = "Verification Run Complete."
             End If
@@ -195,7 +196,7 @@ Partial Public NotInheritable Class ctrlValidation
 
             If Not SaveFile(objValFileInfo.FileName, True) Then
                 Codesite.TraceError("Unable to save test results into file: " & CStr(mcollOpenFiles.Item(mlngCurrentFileID).FileName))
-                System.Windows.Forms.MessageBox.Show("Unable to save test results into file: " & CStr(mcollOpenFiles.Item(mlngCurrentFileID).FileName), "2100 Expert", Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show("Unable to save test results into file: " & CStr(mcollOpenFiles.Item(mlngCurrentFileID).FileName), "2100 Expert", Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
 
             mifcAgtUIFWInteraction.ProgressBar.Value = 0
@@ -216,7 +217,7 @@ Partial Public NotInheritable Class ctrlValidation
                 ifcDAQInstrument = m_clsDAQ
                 ifcDAQInstrument.ResetRunState(marrInstruConn(mintSelectedInstruNo))
                 ifcDAQInstrument = Nothing
-                Dim arrIDs As Array
+                Dim arrIDs() As Object
                 ReDim arrIDs(0)
                 arrIDs(0) = marrInstruConn(mintSelectedInstruNo)
                 ' Event 2021 is sent with the same connection ID that event 2020 carried when the
@@ -385,7 +386,7 @@ Partial Public NotInheritable Class ctrlValidation
             ' run at least once, is not the AIO loopback test, and ends in a status other than
             ' NotRun, Warning, Passed or Skipped. If no test matches, the instrument counts as
             ' passed.
-            If CType(ifcTest, Interop.AgtDiagDCCont.ITest).Qualification() = Interop.AgtDiagDCCont.QualificationType_Constants.agtTraceQualification _
+            If CType(ifcTest, Interop.AgtDiagDCCont.ITest).Qualification() = Interop.AgtDiagDCCont.QualificationType_Constants.ctQualOQHW _
                     And FilterSatisfied(ifcTest) Then
                 If CType(ifcTest, Interop.AgtDiagDCCont.ITest).NumberOfExecutions > 0 Then
                     If CType(ifcTest, Interop.AgtDiagDCCont.ITest).ID <> Interop.AgtDiagDCCont.DiagnoseLibID.AIO_LOOPBACK_TEST_ID Then

@@ -56,7 +56,7 @@ Partial Public NotInheritable Class ctrlValidation
     ''' </summary>
     Private Sub mclsDiagnose_StartTest(ByVal ifcTest As Interop.AgtDiagDCCont.ITest) Handles mclsDiagnose.StartTest
         Dim objChildNode As TreeListNode
-        Dim ssarraySelection As Array
+        Dim ssarraySelection() As Object
         Dim strAssayKey As String
         Dim strQual As String
 
@@ -73,11 +73,11 @@ Partial Public NotInheritable Class ctrlValidation
             ' IQ_Only and IQ_OQ both show "IQ" and OQ and OQPV both show "OQ". Both, and any value
             ' not listed, leave the chip text empty.
             Select Case ifcTest.Qualification
-                Case QualificationType_Constants.QualificationType_Constants_IQ_Only, QualificationType_Constants.QualificationType_Constants_IQ_OQ
+                Case QualificationType_Constants.ctQualIQSW, QualificationType_Constants.ctQualIQHW
                     strQual = "IQ"
-                Case QualificationType_Constants.QualificationType_Constants_OQ, QualificationType_Constants.QualificationType_Constants_OQPV
+                Case QualificationType_Constants.ctQualOQSW, QualificationType_Constants.ctQualOQHW
                     strQual = "OQ"
-                Case QualificationType_Constants.QualificationType_Constants_Both
+                Case QualificationType_Constants.QUALIFICATION_TYPE_UNDEFINED
                     strQual = ""
             End Select
             mifcAgtUIFWInteraction.ContextBar.SetChipImage(3, strQual, True)
@@ -122,7 +122,7 @@ Partial Public NotInheritable Class ctrlValidation
         Dim objChildNodeIQOQPV, objChildNodeIQOQPVvalue As TreeListNode
         Dim bCanProceed As Boolean = True
         Dim objInstruNodeIQOQPVtest As TreeListNode
-        Dim ssaInstr As Array
+        Dim ssaInstr() As Object
         Dim strFileName As String = ""
 
         If Not Me.SaveFile(strFileName, False) Then Return bCanProceed
@@ -178,7 +178,7 @@ Partial Public NotInheritable Class ctrlValidation
 
 
     Private Sub mclsDiagnose_StartRun() Handles mclsDiagnose.StartRun
-        Dim saUpdate As Array
+        Dim saUpdate() As Object
         Try
             ' Reset at the start of every run, so an abort in an earlier run does not carry over.
             m_blnRunAborted = False
@@ -375,7 +375,7 @@ Partial Public NotInheritable Class ctrlValidation
 
 
     Private Sub RemoveValidationFile(ByVal lngFileID As Integer)
-        Dim ssarraySelection As Array
+        Dim ssarraySelection() As Object
 
 
         ' The entry must stay in mcollOpenFiles until its FileName has been sent with update 1008,
@@ -441,7 +441,7 @@ Partial Public NotInheritable Class ctrlValidation
         Dim assayClass As AssayClassType_Constants
         Dim eNewQual As QualificationType_Constants
         Dim nodQualRoot As TreeListNode
-        Dim objArrActiveProp As Array
+        Dim objArrActiveProp() As Object
 
         strProgID = ""
 
@@ -680,7 +680,7 @@ Partial Public NotInheritable Class ctrlValidation
     ''' </summary>
     Private Sub OnSampleChange(ByVal ifcTest As Interop.AgtDiagDCCont.ITest)
         Dim objChildNode As TreeListNode
-        Dim objCurrentRes As Array
+        Dim objCurrentRes() As Object
 
         If ifcTest Is Nothing Then Exit Sub
 

@@ -1,11 +1,11 @@
-Imports AgtDialogManager.DialogConstants
-Imports AgtAuditTrailUtilsLib
-Imports AgtDiagDCCont
-Imports AgtFileOpenDialog
-Imports AgtGraphInterface
-Imports AgtDataContainer
-Imports AgtReportManager
-Imports AgtFSProviderUtils
+Imports Interop.AgtDialogManager.DialogConstants
+Imports Interop.ObvaLin
+Imports Interop.AgtDiagDCCont
+Imports Interop.AgtFileOpenDialog
+Imports Interop.AgtGraphInterface
+Imports Interop.AgtDataContainer
+Imports Interop.AgtReportManager
+Imports Interop.AgtFSProviderUtils
 Imports Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Public NotInheritable Class ctrlValidation
@@ -97,22 +97,22 @@ ErrHandler:
             'No focused node
         Else
             vntKeyParts = Split(nod.GetKey(), "/")
-            lngQualification = QualificationType_Constants.QL_None
+            lngQualification = QualificationType_Constants.QUALIFICATION_TYPE_UNDEFINED
             ' Keys with fewer than four parts yield QL_None.
             If GetArrayBound(vntKeyParts) >= 3 Then
                 If vntKeyParts(2) = CStr(0) _
                         Then   'OQ = root or Root or CartNode or CartOrganiserNode
 
-                    If vntKeyParts(3) = CStr(QualificationType_Constants.QL_None) Then 'root
-                        lngQualification = QualificationType_Constants.QL_OQ
+                    If vntKeyParts(3) = CStr(QualificationType_Constants.QUALIFICATION_TYPE_UNDEFINED) Then 'root
+                        lngQualification = QualificationType_Constants.ctQualIQSW
                     Else 'cartNode or CartOrganiserNode, none of the two contain informations
-                        lngQualification = QualificationType_Constants.QL_IQ
+                        lngQualification = QualificationType_Constants.ctQualIQHW
                     End If
                 Else
-                    If vntKeyParts(3) = CStr(QualificationType_Constants.QL_None) Then
-                        lngQualification = QualificationType_Constants.QL_AQ
+                    If vntKeyParts(3) = CStr(QualificationType_Constants.QUALIFICATION_TYPE_UNDEFINED) Then
+                        lngQualification = QualificationType_Constants.ctQualOQSW
                     Else
-                        lngQualification = QualificationType_Constants.QL_PQ
+                        lngQualification = QualificationType_Constants.ctQualOQHW
                     End If
 
                 End If
@@ -131,16 +131,16 @@ ErrHandler:
         Dim KeyPrefix As String = ""
 
         Select Case lngQualification
-            Case QualificationType_Constants.QL_OQ
+            Case QualificationType_Constants.ctQualIQSW
                 KeyPrefix = "Root/" & CStr(mlngCurrentFileID) & "/" & CStr(0) & "/" & CStr(0) & "/0"
-            Case QualificationType_Constants.QL_IQ
+            Case QualificationType_Constants.ctQualIQHW
                 ' With no instrument-cartridge combination selected (index -1), IQ and PQ return
                 ' an empty string, not Nothing.
                 If miSelInstruCartCombiIndex > -1 Then
                     KeyPrefix = "Root/" & CStr(mlngCurrentFileID) & "/" & CStr(0) & "/" & CStr(1) _
                                 & "/" & CStr(miSelInstruCartCombiIndex)
                 End If
-            Case QualificationType_Constants.QL_AQ
+            Case QualificationType_Constants.ctQualOQSW
 
                 Dim strKeyBase As String
                 strKeyBase = "Root/" & CStr(mlngCurrentFileID) & "/" & CStr(1) & "/" & CStr(0) & "/0"
@@ -148,29 +148,29 @@ ErrHandler:
                 ' These two-digit suffixes are what GetAssayClassFromNode reads back from key part
                 ' 5. Change both places together.
                 Select Case lngAssayConstant
-                    Case AssayClassType_Constants.AH_AgtCSC
+                    Case AssayClassType_Constants.atMdx
                         KeyPrefix = strKeyBase & "/05"
-                    Case AssayClassType_Constants.AH_AgtDL
+                    Case AssayClassType_Constants.atLabelChip
                         KeyPrefix = strKeyBase & "/04"
-                    Case AssayClassType_Constants.AH_AgtPl_AmpHAmpAC ' (amplifier harmonics and Ac parameters)
+                    Case AssayClassType_Constants.atDNA ' (amplifier harmonics and Ac parameters)
                         KeyPrefix = strKeyBase & "/00"
-                    Case AssayClassType_Constants.AH_AgtPl_DCDCStab
+                    Case AssayClassType_Constants.atProtein
                         KeyPrefix = strKeyBase & "/02"
-                    Case AssayClassType_Constants.AH_AgtPl_HFAbsSens
+                    Case AssayClassType_Constants.atOther
                         KeyPrefix = strKeyBase & "/03"
-                    Case AssayClassType_Constants.AH_AgtPl_HFConstZ
+                    Case AssayClassType_Constants.atRNA
                         KeyPrefix = strKeyBase & "/01"
-                    Case AssayClassType_Constants.AC_None
+                    Case AssayClassType_Constants.atUndefined
                         KeyPrefix = strKeyBase
                 End Select
-            Case QualificationType_Constants.QL_PQ
+            Case QualificationType_Constants.ctQualOQHW
                 If miSelInstruCartCombiIndex > -1 Then
                     KeyPrefix = "Root/" & CStr(mlngCurrentFileID) & "/" & CStr(1) & "/" & CStr(1) _
                                 & "/" & CStr(miSelInstruCartCombiIndex)
                 End If
             ' QL_None jumps past the assignment, so the result is Nothing. Any other unlisted
             ' qualification returns an empty string.
-            Case QualificationType_Constants.QL_None
+            Case QualificationType_Constants.QUALIFICATION_TYPE_UNDEFINED
                 Codesite.TraceError("Invalid Qualification")
                 GoTo NextStep
         End Select
@@ -528,24 +528,26 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
             'No focused node
         Else
             Dim strKey As String
-            If Not GetQualificationFromNode(nod) = QualificationType_Constants.QL_AQ Then
+            If Not GetQualificationFromNode(nod) = QualificationType_Constants.ctQualOQSW Then
                 GoTo nextStep
             End If
             strKey = nod.GetKey()
 10:         Dim vntKeyParts() As String
             vntKeyParts = Split(strKey, "/")
-            lngAssayClass = AssayClassType_Constants.AC_None
+            lngAssayClass = AssayClassType_Constants.atUndefined
 15:         If GetArrayBound(vntKeyParts) >= 5 Then
 16:             If vntKeyParts(5) = "00" Then
-                    lngAssayClass = AssayClassType_Constants.AH_AgtPl_AmpHAmpAC
+                    lngAssayClass = AssayClassType_Constants.atDNA
                 ElseIf vntKeyParts(5) = "01" Then
-                    lngAssayClass = AssayClassType_Constants.AH_AgtPl_HFConstZ
+                    lngAssayClass = AssayClassType_Constants.atRNA
                 ElseIf vntKeyParts(5) = "02" Then
-                    lngAssayClass = AssayClassType_Constants.AH_AgtPl_DCDCStab
+                    lngAssayClass = AssayClassType_Constants.atProtein
+                ElseIf vntKeyParts(5) = "03" Then
+                    lngAssayClass = AssayClassType_Constants.atOther
                 ElseIf vntKeyParts(5) = "04" Then
-                    lngAssayClass = AssayClassType_Constants.AH_AgtDL
+                    lngAssayClass = AssayClassType_Constants.atLabelChip
                 ElseIf vntKeyParts(5) = "05" Then
-                    lngAssayClass = AssayClassType_Constants.AH_AgtCSC
+                    lngAssayClass = AssayClassType_Constants.atMdx
                 End If
             End If
 

@@ -180,10 +180,8 @@ Partial Public NotInheritable Class ctrlValidation
                 Dim pInstrumentState As Interop.DataAcqServer.IDAQInstrumentState = m_clsDAQ
                 Dim eRunState As Interop.DataAcqServer.DAQS_RUN_STATE = pInstrumentState.GetRunState(hConn)
 
-                ' And evaluates both sides, so the dictionary lookup runs on every status from the
-                ' selected instrument. A missing mlngCurrentFileID raises KeyNotFoundException
-                ' into ShowError.
-                If eRunState = Interop.DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_STATE_IDLE And Not mcollOpenFiles(mlngCurrentFileID).IsRunning Then
+                ' The check applies only while a file is current and not running.
+                If eRunState = Interop.DataAcqServer.DAQS_RUN_STATE.DAQS_ONLINE AndAlso mcollOpenFiles.ContainsKey(mlngCurrentFileID) AndAlso Not mcollOpenFiles(mlngCurrentFileID).IsRunning Then
                     Dim eCartridgeType As modInstrumentUtils.CARTRIDGE_TYPE = GetCartridgeType(hConn, m_clsDAQ, mifcAppContext.Registry)
                     ' Only warns. The stored m_cartridgeType is not updated here, so the warning
                     ' repeats on each idle status until it is changed elsewhere.
@@ -205,11 +203,11 @@ Partial Public NotInheritable Class ctrlValidation
 
     End Sub
 
-    Private Sub m_clsEDSListener_EDSStopping()
+    Private Sub m_clsEDSListener_EDSStopping() Handles m_clsEDSListener.EDSStopping
         Codesite.TraceError("EDS stopping! Verification context will no longer receive events.")
     End Sub
 
-    Private Sub m_clsEDSListener_LicenseAdded(ByVal varModuleName As Object)
+    Private Sub m_clsEDSListener_LicenseAdded(ByVal varModuleName As Object) Handles m_clsEDSListener.LicenseAdded
         Try
             OnUpdateLicenseAndCartridgeInfo()
 
@@ -222,7 +220,7 @@ Partial Public NotInheritable Class ctrlValidation
 
     End Sub
 
-    Private Sub m_clsEDSListener_LicenseDeleted(ByVal varModuleName As Object)
+    Private Sub m_clsEDSListener_LicenseDeleted(ByVal varModuleName As Object) Handles m_clsEDSListener.LicenseDeleted
 
         Try
             OnUpdateLicenseAndCartridgeInfo()

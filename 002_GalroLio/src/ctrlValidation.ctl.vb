@@ -18,17 +18,17 @@ Imports DevExpress.Utils.Paint
 Partial Public Class ctrlValidation
     Inherits System.Windows.Forms.UserControl
 
-    Implements Interop.TallalorUIFramework.ITallalorUIContext
+    Implements Interop.AgtUIFramework.IAgtUIContext
 
     'implements a 2nd interface to enable the incorporation into the UI framework
-    Private mifcTallalorUIContainer As Interop.TallalorUIFramework.ITallalorUIContainer
-    Private mifcTallalorUIFWInteraction As Interop.TallalorUIFramework.ITallalorUIFWInteraction
+    Private mifcTallalorUIContainer As Interop.AgtUIFramework.IAgtUIContainer
+    Private mifcTallalorUIFWInteraction As Interop.AgtUIFramework.IAgtUIFWInteraction
 
 
 
     'Set when files are opened.
 
-    Private Sub OnTestStatusChanged(ByVal ifcTest As Interop.TallalorDiagDCCont.ITest)
+    Private Sub OnTestStatusChanged(ByVal ifcTest As Interop.AgtDiagDCCont.ITest)
 
         Dim CurrentValidationInfo As CValidFileInfo
 
@@ -110,14 +110,14 @@ Partial Public Class ctrlValidation
         Dim collTests As System.Collections.IEnumerator
         collTests = validFileInfo.DiagDC.TestSet.Tests.GetEnumerator
 
-        Dim itest As Interop.TallalorDiagDCCont.ITest
+        Dim itest As Interop.AgtDiagDCCont.ITest
 
         While collTests.MoveNext
             itest = collTests.Current
             ' Tests with qualification 1 or 3 are reset to status 0 and no longer applied, so they
             ' will not run. Their baseline nodes are removed below.
             If itest.Qualification = 1 Or itest.Qualification = 3 Then
-                itest.Status = 0
+                CObj(itest).Status = 0
                 itest.Apply = False
             End If
         End While
@@ -181,7 +181,7 @@ Partial Public Class ctrlValidation
         UnselectDirtyNodes(validFileInfo.DiagDC)
 
 
-        Dim itest As Interop.TallalorDiagDCCont.ITest
+        Dim itest As Interop.AgtDiagDCCont.ITest
 
         Dim nodNIST As TreeListNode
         Dim nodNIST_System As TreeListNode
@@ -268,38 +268,38 @@ Partial Public Class ctrlValidation
             ' keep their nodes.
             If itest.Results.Count = 0 Then
                 Select Case itest.Qualification
-                    Case Interop.TallalorDiagDCCont.QualificationType_Constants.QualificationType_NIST
+                    Case Interop.AgtDiagDCCont.QualificationType_Constants.ctQualIQHW
                         If Not nodNIST_System Is Nothing Then
                             nod = nodNIST_System.FirstNode
                         End If
-                    Case Interop.TallalorDiagDCCont.QualificationType_Constants.QualificationType_SB
+                    Case Interop.AgtDiagDCCont.QualificationType_Constants.ctQualIQSW
                         If Not nodNIST Is Nothing Then
                             nod = nodNIST.FirstNode
                         End If
-                    Case Interop.TallalorDiagDCCont.QualificationType_Constants.QualificationType_Maintenance
+                    Case Interop.AgtDiagDCCont.QualificationType_Constants.ctQualOQHW
                         If Not nodHWTest_System Is Nothing Then
                             nod = nodHWTest_System.FirstNode
                         End If
-                    Case Interop.TallalorDiagDCCont.QualificationType_Constants.QualificationType_Assay
+                    Case Interop.AgtDiagDCCont.QualificationType_Constants.ctQualOQSW
                         If Not nodHWTest Is Nothing Then
                             ' Each assay class has a fixed child under the HW node: Protein /00,
                             ' Polysaccharide /01, PCR /02, Chemical standard /03, RNA /04, DNA
                             ' /05. AT_None uses the HW node's own children. The matching child
                             ' must exist, because FirstNode is read directly.
                             Select Case itest.AssayClass
-                                Case Interop.TallalorDiagDCCont.AssayClassType_Constants.AT_DNA
+                                Case Interop.AgtDiagDCCont.AssayClassType_Constants.atMdx
                                     nod = FindNode(treValidationContext, GetKey(nodHWTest) & "/05").FirstNode
-                                Case Interop.TallalorDiagDCCont.AssayClassType_Constants.AT_RNA
+                                Case Interop.AgtDiagDCCont.AssayClassType_Constants.atLabelChip
                                     nod = FindNode(treValidationContext, GetKey(nodHWTest) & "/04").FirstNode
-                                Case Interop.TallalorDiagDCCont.AssayClassType_Constants.AT_Protein
+                                Case Interop.AgtDiagDCCont.AssayClassType_Constants.atDNA
                                     nod = FindNode(treValidationContext, GetKey(nodHWTest) & "/00").FirstNode
-                                Case Interop.TallalorDiagDCCont.AssayClassType_Constants.AT_PCR
+                                Case Interop.AgtDiagDCCont.AssayClassType_Constants.atProtein
                                     nod = FindNode(treValidationContext, GetKey(nodHWTest) & "/02").FirstNode
-                                Case Interop.TallalorDiagDCCont.AssayClassType_Constants.AT_Polysaccharide
+                                Case Interop.AgtDiagDCCont.AssayClassType_Constants.atRNA
                                     nod = FindNode(treValidationContext, GetKey(nodHWTest) & "/01").FirstNode
-                                Case Interop.TallalorDiagDCCont.AssayClassType_Constants.AT_ChemicalStandard
+                                Case Interop.AgtDiagDCCont.AssayClassType_Constants.atOther
                                     nod = FindNode(treValidationContext, GetKey(nodHWTest) & "/03").FirstNode
-                                Case Interop.TallalorDiagDCCont.AssayClassType_Constants.AT_None
+                                Case Interop.AgtDiagDCCont.AssayClassType_Constants.atUndefined
                                     nod = nodHWTest.FirstNode
                             End Select
                         End If
@@ -373,7 +373,7 @@ Partial Public Class ctrlValidation
     End Sub
     Private Sub LaunchPageSetupDialog()
 
-        Dim olerep As New Interop.TallalorReportManager.CTallalorReportManagerClass
+        Dim olerep As New Interop.AgtReportManager.CAgtReportManagerClass
 
         Try
             olerep.Initialize(Nothing, mclsAppRegistry)
@@ -381,14 +381,14 @@ Partial Public Class ctrlValidation
             olerep.PageSetup(mifcAppContext.hWnd)
         Finally
             ' The COM object is released even if PageSetup throws.
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(olerep)
+            If System.Runtime.InteropServices.Marshal.IsComObject(olerep) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(olerep)
         End Try
 
     End Sub
 
     Private Sub LaunchPrintDialog()
         Dim reporter As CReporting
-        Dim olerep As Interop.TallalorReportManager.CTallalorReportManager
+        Dim olerep As Interop.AgtReportManager.CAgtReportManager
 
         Dim l_hostIntervalInfo As CValidFileInfo = Nothing
         ' File IDs start at 1, so 0 or less means no file is selected.
@@ -401,9 +401,9 @@ Partial Public Class ctrlValidation
         End If
 
         reporter = New CReporting
-        reporter.Init(l_hostIntervalInfo, treValidationContext, mifcTallalorUIContainer, mifcAppContext, mifcTallalorUIFWInteraction)
+        reporter.Init(l_hostIntervalInfo, treValidationContext, mifcAgtUIContainer, mifcAppContext, mifcAgtUIFWInteraction)
 
-        olerep = New Interop.TallalorReportManager.CTallalorReportManagerClass()
+        olerep = New Interop.AgtReportManager.CAgtReportManagerClass()
 
         Try
             olerep.Initialize(reporter, mclsAppRegistry)
@@ -412,7 +412,7 @@ Partial Public Class ctrlValidation
             ' throws. olerep must not be used afterwards.
             olerep.ShowValidationPrintDialog(mcollOpenFiles(mlngCurrentFileID).FileName)
         Finally
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(olerep)
+            If System.Runtime.InteropServices.Marshal.IsComObject(olerep) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(olerep)
         End Try
 
     End Sub
@@ -521,21 +521,21 @@ Partial Public Class ctrlValidation
 
         mifcAppContext.Log.AddLogItem( _
             strMessage, 0, 0, _
-            "Verification Context", Interop.SystemDataAccess.EventType.evtInfo, Interop.SystemDataAccess.Source.srcApplication, _
-            Interop.SystemDataAccess.Category.catControl, 0, Nothing, Interop.TallalorLogObject.LogBook.lbAdvanced)
+            "Verification Context", Interop.SystemDataAccess.EventType.EventType_Information, Interop.SystemDataAccess.Source.srcApplication, _
+            Interop.SystemDataAccess.Category.catControl, 0, Nothing, Interop.AgtLogObject.LogBook.SystemLogBook)
 
     End Sub
 
-    Private Sub cntlActiveBar_ToolClick(ByVal eventSender As Object, ByVal eventArgs As AxInterop.Actbar2.IActiveBar2Events_ToolClickEvent)
+    Private Sub cntlActiveBar_ToolClick(ByVal eventSender As Object, ByVal eventArgs As AxInterop.Actbar2.IActiveBar2Events_ToolClickEvent) Handles cntlActiveBar.ToolClick
 
         Try
             ' Menu actions are handled only while a file is selected. Errors are shown to the user
             ' rather than passed back to the toolbar.
             If mlngCurrentFileID > 0 Then
                 Select Case eventArgs.tool.Name
-                    Case "TALLALOR_CONTEXT_MENU_ITEM_CLOSE"
+                    Case "AGT_CONTEXT_MENU_ITEM_CLOSE"
                         ProcessFileClose(mlngCurrentFileID, False)
-                    Case "TALLALOR_CONTEXT_MENU_ITEM_PRINT"
+                    Case "AGT_CONTEXT_MENU_ITEM_PRINT"
                         LaunchPrintDialog()
                 End Select
             End If
@@ -545,7 +545,7 @@ Partial Public Class ctrlValidation
 
     End Sub
 
-    Private Function FilterSatisfied(ByVal ifcTest As Interop.TallalorDiagDCCont.ITest) As Boolean
+    Private Function FilterSatisfied(ByVal ifcTest As Interop.AgtDiagDCCont.ITest) As Boolean
 
         Try
             FilterSatisfied = True
@@ -638,18 +638,9 @@ Partial Public Class ctrlValidation
         End If
 
         ' Sent on every call, whether or not an instrument is connected.
-        mifcTallalorUIContainer.SendEventToUIComp("TallalorUICompValidBasicCon.TallalorBasicConfig", mlngCookie, 3025, Nothing)
+        mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidBasicCon.AgtBasicConfig", mlngCookie, 3025, Nothing)
 
     End Sub
 
-    ''' <summary>
-    ''' Diagnostic engine events arrive on another thread. Invoke runs the handler on the UI thread
-    ''' and blocks this thread until the handler returns.
-    ''' </summary>
-    Private Sub m_clsDAQ_InstrumentWentOffline(ByVal hconn As Integer)
-
-        'cannot and should not update UI - diagengine is in a different thread. 
-        Me.Invoke(New InstrumentWentOfflineEvent(AddressOf OnInstrumentWentOffline), New Object() {hconn})
-    End Sub
 
 End Class

@@ -247,7 +247,7 @@ Partial Public NotInheritable Class ctrlValidation
 
         Dim hr As Short
 
-        Dim varItems As System.Array
+        Dim varItems() As Object
 
         ReDim varItems(0)
 

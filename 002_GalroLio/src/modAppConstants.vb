@@ -63,7 +63,7 @@ Module modAppConstants
     ' definitions. These are to be used by the declaration of TallalorUIFramework        
     ' interface. There are 5 ranges that are now set up. These codes have to be     
     ' sequential.                                                                   
-    Public Enum TallalorVespucciEventTypes
+    Public Enum AgtVespucciEventTypes
         ''' <summary>
         ''' 0 is below TALLALOR_UI_FW_EVENT_RANGE1_MIN, so "unspecified" falls outside every event
         ''' range.

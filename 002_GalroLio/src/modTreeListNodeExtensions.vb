@@ -7,6 +7,7 @@ Module TreeListNodeExtensions
     ''' <summary>
     ''' Returns the Key Value 
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function GetKey(ByRef treeNode As TreeListNode) As String
         ' Column 1 holds the key and column 0 holds the display text. An empty cell yields ""
         ' rather than Nothing.
@@ -20,6 +21,7 @@ Module TreeListNodeExtensions
     ''' <summary>
     ''' returns Display String
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()> _
     Public Function GetDisplayString(ByRef treeNode As TreeListNode) As String
 
         Dim displayValue As Object = treeNode.Item(0)
@@ -32,6 +34,7 @@ Module TreeListNodeExtensions
     ''' <summary>
     ''' Sets DisplayString
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension()> _
     Public Sub SetDisplayString(ByRef treeNode As TreeListNode, ByVal newVal As String)
         treeNode.Item(0) = newVal
     End Sub
@@ -40,6 +43,7 @@ Module TreeListNodeExtensions
     ''' </summary>
     ''' <param name="treeNode">The Node</param>
     ''' <param name="newVal">The index of the image to be used as the icon.</param>
+    <System.Runtime.CompilerServices.Extension()> _
     Public Sub SetImageIndices(ByRef treeNode As TreeListNode, ByVal newVal As Integer)
         ' The same index is set for both states, so the icon does not change when the node is
         ' selected.

@@ -274,7 +274,7 @@ Module modValidationPreview
 			Dim license As Interop.AgtLicenseAccess.ModuleType() = CType(VB6.CopyArray(UpgradeSupport.AgtLicenseAccessCProductId_definst.GetModuleInfos()), Interop.AgtLicenseAccess.ModuleType())
 			'Add all installed licenses to the module list
 			For nIndex = UBound(license) To 0 Step -1
-				If GetArrayBound(license) <> -1 Then
+				If ctrlValidation.GetArrayBound(license) <> -1 Then
 					xmlModule = xmlModuleListEdit.appendChild(xmlDoc.createElement("Module"))
 					xmlModule.appendChild(xmlDoc.createElement("Id")).nodeTypedValue = license(nIndex).Name
 					xmlModule.appendChild(xmlDoc.createElement("Key")).nodeTypedValue = license(nIndex).Key
