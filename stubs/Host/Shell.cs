@@ -281,6 +281,17 @@ namespace Host
             return bands;
         }
 
+        /// <summary>The framework's own file commands, for a context that brings no menu bands: it shows those it handles through Menu.Visible(id).</summary>
+        private static readonly KeyValuePair<int, string>[] FileCommands =
+        {
+            new KeyValuePair<int, string>(61, "&New"), new KeyValuePair<int, string>(8, "&Open..."),
+            new KeyValuePair<int, string>(15, "&Close"), new KeyValuePair<int, string>(50, "Close A&ll"),
+            new KeyValuePair<int, string>(9, "&Save"), new KeyValuePair<int, string>(10, "Save &As..."),
+            new KeyValuePair<int, string>(78, "&Undo Save"), new KeyValuePair<int, string>(49, "&Import..."),
+            new KeyValuePair<int, string>(11, "&Export..."), new KeyValuePair<int, string>(54, "Export to &Database..."),
+            new KeyValuePair<int, string>(12, "Page Set&up..."), new KeyValuePair<int, string>(29, "&Print..."),
+        };
+
         private void BuildMenus()
         {
             menuBar_.Items.Clear();
@@ -288,6 +299,14 @@ namespace Host
             if (Current == null)
                 return;
             var bands = ParseBands(Current.Context.MenuItems);
+            if (bands.Count == 0)
+            {
+                var file = new ToolStripMenuItem("&File");
+                foreach (var command in FileCommands.Concat(Enumerable.Range(FirstRecentFile, LastRecentFile - FirstRecentFile + 1)
+                    .Select(id => new KeyValuePair<int, string>(id, ""))))
+                    file.DropDownItems.Add(MenuItem(new Tool { Id = command.Key, Caption = command.Value, Visible = false }, bands, 0));
+                menuBar_.Items.Add(file);
+            }
             if (bands.Count > 0)
                 foreach (var tool in bands[0].Tools)
                     menuBar_.Items.Add(MenuItem(tool, bands, 0));
@@ -316,12 +335,12 @@ namespace Host
             return item;
         }
 
-        /// <summary>A menu whose items the context shows is shown with them.</summary>
+        /// <summary>A menu is shown while the context shows any of its items.</summary>
         private void ShowParents()
         {
             foreach (var menu in AllItems(menuBar_.Items).OfType<ToolStripMenuItem>().Reverse())
-                if (menu.DropDownItems.Count > 0 && menu.DropDownItems.Cast<ToolStripItem>().Any(i => i.Available))
-                    menu.Available = true;
+                if (menu.DropDownItems.Count > 0)
+                    menu.Available = menu.DropDownItems.Cast<ToolStripItem>().Any(i => i.Available);
         }
 
         private ToolStripItem Apply(ToolStripItem item, Tool tool)
