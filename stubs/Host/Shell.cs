@@ -426,7 +426,7 @@ namespace Host
 
         public void Update(int lngCookie, int lngEventType, ref object args)
         {
-            AppUpdates.Add(new KeyValuePair<int, object>(lngEventType, args));
+            AppUpdates.Add(new KeyValuePair<int, object>(lngEventType, Copy(args)));
             string progId;
             LoadedContext target;
             if (Routes.TryGetValue(lngEventType, out progId) && (target = FindContext(progId)) != null && target.Cookie != lngCookie)
@@ -567,7 +567,14 @@ namespace Host
 
         public void Update(int lngEventType, ref object args)
         {
-            FrameworkUpdates.Add(new KeyValuePair<int, object>(lngEventType, args));
+            FrameworkUpdates.Add(new KeyValuePair<int, object>(lngEventType, Copy(args)));
+        }
+
+        /// <summary>What was sent, kept as sent: a context may reuse its array for the next call.</summary>
+        private static object Copy(object args)
+        {
+            var array = args as Array;
+            return array != null ? array.Clone() : args;
         }
 
         // ---- IAgtUIFWInteraction and its bars ----

@@ -1,0 +1,508 @@
+Imports DevExpress.XtraTreeList
+Imports DevExpress.XtraTreeList.Nodes
+Imports Interop.AgtUIFramework
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The Assay context's jobs, driven through the shell stand-in as the program joins them: the shell
+''' creates the context by its ProgId, enters it and sends it menu commands and events; dialogs take
+''' their answers from the answer queue. Each test works in its own folder, with its own settings
+''' file and copies of the shipped assay.
+''' </summary>
+Public Class MethodContextTests
+    Implements IDisposable
+
+    Private Const ProgId As String = "AgtMethodContext.CtrMethodContext"
+    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "agtmethod-" & Guid.NewGuid().ToString("N"))
+    Private shell As Host.Shell
+    Private context As IAgtUIContext
+
+    Public Sub New()
+        Directory.CreateDirectory(folder)
+        Environment.SetEnvironmentVariable("AGT_SETTINGS", Path.Combine(folder, "Settings.ini"))
+        Stubs.AnswerQueue.Clear()
+        shell = New Host.Shell()
+        shell.Registry.SetValue("ExportPath", Path.Combine(folder, "Export"))
+        shell.Registry.SetValue("PDFDir", Path.Combine(folder, "Reports"))
+    End Sub
+
+    ''' <summary>Creates the context by its ProgId, as the shell's LoadContexts does, and enters it.</summary>
+    Private Sub Start(Optional ByVal secure As Boolean = False)
+        shell.Registry.SetValue("SecureMode", If(secure, "1", "0"))
+        shell.Form.Show()
+        context = CType(CreateObject(ProgId), IAgtUIContext)
+        Assert.True(shell.SwitchTo(shell.AddContext(ProgId, context)))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' Files a test left changed are rolled back in the close dialog at exit.
+        Stubs.AnswerQueue.Enqueue("No")
+        shell.Form.Close()
+        Stubs.AnswerQueue.Clear()
+        Environment.SetEnvironmentVariable("AGT_SETTINGS", Nothing)
+        Directory.Delete(folder, True)
+    End Sub
+
+    Private Function CopyAssay(ByVal name As String) As String
+        Dim source As String = Directory.GetFiles(Path.Combine(shell.Setting("InstallDirectory"), "Assays"), "*.xsy").OrderBy(Function(f) f).First()
+        Dim target As String = Path.Combine(folder, name)
+        File.Copy(source, target)
+        Return target
+    End Function
+
+    Private Sub Menu(ByVal id As Integer, ByVal ParamArray args() As Object)
+        shell.MenuCommand(id, args)
+        Wait()
+    End Sub
+
+    ''' <summary>Lets the context's 400 ms node-click timer run.</summary>
+    Private Sub Wait()
+        shell.Execute("wait 600")
+    End Sub
+
+    Private Function Send(ByVal eventId As Integer, ByVal ParamArray args() As Object) As Array
+        Return shell.SendToCurrent(eventId, args)
+    End Function
+
+    ''' <summary>An event whose answer the context writes into args(0).</summary>
+    Private Function Query(ByVal eventId As Integer) As Object
+        Return Send(eventId, New Object() {Nothing}).GetValue(0)
+    End Function
+
+    Private Function OpenFiles() As String()
+        Dim args As Array = Send(2008, New Object() {Nothing, Nothing})
+        Return If(args.GetValue(0) Is Nothing, New String() {}, CType(args.GetValue(0), Array).Cast(Of String)().ToArray())
+    End Function
+
+    Private Function CurrentAssay() As Object
+        Return Query(2012)
+    End Function
+
+    Private Function IsDirty() As Boolean
+        Return CBool(Query(4005))
+    End Function
+
+    Private Function Tree() As TreeList
+        Return CType(context, Control).Controls.OfType(Of TreeList)().Single()
+    End Function
+
+    Private Shared Function Keys(ByVal nodes As TreeListNodes) As List(Of String)
+        Dim result As New List(Of String)
+        For Each node As TreeListNode In nodes
+            result.Add(CStr(node(1)))
+            result.AddRange(Keys(node.Nodes))
+        Next
+        Return result
+    End Function
+
+    Private Function Node(ByVal key As String) As TreeListNode
+        Dim found As TreeListNode = Nothing
+        Dim visit As Action(Of TreeListNodes) = Sub(nodes)
+                                                     For Each n As TreeListNode In nodes
+                                                         If CStr(n(1)) = key Then found = n
+                                                         visit(n.Nodes)
+                                                     Next
+                                                 End Sub
+        visit(Tree().Nodes)
+        Return found
+    End Function
+
+    Private Sub Click(ByVal key As String)
+        Tree().FocusedNode = Node(key)
+        Wait()
+    End Sub
+
+    ''' <summary>The first sample of an open assay, read late-bound as the UI components read it.</summary>
+    Private Shared Function FirstSample(ByVal assay As Object) As Object
+        For Each sample As Object In assay.Chipset.Chips.First().Files.First().Samples
+            Return sample
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The first sample's name as the file on disk holds it.</summary>
+    Private Shared Function SavedSampleName(ByVal assayFile As String) As String
+        Dim assay As New Interop.AgtAssayManagement.Assay()
+        assay.Open(assayFile, True)
+        Try
+            Return CStr(FirstSample(assay).Name)
+        Finally
+            assay.Close()
+        End Try
+    End Function
+
+    Private Sub Rename(ByVal newName As String)
+        FirstSample(CurrentAssay()).Name = newName
+    End Sub
+
+    Private Function Invoked(ByVal progId As String) As Boolean
+        Return shell.Invocations.Any(Function(i) i.ProgId = progId)
+    End Function
+
+    ' ---- 1. open ----
+
+    <Fact>
+    Public Sub OpenShowsTheChosenAssayAndItsSamplesInTheTree()
+        Dim assayFile As String = CopyAssay("open.xsy")
+        Start()
+        Stubs.AnswerQueue.Enqueue(assayFile)
+        Menu(8)
+
+        Assert.Equal({assayFile}, OpenFiles())
+        Dim nodeKeys As List(Of String) = Keys(Tree().Nodes)
+        Assert.Contains("Root/1", nodeKeys)
+        Assert.Equal("open.xsy", CStr(Node("Root/1")(0)))
+        Dim sampleCount As Integer = 0
+        For Each sample As Object In CurrentAssay().Chipset.Chips.First().Files.First().Samples
+            sampleCount += 1
+            Assert.Contains("Root/1/" & (CInt(sample.Index) + 1), nodeKeys)
+        Next
+        Assert.True(sampleCount > 0)
+    End Sub
+
+    <Fact>
+    Public Sub NamedFilesOpenAndTheRecentAssayListReopensThem()
+        Dim first As String = CopyAssay("first.xsy")
+        Dim second As String = CopyAssay("second.xsy")
+        Start()
+        shell.Execute("menu 13001 " & first)
+        shell.Execute("menu 13001 " & second)
+        Wait()
+
+        Assert.Equal({first, second}, OpenFiles())
+        Assert.Equal(second, shell.Setting("RecentAssay1"))
+        Assert.Equal(first, shell.Setting("RecentAssay2"))
+        Dim items As IAgtMenu = shell.Menu
+        Assert.Equal(second, items.ToolTipText(37))
+        Assert.True(items.Visible(38))
+
+        Menu(50)
+        Menu(38)
+        Assert.Equal({first}, OpenFiles())
+    End Sub
+
+    <Fact>
+    Public Sub AnOpenFileAForeignFileTypeAndAnExternallyChangedFileAreRefused()
+        Dim assayFile As String = CopyAssay("twice.xsy")
+        Dim data As String = Path.ChangeExtension(CopyAssay("data.tmp"), "xad")
+        File.Move(Path.Combine(folder, "data.tmp"), data)
+        Start()
+        Menu(13001, assayFile)
+
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(13001, assayFile)
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(13001, data)
+        ' A file changed outside the program after its last save.
+        Dim changed As String = CopyAssay("changed.xsy")
+        Dim dc As New Interop.AgtAssayManagement.Assay()
+        dc.Open(changed)
+        dc.Save()
+        dc.Close()
+        File.WriteAllText(changed, File.ReadAllText(changed).Replace("RNA Nano", "RNA Edited"))
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(13001, changed)
+
+        Assert.False(Stubs.AnswerQueue.TryDequeue(Nothing))
+        Assert.Equal({assayFile}, OpenFiles())
+    End Sub
+
+    ' ---- 2. nodes ----
+
+    <Fact>
+    Public Sub EachNodeShowsItsComponentAndTheTabsItNeeds()
+        Dim assayFile As String = CopyAssay("nodes.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Assert.True(Invoked("agtuicompassayprop.agtassayproperties"))
+        Assert.Contains(shell.FrameworkUpdates, Function(u) u.Key = 2 AndAlso CStr(CType(u.Value, Array).GetValue(0)) = "General Properties|Assay Properties|Chip Summary|Result Flagging|Log Books")
+        Assert.Contains(shell.FrameworkUpdates, Function(u) u.Key = 4 AndAlso CInt(CType(u.Value, Array).GetValue(0)) = 0)
+
+        Click("Root")
+        Dim help As Host.Shell.Invocation = shell.Invocations.Last(Function(i) i.ProgId = "gartevia.agtdisplayhtml")
+        Assert.EndsWith("Assay_Context_Help_Page.htm", CStr(CType(CType(help.EventParams, Array).GetValue(1), Array).GetValue(0)))
+
+        Click("Root/1/1")
+        Assert.Equal("agtuicompassayprop.agtassayproperties", shell.Invocations.Last(Function(i) i.ContainerType = AgtUIContainerTypes.UIFW_CONTAINER_TYPE_BODY).ProgId)
+        Assert.Equal("agtuicompchipimage.agtchipimage", shell.Invocations.Last(Function(i) i.ContainerType = AgtUIContainerTypes.UIFW_CONTAINER_TYPE_DIALOG).ProgId)
+
+        ' The framework's tab strip: switching from tab 1 to the chip summary (2) and the log books (4).
+        Send(1, 1, 2)
+        Assert.Equal("agtuicompchipsummary.agtchipsummary", shell.Invocations.Last().ProgId)
+        Send(1, 2, 4)
+        Dim logbook As Host.Shell.Invocation = shell.Invocations.Last()
+        Assert.Equal("agtuicomplogbook.agtlogbook", logbook.ProgId)
+        Assert.NotNull(TryCast(CType(CType(logbook.EventParams, Array).GetValue(1), Array).GetValue(0), Interop.ObvaLin.AgtUICompLogBookInfo))
+        Send(1, 4, 3)
+        Assert.Equal("agtuicomprfui.agtrfui", shell.Invocations.Last().ProgId)
+        Menu(551)
+        Assert.Equal("AgtUICompMethodProps.MethodPropsCtr", shell.Invocations.Last().ProgId)
+    End Sub
+
+    ' ---- 3. save ----
+
+    <Fact>
+    Public Sub SaveCommitsTheChangesAndRestartsTheTransaction()
+        Dim assayFile As String = CopyAssay("save.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Rename("Saved sample")
+        Assert.True(IsDirty())
+
+        Menu(9)
+
+        Assert.False(IsDirty())
+        Assert.Equal("Saved sample", SavedSampleName(assayFile))
+        Rename("Next change")
+        Assert.True(IsDirty())
+    End Sub
+
+    <Fact>
+    Public Sub SaveAsWritesTheNewFileAndRenamesItsNode()
+        Dim assayFile As String = CopyAssay("old.xsy")
+        Dim newFile As String = Path.Combine(folder, "new.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Rename("Renamed")
+        Stubs.AnswerQueue.Enqueue(newFile)
+
+        Menu(10)
+
+        Assert.Equal({newFile}, OpenFiles())
+        Assert.Equal("new.xsy", CStr(Node("Root/1")(0)))
+        Assert.Equal("Renamed", SavedSampleName(newFile))
+        Assert.NotEqual("Renamed", SavedSampleName(assayFile))
+        Assert.Equal(newFile, shell.Setting("RecentAssay1"))
+    End Sub
+
+    <Fact>
+    Public Sub SaveInSecureModeIsSignedAndMakesANewVersion()
+        Dim assayFile As String = CopyAssay("secure.xsy")
+        Start(secure:=True)
+        Menu(13001, assayFile)
+        Dim version As Integer = CInt(CurrentAssay().Version)
+        Rename("Signed")
+
+        Stubs.AnswerQueue.Enqueue(Environment.UserName & ";secret;checked")
+        Menu(9)
+
+        Assert.False(IsDirty())
+        Assert.Equal("Signed", SavedSampleName(assayFile))
+        Assert.True(CInt(CurrentAssay().Version) > version)
+        Assert.Contains("checked", CStr(CurrentAssay().VersionInfo.xml))
+    End Sub
+
+    <Fact>
+    Public Sub ARefusedSignatureKeepsTheChangesUnsaved()
+        Dim assayFile As String = CopyAssay("refused.xsy")
+        Start(secure:=True)
+        Menu(13001, assayFile)
+        Rename("Unsigned")
+
+        Stubs.AnswerQueue.Enqueue("Cancel")
+        Menu(9)
+
+        Assert.True(IsDirty())
+        Assert.NotEqual("Unsigned", SavedSampleName(assayFile))
+        Menu(78)
+    End Sub
+
+    ' ---- 4. close ----
+
+    <Fact>
+    Public Sub CloseAsksToSaveAndNoDiscardsTheChanges()
+        Dim assayFile As String = CopyAssay("close.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Dim saved As String = SavedSampleName(assayFile)
+        Rename("Discarded")
+
+        Stubs.AnswerQueue.Enqueue("No")
+        Menu(15)
+
+        Assert.Empty(OpenFiles())
+        Assert.Equal(saved, SavedSampleName(assayFile))
+        Assert.DoesNotContain("Root/1", Keys(Tree().Nodes))
+    End Sub
+
+    <Fact>
+    Public Sub CancelInTheSavePromptKeepsTheFileOpenAndChanged()
+        Dim assayFile As String = CopyAssay("cancel.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Rename("Kept")
+
+        Stubs.AnswerQueue.Enqueue("Cancel")
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(15)
+
+        Assert.Equal({assayFile}, OpenFiles())
+        Assert.True(IsDirty())
+        Assert.Equal("Kept", CStr(FirstSample(CurrentAssay()).Name))
+    End Sub
+
+    <Fact>
+    Public Sub CloseAllSavesTheChangedFilesWhenTheCloseDialogSaysYes()
+        Dim first As String = CopyAssay("all1.xsy")
+        Dim second As String = CopyAssay("all2.xsy")
+        Start()
+        Menu(13001, first)
+        Rename("First")
+        Menu(13001, second)
+        Rename("Second")
+
+        Stubs.AnswerQueue.Enqueue("Yes")
+        Menu(50)
+
+        Assert.Empty(OpenFiles())
+        Assert.Equal("First", SavedSampleName(first))
+        Assert.Equal("Second", SavedSampleName(second))
+    End Sub
+
+    <Fact>
+    Public Sub CancelInTheCloseDialogClosesNothing()
+        Dim assayFile As String = CopyAssay("keep.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Rename("Changed")
+
+        Stubs.AnswerQueue.Enqueue("Cancel")
+        Menu(50)
+
+        Assert.Equal({assayFile}, OpenFiles())
+        Assert.True(IsDirty())
+    End Sub
+
+    <Fact>
+    Public Sub UndoRollsTheTransactionBack()
+        Dim assayFile As String = CopyAssay("undo.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Dim saved As String = CStr(FirstSample(CurrentAssay()).Name)
+        Rename("Undone")
+
+        Menu(78)
+
+        Assert.False(IsDirty())
+        Assert.Equal(saved, CStr(FirstSample(CurrentAssay()).Name))
+        Rename("Tracked again")
+        Assert.True(IsDirty())
+    End Sub
+
+    ' ---- 5. import ----
+
+    <Fact>
+    Public Sub ImportWritesTheOlderFileAsAnAssayAndOpensIt()
+        Dim old As String = Path.ChangeExtension(CopyAssay("older.tmp"), "asy")
+        File.Move(Path.Combine(folder, "older.tmp"), old)
+        Dim imported As String = Path.Combine(folder, "imported.xsy")
+        Start()
+        Stubs.AnswerQueue.Enqueue(old)
+        Stubs.AnswerQueue.Enqueue(imported)
+
+        Menu(49)
+
+        Assert.True(File.Exists(imported))
+        Assert.Equal({imported}, OpenFiles())
+        Assert.Equal(folder, shell.Setting("ImportFilePath"))
+    End Sub
+
+    ' ---- 6. print ----
+
+    <Fact>
+    Public Sub PrintWritesTheReportOfTheAssayAndItsSamples()
+        Dim assayFile As String = CopyAssay("print.xsy")
+        Dim report As String = Path.Combine(folder, "report.html")
+        Start()
+        Menu(13001, assayFile)
+
+        Stubs.AnswerQueue.Enqueue(report)
+        Menu(29)
+
+        Dim text As String = File.ReadAllText(report)
+        Assert.Contains("print.xsy", text)
+        Assert.Contains("RNA Nano", text)
+        Assert.Contains("AssayClass", text)
+        Assert.Contains(CStr(FirstSample(CurrentAssay()).Name), text)
+    End Sub
+
+    <Fact>
+    Public Sub PageSetupKeepsTheChosenOrientation()
+        Start()
+        Stubs.AnswerQueue.Enqueue("Landscape")
+        Menu(12)
+        Assert.Equal("Landscape", shell.Setting("ReportOrientation"))
+    End Sub
+
+    ' ---- 7. export and the silent events ----
+
+    <Fact>
+    Public Sub ExportWritesTheSamplesIntoTheChosenFolder()
+        Dim assayFile As String = CopyAssay("export.xsy")
+        Dim target As String = Path.Combine(folder, "chosen")
+        Start()
+        Menu(13001, assayFile)
+
+        Stubs.AnswerQueue.Enqueue(target)
+        Menu(11)
+
+        Assert.True(File.Exists(Path.Combine(target, "export_Samples.csv")))
+        Rename("Still tracked")
+        Assert.True(IsDirty())
+    End Sub
+
+    <Fact>
+    Public Sub ExportToDatabaseExportsTheCurrentFileWithoutADialog()
+        Dim assayFile As String = CopyAssay("db.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Menu(54)
+        Assert.True(File.Exists(Path.Combine(folder, "Export", "db_Samples.csv")))
+    End Sub
+
+    <Fact>
+    Public Sub SilentImportPrintAndExportWorkOnNamedFiles()
+        Dim old As String = CopyAssay("silent.asy")
+        Dim imported As String = Path.Combine(folder, "silent.xsy")
+        Start()
+        Send(2017, old, imported)
+        Assert.True(File.Exists(imported))
+
+        Menu(13001, imported)
+        Send(2018, imported)
+        Assert.True(File.Exists(Path.Combine(folder, "Reports", "silent.html")))
+        Send(2019, imported)
+        Assert.True(File.Exists(Path.Combine(folder, "Export", "silent_Samples.csv")))
+    End Sub
+
+    ' ---- 8. framework events ----
+
+    <Fact>
+    Public Sub FrameworkEventsReportAndSelectTheOpenFiles()
+        Dim first As String = CopyAssay("ev1.xsy")
+        Dim second As String = CopyAssay("ev2.xsy")
+        Start()
+        Menu(13001, first)
+        Menu(13001, second)
+
+        Dim list As Array = Send(2008, New Object() {Nothing, Nothing})
+        Assert.Equal(2, CInt(list.GetValue(1)))
+        Assert.Equal(second, CStr(Query(2011)))
+
+        ' Selecting an open assayFile makes it current; an unopened one is opened.
+        Send(1015, first)
+        Wait()
+        Assert.Equal(first, CStr(Query(2011)))
+
+        Rename("Other user")
+        Assert.True(IsDirty())
+        Send(4006)
+        Assert.False(IsDirty())
+
+        Send(4009)
+        Assert.False(Tree().Enabled)
+        Send(4010)
+        Assert.True(Tree().Enabled)
+    End Sub
+End Class
