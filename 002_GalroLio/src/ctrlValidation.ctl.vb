@@ -117,7 +117,7 @@ Partial Public Class ctrlValidation
             ' Tests with qualification 1 or 3 are reset to status 0 and no longer applied, so they
             ' will not run. Their baseline nodes are removed below.
             If itest.Qualification = 1 Or itest.Qualification = 3 Then
-                CObj(itest).Status = 0
+                itest.Status = 0
                 itest.Apply = False
             End If
         End While

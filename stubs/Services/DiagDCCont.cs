@@ -195,7 +195,8 @@ namespace Interop.AgtDiagDCCont
         DCList<IRequirement> Requirements { get; }
         IResults Results { get; }
         int NumberOfExecutions { get; }
-        TestStatus_Constants Status { get; }
+        /// <summary>Computed from the results; setting agtTestStatusNotRun clears the results.</summary>
+        TestStatus_Constants Status { get; set; }
     }
 
     public interface ILimit { string NiceName { get; } string Value { get; } string Unit { get; } }
@@ -432,9 +433,16 @@ namespace Interop.AgtDiagDCCont
         public IResults Results { get { return new ResultsView(Child("Results")); } }
         public int NumberOfExecutions { get { return Results.Count; } }
 
-        /// <summary>Not run without results; else from the results: all passed, last skipped, last failed, or passed after failures (warning).</summary>
+        /// <summary>Not run without results; else from the results: all passed, last skipped, last failed, or passed after failures
+        /// (warning). Setting agtTestStatusNotRun takes the test back to not run: its results are deleted.</summary>
         public TestStatus_Constants Status
         {
+            set
+            {
+                if (value != TestStatus_Constants.agtTestStatusNotRun) throw new NotSupportedException("A test's status follows from its results.");
+                XmlElement results = E["Results"];
+                if (results != null) E.RemoveChild(results);
+            }
             get
             {
                 List<IResult> results = Results.Cast<IResult>().ToList();
