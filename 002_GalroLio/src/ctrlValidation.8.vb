@@ -96,7 +96,7 @@ Partial Public NotInheritable Class ctrlValidation
             Exit Sub
         End If
         If Not System.IO.File.Exists(strFileName) Then
-            MessageBox.Show("File " & strFileName & " not found.", "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show("File " & strFileName & " not found.", mifcAppContext.AppName, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
         End If
 
