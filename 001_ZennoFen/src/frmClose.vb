@@ -131,22 +131,7 @@ Friend Class frmClose
 		strFiles = VB6.CopyArray(mstrSelectedFiles)
 	End Sub
 
-    ''' <summary>
-    ''' An answer queued for the shell (Yes, No or Cancel) presses that button once the dialog
-    ''' shows, as the shell's message box takes its queued answer.
-    ''' </summary>
     Private Sub frmClose_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        Dim strAnswer As String = Nothing
         HtmlHelpControl1.HelpTopic = Convert.ToString(100090020)
-        If Stubs.AnswerQueue.TryDequeue(strAnswer) Then
-            Select Case CType([Enum].Parse(GetType(System.Windows.Forms.DialogResult), strAnswer, True), System.Windows.Forms.DialogResult)
-                Case System.Windows.Forms.DialogResult.Yes
-                    cmdYes_Click(cmdYes, System.EventArgs.Empty)
-                Case System.Windows.Forms.DialogResult.No
-                    cmdNo_Click(cmdNo, System.EventArgs.Empty)
-                Case Else
-                    cmdCancel_Click(cmdCancel, System.EventArgs.Empty)
-            End Select
-        End If
     End Sub
 End Class

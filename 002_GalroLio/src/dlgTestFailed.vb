@@ -93,18 +93,4 @@ Partial Friend Class dlgTestFailed
             ShowError(exc)
         End Try
     End Sub
-
-    ''' <summary>
-    ''' An answer queued for the shell (Repeat, Abort or Continue) presses that button once the
-    ''' dialog shows, as the shell's message box takes its queued answer.
-    ''' </summary>
-    Private Sub dlgTestFailed_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        Dim strAnswer As String = Nothing
-        If Not Stubs.AnswerQueue.TryDequeue(strAnswer) Then Exit Sub
-        Select Case strAnswer.ToLower()
-            Case "repeat" : BeginInvoke(New Action(Sub() cmdRepeat.PerformClick()))
-            Case "abort" : BeginInvoke(New Action(Sub() cmdAbort.PerformClick()))
-            Case Else : BeginInvoke(New Action(Sub() cmdContinue.PerformClick()))
-        End Select
-    End Sub
 End Class

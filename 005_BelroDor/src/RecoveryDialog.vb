@@ -273,22 +273,6 @@ MakeConnectionVbErr:
 
     End Sub
 
-    Private answeredOk As Boolean
-
-    ''' <summary>
-    ''' An answer OK queued for the shell presses OK as soon as it is enabled, that is once every
-    ''' still-running run has ended, as the shell's message box takes its queued answer.
-    ''' </summary>
-    Private Sub RecoveryDialog_Shown(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles Me.Shown
-        Dim answer As String = Nothing
-        If Stubs.AnswerQueue.TryDequeue(answer) Then answeredOk = (StrComp(answer, "OK", CompareMethod.Text) = 0)
-        If answeredOk And cmdOk.Enabled Then cmdOK_Click(cmdOk, System.EventArgs.Empty)
-    End Sub
-
-    Private Sub cmdOk_EnabledChanged(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles cmdOk.EnabledChanged
-        If answeredOk And cmdOk.Enabled And Me.Visible Then cmdOK_Click(cmdOk, System.EventArgs.Empty)
-    End Sub
-
     ''' <summary>
     ''' Closing the dialog also discards the recovery record.
     ''' </summary>

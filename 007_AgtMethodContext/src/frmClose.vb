@@ -152,22 +152,7 @@ eh:
 		lst.HorizontalExtent = sngMaxWidth + 5
 	End Sub
 	
-    ''' <summary>
-    ''' An answer queued for the shell (Yes, No or Cancel) presses that button once the dialog
-    ''' shows, as the shell's message box takes its queued answer.
-    ''' </summary>
     Private Sub frmClose_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        Dim strAnswer As String = Nothing
         Me.HtmlHelpControl1.HelpTopic = CStr(100090020)
-        If Stubs.AnswerQueue.TryDequeue(strAnswer) Then
-            Select Case CType([Enum].Parse(GetType(DialogResult), strAnswer, True), DialogResult)
-                Case System.Windows.Forms.DialogResult.Yes
-                    cmdYes_Click(cmdYes, EventArgs.Empty)
-                Case System.Windows.Forms.DialogResult.No
-                    cmdNo_Click(cmdNo, EventArgs.Empty)
-                Case Else
-                    cmdCancel_Click(cmdCancel, EventArgs.Empty)
-            End Select
-        End If
     End Sub
 End Class
