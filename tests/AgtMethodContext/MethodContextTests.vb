@@ -2,54 +2,17 @@ Imports DevExpress.XtraTreeList
 Imports DevExpress.XtraTreeList.Nodes
 Imports Interop.AgtUIFramework
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
-''' The Assay context's jobs, driven through the shell stand-in as the program joins them: the shell
-''' creates the context by its ProgId, enters it and sends it menu commands and events; dialogs take
-''' their answers from the answer queue. Each test works in its own folder, with its own settings
-''' file and copies of the shipped assay.
+''' The Assay context's jobs, driven through the shell stand-in as the program joins them (the shared
+''' set-up in ContextFixture), on copies of the shipped assay.
 ''' </summary>
 Public Class MethodContextTests
-    Implements IDisposable
+    Inherits ContextFixture
 
-    Private Const ProgId As String = "AgtMethodContext.CtrMethodContext"
-    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "agtmethod-" & Guid.NewGuid().ToString("N"))
-    Private shell As Host.Shell
-    Private context As IAgtUIContext
-
+    ' Files a test left changed are rolled back in the close dialog at exit.
     Public Sub New()
-        Directory.CreateDirectory(folder)
-        Environment.SetEnvironmentVariable("AGT_SETTINGS", Path.Combine(folder, "Settings.ini"))
-        Stubs.AnswerQueue.Clear()
-        shell = New Host.Shell()
-        shell.Registry.SetValue("ExportPath", Path.Combine(folder, "Export"))
-        shell.Registry.SetValue("PDFDir", Path.Combine(folder, "Reports"))
+        MyBase.New("AgtMethodContext.CtrMethodContext", "agtmethod", "No")
     End Sub
-
-    ''' <summary>Creates the context by its ProgId, as the shell's LoadContexts does, and enters it.</summary>
-    Private Sub Start(Optional ByVal secure As Boolean = False)
-        shell.Registry.SetValue("SecureMode", If(secure, "1", "0"))
-        shell.Form.Show()
-        context = CType(CreateObject(ProgId), IAgtUIContext)
-        Assert.True(shell.SwitchTo(shell.AddContext(ProgId, context)))
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ' Files a test left changed are rolled back in the close dialog at exit.
-        Stubs.AnswerQueue.Enqueue("No")
-        shell.Form.Close()
-        Stubs.AnswerQueue.Clear()
-        Environment.SetEnvironmentVariable("AGT_SETTINGS", Nothing)
-        Directory.Delete(folder, True)
-    End Sub
-
-    Private Function CopyAssay(ByVal name As String) As String
-        Dim source As String = Directory.GetFiles(Path.Combine(shell.Setting("InstallDirectory"), "Assays"), "*.xsy").OrderBy(Function(f) f).First()
-        Dim target As String = Path.Combine(folder, name)
-        File.Copy(source, target)
-        Return target
-    End Function
 
     Private Sub Menu(ByVal id As Integer, ByVal ParamArray args() As Object)
         shell.MenuCommand(id, args)
@@ -60,32 +23,6 @@ Public Class MethodContextTests
     Private Sub Wait()
         shell.Execute("wait 600")
     End Sub
-
-    Private Function Send(ByVal eventId As Integer, ByVal ParamArray args() As Object) As Array
-        Return shell.SendToCurrent(eventId, args)
-    End Function
-
-    ''' <summary>An event whose answer the context writes into args(0).</summary>
-    Private Function Query(ByVal eventId As Integer) As Object
-        Return Send(eventId, New Object() {Nothing}).GetValue(0)
-    End Function
-
-    Private Function OpenFiles() As String()
-        Dim args As Array = Send(2008, New Object() {Nothing, Nothing})
-        Return If(args.GetValue(0) Is Nothing, New String() {}, CType(args.GetValue(0), Array).Cast(Of String)().ToArray())
-    End Function
-
-    Private Function CurrentAssay() As Object
-        Return Query(2012)
-    End Function
-
-    Private Function IsDirty() As Boolean
-        Return CBool(Query(4005))
-    End Function
-
-    Private Function Tree() As TreeList
-        Return CType(context, Control).Controls.OfType(Of TreeList)().Single()
-    End Function
 
     Private Shared Function Keys(ByVal nodes As TreeListNodes) As List(Of String)
         Dim result As New List(Of String)
@@ -111,29 +48,6 @@ Public Class MethodContextTests
     Private Sub Click(ByVal key As String)
         Tree().FocusedNode = Node(key)
         Wait()
-    End Sub
-
-    ''' <summary>The first sample of an open assay, read late-bound as the UI components read it.</summary>
-    Private Shared Function FirstSample(ByVal assay As Object) As Object
-        For Each sample As Object In assay.Chipset.Chips.First().Files.First().Samples
-            Return sample
-        Next
-        Return Nothing
-    End Function
-
-    ''' <summary>The first sample's name as the file on disk holds it.</summary>
-    Private Shared Function SavedSampleName(ByVal assayFile As String) As String
-        Dim assay As New Interop.AgtAssayManagement.Assay()
-        assay.Open(assayFile, True)
-        Try
-            Return CStr(FirstSample(assay).Name)
-        Finally
-            assay.Close()
-        End Try
-    End Function
-
-    Private Sub Rename(ByVal newName As String)
-        FirstSample(CurrentAssay()).Name = newName
     End Sub
 
     Private Function Invoked(ByVal progId As String) As Boolean

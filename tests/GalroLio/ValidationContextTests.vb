@@ -3,28 +3,18 @@ Imports DevExpress.XtraTreeList.Nodes
 Imports Interop.AgtDiagDCCont
 Imports Interop.AgtUIFramework
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
-''' The Verification context's jobs through the shell stand-in as the program joins it: the shell
-''' creates the context by its ProgId, enters it and sends it menu commands and events; dialogs take
-''' their answers from the answer queue. Each test works in its own folder with its own settings.
+''' The Verification context's jobs through the shell stand-in as the program joins it (the shared
+''' set-up in ContextFixture).
 ''' </summary>
 Public Class ValidationContextTests
-    Implements IDisposable
+    Inherits ContextFixture
 
-    Private Const ProgId As String = "GalroLio.ctrlValidation"
-    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "galrolio-" & Guid.NewGuid().ToString("N"))
-    Private shell As Host.Shell
-    Private context As IAgtUIContext
     Private instrumentContext As Instruments
 
+    ' At exit a verification that ran turns read-only (Yes); its instrument's result is not overridden (No).
     Public Sub New()
-        Directory.CreateDirectory(folder)
-        Environment.SetEnvironmentVariable("AGT_SETTINGS", Path.Combine(folder, "Settings.ini"))
-        Stubs.AnswerQueue.Clear()
-        shell = New Host.Shell()
-        shell.Registry.SetValue("PDFDir", Path.Combine(folder, "Reports"))
+        MyBase.New("GalroLio.ctrlValidation", "galrolio", "Yes", "No")
         shell.Form.Show()
     End Sub
 
@@ -75,23 +65,13 @@ Public Class ValidationContextTests
     End Class
 
     ''' <summary>Creates the context by its ProgId, as the shell's LoadContexts does, and enters it.</summary>
-    Private Sub Start(Optional ByVal withInstrument As Boolean = False)
+    Private Shadows Sub Start(Optional ByVal withInstrument As Boolean = False)
         instrumentContext = New Instruments
         If withInstrument Then instrumentContext.Connect()
         shell.AddContext("BelroDor.ctrlInstContext", instrumentContext)
         context = CType(CreateObject(ProgId), IAgtUIContext)
         Assert.True(shell.SwitchTo(shell.AddContext(ProgId, context)))
         Pump()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ' At exit a verification that ran turns read-only (Yes); its instrument's result is not overridden (No).
-        Stubs.AnswerQueue.Enqueue("Yes")
-        Stubs.AnswerQueue.Enqueue("No")
-        shell.Form.Close()
-        Stubs.AnswerQueue.Clear()
-        Environment.SetEnvironmentVariable("AGT_SETTINGS", Nothing)
-        Directory.Delete(folder, True)
     End Sub
 
     ''' <summary>Notifications of the simulated instrument arrive on this thread.</summary>
@@ -106,12 +86,6 @@ Public Class ValidationContextTests
         shell.MenuCommand(id, args)
         Pump()
     End Sub
-
-    Private ReadOnly Property Tree As TreeList
-        Get
-            Return CType(context, Control).Controls.OfType(Of TreeList)().Single()
-        End Get
-    End Property
 
     Private Function AllNodes() As List(Of TreeListNode)
         Dim result As New List(Of TreeListNode)

@@ -2,109 +2,26 @@ Imports DevExpress.XtraTreeList
 Imports DevExpress.XtraTreeList.Nodes
 Imports Interop.AgtUIFramework
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
-''' The Data context's jobs, driven through the shell stand-in as the program joins them: the shell
-''' creates the context by its ProgId, enters it and sends it menu commands and events; dialogs take
-''' their answers from the answer queue. Each test works in its own folder, with its own settings
-''' file and copies of the shipped chip data file.
+''' The Data context's jobs, driven through the shell stand-in as the program joins them (the shared
+''' set-up in ContextFixture), on copies of the shipped chip data file.
 ''' </summary>
 Public Class DataContextTests
-    Implements IDisposable
+    Inherits ContextFixture
 
-    Private Const ProgId As String = "ZennoFen.CtrlDataContext"
-    Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), "zennofen-" & Guid.NewGuid().ToString("N"))
-    Private shell As Host.Shell
-    Private context As IAgtUIContext
-
+    ' Files a test left changed are rolled back in the close dialog at exit.
     Public Sub New()
-        Directory.CreateDirectory(folder)
-        Environment.SetEnvironmentVariable("AGT_SETTINGS", Path.Combine(folder, "Settings.ini"))
-        Stubs.AnswerQueue.Clear()
-        shell = New Host.Shell()
-        shell.Registry.SetValue("ExportPath", Path.Combine(folder, "Export"))
-        shell.Registry.SetValue("PDFDir", Path.Combine(folder, "Reports"))
+        MyBase.New("ZennoFen.CtrlDataContext", "zennofen", "No")
     End Sub
-
-    ''' <summary>Creates the context by its ProgId, as the shell's LoadContexts does, and enters it.</summary>
-    Private Sub Start(Optional ByVal secure As Boolean = False)
-        shell.Registry.SetValue("SecureMode", If(secure, "1", "0"))
-        shell.Form.Show()
-        context = CType(CreateObject(ProgId), IAgtUIContext)
-        Assert.True(shell.SwitchTo(shell.AddContext(ProgId, context)))
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ' Files a test left changed are rolled back in the close dialog at exit.
-        Stubs.AnswerQueue.Enqueue("No")
-        shell.Form.Close()
-        ' Mono refuses the close after a refused focus change (a failed validation); the window goes anyway.
-        If Not shell.Form.IsDisposed Then shell.Form.Dispose()
-        Stubs.AnswerQueue.Clear()
-        Environment.SetEnvironmentVariable("AGT_SETTINGS", Nothing)
-        Directory.Delete(folder, True)
-    End Sub
-
-    ''' <summary>A copy of the chip data file that ships in the install folder.</summary>
-    Private Function CopyData(ByVal name As String) As String
-        Dim source As String = Directory.GetFiles(Path.Combine(shell.Setting("InstallDirectory"), "Assays"), "*.xad").OrderBy(Function(f) f).First()
-        Dim target As String = Path.Combine(folder, name)
-        File.Copy(source, target)
-        Return target
-    End Function
 
     Private Sub Menu(ByVal id As Integer, ByVal ParamArray args() As Object)
         shell.MenuCommand(id, args)
         Application.DoEvents()
     End Sub
 
-    Private Function Send(ByVal eventId As Integer, ByVal ParamArray args() As Object) As Array
-        Return shell.SendToCurrent(eventId, args)
-    End Function
-
-    Private Function OpenFiles() As String()
-        Dim args As Array = Send(2008, Nothing, Nothing)
-        Return If(args.GetValue(0) Is Nothing, New String() {}, CType(args.GetValue(0), Array).Cast(Of Object)().Select(Function(o) CStr(o)).ToArray())
-    End Function
-
-    Private Function CurrentAssay() As Object
-        Return Send(2012, New Object() {Nothing}).GetValue(0)
-    End Function
-
-    Private Function IsDirty() As Boolean
-        Return CBool(Send(4005, New Object() {Nothing}).GetValue(0))
-    End Function
-
-    Private Function Tree() As TreeList
-        Return CType(context, Control).Controls.OfType(Of TreeList)().Single()
-    End Function
-
     Private Function Root() As TreeListNode
         Return Tree().Nodes(0)
     End Function
-
-    Private Shared Function FirstSample(ByVal assay As Object) As Object
-        For Each sample As Object In assay.Chipset.Chips.First().Files.First().Samples
-            Return sample
-        Next
-        Return Nothing
-    End Function
-
-    ''' <summary>The first sample's name as the file on disk holds it.</summary>
-    Private Shared Function SavedSampleName(ByVal dataFile As String) As String
-        Dim assay As New Interop.AgtAssayManagement.Assay()
-        assay.Open(dataFile, True)
-        Try
-            Return CStr(FirstSample(assay).Name)
-        Finally
-            assay.Close()
-        End Try
-    End Function
-
-    Private Sub Rename(ByVal newName As String)
-        FirstSample(CurrentAssay()).Name = newName
-    End Sub
 
     ''' <summary>A click on the node at that path of child indexes (0 = the root), as the user clicks it.</summary>
     Private Sub Click(ByVal ParamArray path() As Integer)
