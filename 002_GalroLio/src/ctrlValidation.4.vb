@@ -959,7 +959,7 @@ Partial Public NotInheritable Class ctrlValidation
             ' eTestStatusImage is ByRef, so the chosen image is returned to the caller. A status
             ' not listed keeps the caller's value, imgNoTestSelected by default, as the node
             ' image. A verified test shows imgRunPending while blnRunning is True.
-            Case Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusPassed
+            Case Interop.AgtDiagDCCont.TestStatus_Constants.TEST_STATUS_EXECUTED_VERIFIED
                 ' All measurements in Pass
                 ' Set the test result image according to test state (if it is in progress or already finished)
                 If blnRunning Then

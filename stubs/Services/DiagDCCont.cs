@@ -52,6 +52,8 @@ namespace Interop.AgtDiagDCCont
         TEST_STATUS_EXECUTED_NOT_VERIFIED = 7,
         agtTestStatusWarning = 8,
         agtTestStatusPassed = 13,
+        /// <summary>Not a status that results give: a value of its own, beside the image indices.</summary>
+        TEST_STATUS_EXECUTED_VERIFIED = 14,
     }
 
     /// <summary>A result's state (the values index the context's execution status images).</summary>

@@ -303,4 +303,23 @@ Public Class ValidationContextTests
         Assert.Empty(ShownTests())
     End Sub
 
+    <Fact>
+    Public Sub PassedTestShowsPassedAndTheReportShowsTheFailure()
+        ' Test 20 looks for a file that is not installed: one software test passes, one fails.
+        Dim testSet As String = Path.Combine(folder, "tests.xml")
+        File.WriteAllText(testSet, File.ReadAllText(shell.Setting("ValidationTestXML")).Replace(">Analysis.dll<", ">Missing.dll<"))
+        shell.Registry.SetValue("ValidationTestXML", testSet)
+        Start()
+        NewVerification(0)
+        Stubs.AnswerQueue.Enqueue(Path.Combine(folder, "mixed.xml"))
+        Stubs.AnswerQueue.Enqueue("Continue")   ' dlgTestFailed for test 20
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(401)
+        Assert.Equal(3, AllNodes().First(Function(n) n.Nodes.Count = 0 AndAlso TypeOf n.Tag Is Integer AndAlso CInt(n.Tag) = 1).ImageIndex)   ' imgTestPassed
+        Dim report As String = Path.Combine(folder, "report.html")
+        Stubs.AnswerQueue.Enqueue(report)
+        Menu(29)
+        Assert.Contains("Overall_Validation_Result</td><td>Executed, failed", File.ReadAllText(report))
+    End Sub
+
 End Class
