@@ -649,6 +649,9 @@ namespace DevExpress.XtraTreeList.Nodes
             return Convert.ToInt32(column);
         }
 
+        // The node's text: the value of the column that the tree shows.
+        public override string ToString() => Convert.ToString(GetValue(TreeList.Columns.DisplayIndex));
+
         public int Level => ParentNode == null ? 0 : ParentNode.Level + 1;
 
         private TreeListNodes Owner => ParentNode == null ? TreeList.Nodes : ParentNode.Nodes;

@@ -322,4 +322,20 @@ Public Class ValidationContextTests
         Assert.Contains("Overall_Validation_Result</td><td>Executed, failed", File.ReadAllText(report))
     End Sub
 
+    <Fact>
+    Public Sub TreePopupOpensOnAChildNodeNotOnTheRoot()
+        Start()
+        NewVerification(0)
+        Dim bar As AxInterop.Actbar2.AxActiveBar2 = CType(context, Control).Controls.OfType(Of AxInterop.Actbar2.AxActiveBar2)().Single()
+        Dim opened As New List(Of String)
+        AddHandler bar.BandOpen, Sub(s, e) opened.Add(e.band.Name)
+        Dim mouseUp As Reflection.MethodInfo = GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Tree.FocusedNode = Tree.Nodes(0)
+        mouseUp.Invoke(Tree, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+        Assert.Empty(opened)
+        Tree.FocusedNode = Tree.Nodes(0).FirstNode
+        mouseUp.Invoke(Tree, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+        Assert.Equal(New List(Of String) From {"GALROLIO_MENU"}, opened)
+    End Sub
+
 End Class
