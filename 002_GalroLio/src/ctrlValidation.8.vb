@@ -148,6 +148,8 @@ Partial Public NotInheritable Class ctrlValidation
         If mlngCurrentFileID = 0 Then Return False
         objFileInfo = mcollOpenFiles(mlngCurrentFileID)
         If objFileInfo.DiagDC.IsReadOnly AndAlso Not objFileInfo.IsNewValidation Then Return False
+        ' A new verification that was never saved gets its name from the user, not from a silent save.
+        If blnSilent AndAlso objFileInfo.IsNewValidation AndAlso Not objFileInfo.AtleastRanOnce Then Return False
 
         If strFileName = "" Then
             m_blnInstrunetOfflineDuringFileSaveDialog = False

@@ -338,4 +338,14 @@ Public Class ValidationContextTests
         Assert.Equal(New List(Of String) From {"GALROLIO_MENU"}, opened)
     End Sub
 
+    <Fact>
+    Public Sub SilentSaveLeavesANewVerificationUnsaved()
+        Start()
+        NewVerification(0)
+        Dim name As String = CStr(Tree.Nodes(0).FirstNode.GetValue(0))
+        File.Delete(name)
+        shell.SendToCurrent(EnumAgtUIEventType.AGT_UI_FILE_IS_DIRTY, New Object() {True})
+        Assert.False(File.Exists(name))
+    End Sub
+
 End Class
