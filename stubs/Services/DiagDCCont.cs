@@ -9,7 +9,8 @@
 //   Signals/Signal(NiceName, Title, XLabel, YLabel, XStart, XStep, Color, Data), SignalCollections/SignalCollection
 //   (Title, XLabel, YLabel, Signals)))</Test></Tests></TestSet><Versions><Version>(Number, DateTime, User,
 //   ComputerName)</Version></Versions><Preview>(the preview XML as text)</Preview></DiagnoseDC>
-// Enumerations are written by name (numbers are read too). Each Save adds a Version; "binary" compression is gzip.
+// Enumerations are written by name (numbers are read too). Each Save records the machine's name in the test set and
+// adds a Version; "binary" compression is gzip.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -342,6 +343,7 @@ namespace Interop.AgtDiagDCCont
             version.AppendChild(doc.CreateElement("DateTime")).InnerText = System.DateTime.Now.ToString("s");
             version.AppendChild(doc.CreateElement("User")).InnerText = Environment.UserName;
             version.AppendChild(doc.CreateElement("ComputerName")).InnerText = Environment.MachineName;
+            TestSet.ComputerName = Environment.MachineName;
 
             bool compress = CompressionTechnique == DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_BINARY
                 || (CompressionTechnique == DM_COMPRESSION_TECHNIQUES.AGT_COMP_DONT_CHANGE && compressedOnLoad);

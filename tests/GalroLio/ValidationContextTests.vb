@@ -348,4 +348,17 @@ Public Class ValidationContextTests
         Assert.False(File.Exists(name))
     End Sub
 
+    <Fact>
+    Public Sub ReopenedVerificationShowsTheComputerName()
+        Start()
+        NewVerification(0)
+        Stubs.AnswerQueue.Enqueue(Path.Combine(folder, "computer.xml"))
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(401)
+        Stubs.AnswerQueue.Enqueue("Yes")        ' closing reopens it read-only, with the computer name stored in it
+        Menu(15)
+        Assert.True(CurrentDC().IsReadOnly)
+        Assert.Contains(AllNodes(), Function(n) CStr(n.GetValue(0)) = Environment.MachineName)
+    End Sub
+
 End Class
