@@ -277,4 +277,62 @@ Public Class ValidationContextTests
         Assert.Empty(ShownTests())
     End Sub
 
+    <Fact>
+    Public Sub PassedTestShowsPassedAndTheReportShowsTheFailure()
+        ' Test 20 looks for a file that is not installed: one software test passes, one fails.
+        Dim testSet As String = Path.Combine(folder, "tests.xml")
+        File.WriteAllText(testSet, File.ReadAllText(shell.Setting("ValidationTestXML")).Replace(">Analysis.dll<", ">Missing.dll<"))
+        shell.Registry.SetValue("ValidationTestXML", testSet)
+        Start()
+        NewVerification(0)
+        Stubs.AnswerQueue.Enqueue(Path.Combine(folder, "mixed.xml"))
+        Stubs.AnswerQueue.Enqueue("Continue")   ' dlgTestFailed for test 20
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(401)
+        Assert.Equal(3, AllNodes().First(Function(n) n.Nodes.Count = 0 AndAlso TypeOf n.Tag Is Integer AndAlso CInt(n.Tag) = 1).ImageIndex)   ' imgTestPassed
+        Dim report As String = Path.Combine(folder, "report.html")
+        Stubs.AnswerQueue.Enqueue(report)
+        Menu(29)
+        Assert.Contains("Overall_Validation_Result</td><td>Executed, failed", File.ReadAllText(report))
+    End Sub
+
+    <Fact>
+    Public Sub TreePopupOpensOnAChildNodeNotOnTheRoot()
+        Start()
+        NewVerification(0)
+        Dim bar As AxInterop.Actbar2.AxActiveBar2 = CType(context, Control).Controls.OfType(Of AxInterop.Actbar2.AxActiveBar2)().Single()
+        Dim opened As New List(Of String)
+        AddHandler bar.BandOpen, Sub(s, e) opened.Add(e.band.Name)
+        Dim mouseUp As Reflection.MethodInfo = GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Tree.FocusedNode = Tree.Nodes(0)
+        mouseUp.Invoke(Tree, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+        Assert.Empty(opened)
+        Tree.FocusedNode = Tree.Nodes(0).FirstNode
+        mouseUp.Invoke(Tree, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+        Assert.Equal(New List(Of String) From {"GALROLIO_MENU"}, opened)
+    End Sub
+
+    <Fact>
+    Public Sub SilentSaveLeavesANewVerificationUnsaved()
+        Start()
+        NewVerification(0)
+        Dim name As String = CStr(Tree.Nodes(0).FirstNode.GetValue(0))
+        File.Delete(name)
+        shell.SendToCurrent(EnumAgtUIEventType.AGT_UI_FILE_IS_DIRTY, New Object() {True})
+        Assert.False(File.Exists(name))
+    End Sub
+
+    <Fact>
+    Public Sub ReopenedVerificationShowsTheComputerName()
+        Start()
+        NewVerification(0)
+        Stubs.AnswerQueue.Enqueue(Path.Combine(folder, "computer.xml"))
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(401)
+        Stubs.AnswerQueue.Enqueue("Yes")        ' closing reopens it read-only, with the computer name stored in it
+        Menu(15)
+        Assert.True(CurrentDC().IsReadOnly)
+        Assert.Contains(AllNodes(), Function(n) CStr(n.GetValue(0)) = Environment.MachineName)
+    End Sub
+
 End Class
