@@ -346,13 +346,15 @@ namespace Interop.AgtAssayManagement
 
         public ScriptStep CurrentScriptStep { get; private set; }
 
-        /// <summary>Starts the run of the assay's chip set on the server's connection; the data go to dataFile.</summary>
+        /// <summary>Starts the run of the assay's chip set on the server's connection; the data go to dataFile,
+        /// which becomes the container's file (the assay file is left as it was).</summary>
         public void StartRun(object instrumentControl, int connectionHandle, string dataFile)
         {
             Chip chip = assay.Chipset.Chips.First();
             string packetFile = chip == null ? "" : chip.PacketFileName;
             instrumentControl.GetType().InvokeMember("StartRun", BindingFlags.InvokeMethod, null, instrumentControl,
                 new object[] { connectionHandle, assay.Chipset, dataFile, true, packetFile });
+            assay.Save(dataFile);
         }
 
         internal void StepChanged(int well)

@@ -312,4 +312,24 @@ Public Class InstrumentContextTests
         Send(2007, firmware)
         WaitFor(Function() Pane().TreeNode.ImageIndex = 7)
     End Sub
+
+    <Fact>
+    Public Sub Run_WritesItsOwnDataFileInTheDailyFolder_WhichTheDataContextShowsRunning()
+        shell.Registry.SetValue("DailyDirectory", "1")
+        Dim data As IAgtUIContext = CType(CreateObject("ZennoFen.CtrlDataContext"), IAgtUIContext)
+        shell.AddContext("ZennoFen.CtrlDataContext", data)
+        Dim assay As String = IO.File.ReadAllText(assayFile)
+        Start()
+        Connect()
+        ' An error box of the Data context would take this answer.
+        Stubs.AnswerQueue.Enqueue("OK")
+        Dim dataFile As String = StartRunBehindLicenceCheck()
+        Dim answer As String = Nothing
+        Assert.True(Stubs.AnswerQueue.TryDequeue(answer))
+        Assert.Equal(Path.Combine(folder, "Data"), Path.GetDirectoryName(Path.GetDirectoryName(dataFile)))
+        Assert.True(IO.File.Exists(dataFile))
+        Assert.Equal(assay, IO.File.ReadAllText(assayFile))
+        Assert.True(CBool(CType([Call](data, "FindFileNode", dataFile), TreeListNode).Tag))
+        WaitFor(Function() AppUpdates(1004).Any(Function(u) CInt(u(1)) = 3))
+    End Sub
 End Class
