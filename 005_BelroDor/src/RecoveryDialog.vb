@@ -222,7 +222,7 @@ MakeConnectionVbErr:
     End Function
 
     ''' <summary>
-    ''' Stays readable after OK, because the dialog is hidden rather than closed.
+    ''' Stays readable after OK: a dialog ended by its DialogResult is closed but not disposed.
     ''' </summary>
     Public ReadOnly Property RecoveryInfo() As Dictionary(Of Integer, RecoveryFileInfo)
         Get
@@ -252,7 +252,7 @@ MakeConnectionVbErr:
             Call ShowError(ex)
         End Try
 
-        Me.Hide()
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub ctrlRecFrame_StopRun(ByVal Sender As System.Object, ByVal e As System.EventArgs) Handles ctrlRecFrame.StopRun

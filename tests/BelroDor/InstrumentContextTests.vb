@@ -332,4 +332,20 @@ Public Class InstrumentContextTests
         Assert.True(CBool(CType([Call](data, "FindFileNode", dataFile), TreeListNode).Tag))
         WaitFor(Function() AppUpdates(1004).Any(Function(u) CInt(u(1)) = 3))
     End Sub
+
+    <Fact>
+    Public Sub Recovery_OfTwoRuns_LeavesTheMainWindowUsable()
+        Dim simulation As String = Directory.GetFiles(folder, "*.xad").First()
+        Dim files As String() = {Path.Combine(folder, "First.xad"), Path.Combine(folder, "Second.xad")}
+        For Each file As String In files
+            IO.File.Copy(simulation, file)
+        Next
+        shell.Registry.SetValue("DefaultCrashRecoverySettings", files(0) & ",-1;" & files(1) & ",-1;")
+        Stubs.AnswerQueue.Enqueue("OK")
+        Start()
+        Assert.True(shell.Form.Enabled)
+        Assert.Equal("", shell.Setting("DefaultCrashRecoverySettings"))
+        Assert.Contains("Run Aborted after UI crashed on port -1", IO.File.ReadAllText(files(0)))
+        Assert.Contains("Run Aborted after UI crashed on port -1", IO.File.ReadAllText(files(1)))
+    End Sub
 End Class
