@@ -108,9 +108,9 @@ namespace Interop.AgtAssayManagement
             if (chip != null) chip.AssayHeader.Owner = userId;
         }
 
+        /// <summary>This holder lets go of the container; it stays open for the others that were handed it (Close closes it).</summary>
         public void ReleaseDC()
         {
-            Close();
         }
 
         /// <summary>Reads a file and writes it as a new file in the current format.</summary>
