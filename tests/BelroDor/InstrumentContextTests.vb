@@ -360,4 +360,20 @@ Public Class InstrumentContextTests
         Assert.Equal(dataFile, handed.FileName)
         Assert.NotNull(handed.Chipset)
     End Sub
+
+    <Fact>
+    Public Sub OpenAssay_ShowsEachChipTypesImageInTheTree()
+        Start()
+        ' Demo RNA, cell and lipid assays: the tree's images 10, 2 and 13.
+        For Each kind As Tuple(Of String, String, Integer) In {Tuple.Create("CLASS_CELL", "SUBCLASS_CELL_RNA_Nano_Default", 10),
+                                                               Tuple.Create("CLASS_CELL", "SUBCLASS_DEFAULT", 2),
+                                                               Tuple.Create("CLASS_GLYCAN_ASSAY", "SUBCLASS_LIPID_NSC", 13)}
+            Dim file As String = Path.Combine(folder, kind.Item2 & ".xsy")
+            IO.File.WriteAllText(file, IO.File.ReadAllText(assayFile).Replace("<Chipset Type=""TYPE_MO""", "<Chipset Type=""ASSAY_RUN""").Replace("DemoMode=""false""", "DemoMode=""true""") _
+                .Replace("Class=""CLASS_RNA"" SubClass=""SUBCLASS_RNA_NANO""", "Class=""" & kind.Item1 & """ SubClass=""" & kind.Item2 & """"))
+            shell.MenuCommand(13001, file)
+            Assert.Equal(file, Pane().AssayFile)
+            Assert.Equal(kind.Item3, Pane().TreeNode.ImageIndex)
+        Next
+    End Sub
 End Class
