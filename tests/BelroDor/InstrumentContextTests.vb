@@ -312,4 +312,68 @@ Public Class InstrumentContextTests
         Send(2007, firmware)
         WaitFor(Function() Pane().TreeNode.ImageIndex = 7)
     End Sub
+
+    <Fact>
+    Public Sub Run_WritesItsOwnDataFileInTheDailyFolder_WhichTheDataContextShowsRunning()
+        shell.Registry.SetValue("DailyDirectory", "1")
+        Dim data As IAgtUIContext = CType(CreateObject("ZennoFen.CtrlDataContext"), IAgtUIContext)
+        shell.AddContext("ZennoFen.CtrlDataContext", data)
+        Dim assay As String = IO.File.ReadAllText(assayFile)
+        Start()
+        Connect()
+        ' An error box of the Data context would take this answer.
+        Stubs.AnswerQueue.Enqueue("OK")
+        Dim dataFile As String = StartRunBehindLicenceCheck()
+        Dim answer As String = Nothing
+        Assert.True(Stubs.AnswerQueue.TryDequeue(answer))
+        Assert.Equal(Path.Combine(folder, "Data"), Path.GetDirectoryName(Path.GetDirectoryName(dataFile)))
+        Assert.True(IO.File.Exists(dataFile))
+        Assert.Equal(assay, IO.File.ReadAllText(assayFile))
+        Assert.True(CBool(CType([Call](data, "FindFileNode", dataFile), TreeListNode).Tag))
+        WaitFor(Function() AppUpdates(1004).Any(Function(u) CInt(u(1)) = 3))
+    End Sub
+
+    <Fact>
+    Public Sub Recovery_OfTwoRuns_LeavesTheMainWindowUsable()
+        Dim simulation As String = Directory.GetFiles(folder, "*.xad").First()
+        Dim files As String() = {Path.Combine(folder, "First.xad"), Path.Combine(folder, "Second.xad")}
+        For Each file As String In files
+            IO.File.Copy(simulation, file)
+        Next
+        shell.Registry.SetValue("DefaultCrashRecoverySettings", files(0) & ",-1;" & files(1) & ",-1;")
+        Stubs.AnswerQueue.Enqueue("OK")
+        Start()
+        Assert.True(shell.Form.Enabled)
+        Assert.Equal("", shell.Setting("DefaultCrashRecoverySettings"))
+        Assert.Contains("Run Aborted after UI crashed on port -1", IO.File.ReadAllText(files(0)))
+        Assert.Contains("Run Aborted after UI crashed on port -1", IO.File.ReadAllText(files(1)))
+    End Sub
+
+    <Fact>
+    Public Sub Recovery_HandsTheDataContextAnOpenFile()
+        Dim dataFile As String = Path.Combine(folder, "Interrupted.xad")
+        IO.File.Copy(Directory.GetFiles(folder, "*.xad").First(), dataFile)
+        shell.Registry.SetValue("DefaultCrashRecoverySettings", dataFile & ",-1;")
+        Stubs.AnswerQueue.Enqueue("OK")
+        Start()
+        Dim handed As Interop.AgtAssayManagement.Assay = CType(AppUpdates(1002).Single()(1), Interop.AgtAssayManagement.Assay)
+        Assert.Equal(dataFile, handed.FileName)
+        Assert.NotNull(handed.Chipset)
+    End Sub
+
+    <Fact>
+    Public Sub OpenAssay_ShowsEachChipTypesImageInTheTree()
+        Start()
+        ' Demo RNA, cell and lipid assays: the tree's images 10, 2 and 13.
+        For Each kind As Tuple(Of String, String, Integer) In {Tuple.Create("CLASS_CELL", "SUBCLASS_CELL_RNA_Nano_Default", 10),
+                                                               Tuple.Create("CLASS_CELL", "SUBCLASS_DEFAULT", 2),
+                                                               Tuple.Create("CLASS_GLYCAN_ASSAY", "SUBCLASS_LIPID_NSC", 13)}
+            Dim file As String = Path.Combine(folder, kind.Item2 & ".xsy")
+            IO.File.WriteAllText(file, IO.File.ReadAllText(assayFile).Replace("<Chipset Type=""TYPE_MO""", "<Chipset Type=""ASSAY_RUN""").Replace("DemoMode=""false""", "DemoMode=""true""") _
+                .Replace("Class=""CLASS_RNA"" SubClass=""SUBCLASS_RNA_NANO""", "Class=""" & kind.Item1 & """ SubClass=""" & kind.Item2 & """"))
+            shell.MenuCommand(13001, file)
+            Assert.Equal(file, Pane().AssayFile)
+            Assert.Equal(kind.Item3, Pane().TreeNode.ImageIndex)
+        Next
+    End Sub
 End Class
