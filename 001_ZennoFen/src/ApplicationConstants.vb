@@ -197,13 +197,12 @@ Friend Module ApplicationConstants
 
     ''' <summary>
     ''' Opening with FileShare.None fails with IOException when any other handle is open, and that
-    ''' is reported as True. Other exception types reach the caller.
+    ''' is reported as True. A missing file is not open and is not created. Other exception types
+    ''' reach the caller.
     ''' </summary>
     Public Function IsFileOpen(ByRef filePath As String, ByVal mode As FileAccess) As Boolean
         Try
-            ' OpenOrCreate makes an empty file when the path does not exist, and then the result
-            ' is False.
-            Using stream As New FileStream(filePath, FileMode.OpenOrCreate, mode, FileShare.None)
+            Using stream As New FileStream(filePath, FileMode.Open, mode, FileShare.None)
                 Try
                     ' Reading past the end of an empty file returns -1 and does not throw.
                     stream.ReadByte()
@@ -215,6 +214,8 @@ Friend Module ApplicationConstants
                     stream.Dispose()
                 End Try
             End Using
+        Catch ex As FileNotFoundException
+            Return False
         Catch ex As IOException
             Return True
         End Try

@@ -91,9 +91,9 @@ Partial Public NotInheritable Class CtrlDataContext
                         vespucciDC.BeginCommentBlock(3, meaning)
                         extLinks = vespucciDC.Chipset.ExternalLinks
                         extLink = extLinks.Add("", , , 3)
-                        extLink.Path = pdfPath
-                        extLink.LinkType = LinkType_Constants.enumLinkType_Constants_PDF
-                        extLink.Status = Status_Constants.enumStatus_Constants_Valid
+                        extLink.Path(, 3) = pdfPath
+                        extLink.LinkType(, 3) = LinkType_Constants.enumLinkType_Constants_PDF
+                        extLink.Status(, 3) = Status_Constants.enumStatus_Constants_Valid
                         extLinks = Nothing
                         vespucciDC.EndCommentBlock(3)
                         ' Only the PDF file name goes into the comment, prefixed with .\ so the

@@ -175,15 +175,15 @@ Module modAppConstants
   End Function
  
   ''' <summary>
-  ''' True when the file cannot be opened exclusively. FileMode.OpenOrCreate creates a missing file
-  ''' as an empty file. ReadByte on an empty file returns -1 without throwing, so that file is
-  ''' reported as not open.
+  ''' True when the file cannot be opened exclusively. A missing file is not open and is not
+  ''' created. ReadByte on an empty file returns -1 without throwing, so that file is reported as
+  ''' not open.
   ''' </summary>
   Public Function IsFileOpen(ByRef filePath As String) As Boolean
     Try
       ' FileShare.None makes the open fail with IOException while any other handle is open.
       ' Exceptions other than IOException, such as access denied, are not caught.
-      Using stream = New FileStream(filePath, FileMode.OpenOrCreate, FileAccess.Read, FileShare.None)
+      Using stream = New FileStream(filePath, FileMode.Open, FileAccess.Read, FileShare.None)
         Try
           stream.ReadByte()
           Return False
@@ -194,6 +194,8 @@ Module modAppConstants
           stream.Dispose()
         End Try
       End Using
+    Catch exp As FileNotFoundException
+      Return False
     Catch exp As IOException
       Return True
     End Try

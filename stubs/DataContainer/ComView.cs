@@ -12,34 +12,35 @@ using Interop.msxml4;
 
 namespace Interop.AgtDataContainer
 {
-    /// <summary>Chip set types; Chipset.Type indexes the schema's AssayTypeNames in this order.</summary>
+    /// <summary>Chip set types, 0 none; Chipset.Type indexes the schema's AssayTypeNames in this order.</summary>
     public enum TypeConstants
     {
-        TYPE_MO = 0,
-        TYPE_CA = 1,
-        CHIPSET = 2,
-        CHIPSET_TYPE_PLATE = 3,
-        TYPE_DIRECT = 4,
-        TYPE_PICO = 5,
-        TYPE_RNA = 6,
-        ASSAY_RUN = 7,
-        VALIDATION = 8,
+        TYPE_MO = 1,
+        TYPE_CA = 2,
+        CHIPSET = 3,
+        CHIPSET_TYPE_PLATE = 4,
+        TYPE_DIRECT = 5,
+        TYPE_PICO = 6,
+        TYPE_RNA = 7,
+        ASSAY_RUN = 8,
+        VALIDATION = 9,
     }
 
+    /// <summary>File types, 0 none.</summary>
     public enum FileTypeConstants
     {
-        FILE_TYPE_ASSAY = 0,
-        FILE_TYPE_DATA = 1,
-        FILE_TYPE_CELLULAR = 2,
-        FILE_TYPE_COMPARISON = 3,
-        FILE_TYPE_MINIGEL = 4,
-        FILE_TYPE_UNKNOWN = 5,
+        FILE_TYPE_ASSAY = 1,
+        FILE_TYPE_DATA = 2,
+        FILE_TYPE_CELLULAR = 3,
+        FILE_TYPE_COMPARISON = 4,
+        FILE_TYPE_MINIGEL = 5,
+        FILE_TYPE_UNKNOWN = 6,
     }
 
-    /// <summary>Assay classes; AssayHeader.Class indexes the schema's AssayClassNames in this order.</summary>
+    /// <summary>Assay classes, 0 none; AssayHeader.Class indexes the schema's AssayClassNames in this order.</summary>
     public enum ClassConstants
     {
-        CLASS_DNA = 0,
+        CLASS_DNA = 1,
         CLASS_RNA,
         CLASS_PROTEIN,
         CLASS_CELL,

@@ -190,6 +190,8 @@ namespace Host
                     Current.Control.Visible = false;
             }
             Current = target;
+            // The new context's menus start from its own bands, not from the state the last context left.
+            visible_.Clear(); enable_.Clear(); checked_.Clear(); caption_.Clear(); toolTip_.Clear();
             if (target.Control != null)
                 target.Control.Visible = true;
             target.Context.Enter();
@@ -341,6 +343,8 @@ namespace Host
             foreach (var menu in AllItems(menuBar_.Items).OfType<ToolStripMenuItem>().Reverse())
                 if (menu.DropDownItems.Count > 0)
                     menu.Available = menu.DropDownItems.Cast<ToolStripItem>().Any(i => i.Available);
+            // Mono's MenuStrip lays out a menu made available again only when asked.
+            menuBar_.PerformLayout();
         }
 
         private ToolStripItem Apply(ToolStripItem item, Tool tool)
@@ -619,7 +623,8 @@ namespace Host
 
         public void SetChipImage(int chipType, string well, bool blnHighlight = false)
         {
-            chipImage_ = chipType == 0 ? "" : "chip " + chipType + (string.IsNullOrWhiteSpace(well) ? "" : ", well " + well.Trim());
+            // The callers clear the image with chip type 0 and no well; any other pair shows.
+            chipImage_ = chipType == 0 && string.IsNullOrWhiteSpace(well) ? "" : "chip " + chipType + (string.IsNullOrWhiteSpace(well) ? "" : ", well " + well.Trim());
             ShowContextBar();
         }
 

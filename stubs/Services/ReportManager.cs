@@ -121,10 +121,15 @@ namespace Interop.AgtReportManager
     public class CAgtReportManagerClass : CAgtReportManager
     {
         private static readonly string[] DataProperties = { "ProductInfo", "ProductVersion", "CopyrightInfo", "AssayClass", "AssayType",
-            "LadderId", "SmearSpecified", "StandardCurve", "CalibrationAnalysis", "DataFileType", "FileType", "DataFileVersion" };
+            "LadderId", "SmearSpecified", "StandardCurve", "CalibrationAnalysis", "DataFileType", "FileType", "DataFileVersion",
+            "AssayTableDetails" };
         private static readonly string[] ValidationProperties = { "ProductInfo", "ProductVersion", "CopyrightInfo", "Overall_Validation_Status",
             "Overall_Validation_Result", "Overall_IQSW_result", "Overall_IQHW_result", "Overall_OQSW_result", "Overall_OQHW_result",
-            "Total_IQSW_tests", "Total_IQHW_tests", "Total_OQSW_tests", "Total_OQHW_tests" };
+            "Total_IQSW_tests", "Total_IQHW_tests", "Total_OQSW_tests", "Total_OQHW_tests", "Overall_OQSW_Other_result",
+            "Overall_OQSW_ACE_DNA_result", "Overall_OQSW_ACE_RNA_result", "Overall_OQSW_Protein_result", "Overall_OQSW_Other_Molecules_result",
+            "Overall_OQSW_Cells_result", "Overall_OQSW_Mdx_result", "Total_OQSW_Other_tests", "Total_OQSW_ACE_DNA_tests",
+            "Total_OQSW_ACE_RNA_tests", "Total_OQSW_Protein_tests", "Total_OQSW_Other_Molecules_tests", "Total_OQSW_Cells_tests",
+            "Total_OQSW_Mdx_tests" };
 
         private IAgtReporterCallBack callback;
         private object registry;

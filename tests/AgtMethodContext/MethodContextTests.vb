@@ -505,4 +505,68 @@ Public Class MethodContextTests
         Send(4010)
         Assert.True(Tree().Enabled)
     End Sub
+
+    ' ---- 9. the shell's menus and context bar, missing files, tab captions, the report ----
+
+    <Fact>
+    Public Sub TheMenuBarShowsTheFileMenuWithItsCommandsAndTheRecentAssays()
+        Dim assayFile As String = CopyAssay("menu.xsy")
+        Start()
+        Menu(13001, assayFile)
+
+        Dim fileMenu As ToolStripMenuItem = shell.Form.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)().Single(Function(m) CInt(m.Tag) = 18)
+        Assert.True(fileMenu.Visible)
+        Dim shown As List(Of Integer) = fileMenu.DropDownItems.Cast(Of ToolStripItem)().Where(Function(i) i.Available).Select(Function(i) CInt(i.Tag)).ToList()
+        ' Close, Close all, Save As, Undo, Import, Page setup and the recent assay.
+        Assert.Empty({15, 50, 10, 78, 49, 12, 37}.Except(shown))
+    End Sub
+
+    <Fact>
+    Public Sub ASampleNodeShowsItsChipAndWellInTheContextBar()
+        Dim assayFile As String = CopyAssay("well.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Click("Root/1/2")
+
+        Dim bar As Label = shell.Form.Controls.OfType(Of SplitContainer)().Single().Panel2.Controls.OfType(Of Label)().Single()
+        Assert.EndsWith("well 2", bar.Text)
+    End Sub
+
+    <Fact>
+    Public Sub AMissingFileIsReportedAndNotCreated()
+        Dim missing As String = Path.Combine(folder, "missing.xsy")
+        Start()
+        Stubs.AnswerQueue.Enqueue("OK")
+        Menu(13001, missing)
+
+        Assert.False(Stubs.AnswerQueue.TryDequeue(Nothing))
+        Assert.False(File.Exists(missing))
+        Assert.Empty(OpenFiles())
+    End Sub
+
+    <Fact>
+    Public Sub AfterAReturnToTheContextANodeSendsTheTabCaptionsAgain()
+        Dim assayFile As String = CopyAssay("return.xsy")
+        Start()
+        Menu(13001, assayFile)
+        Dim data As Host.Shell.LoadedContext = shell.AddContext("ZennoFen.CtrlDataContext", CType(CreateObject("ZennoFen.CtrlDataContext"), IAgtUIContext))
+        Assert.True(shell.SwitchTo(data))
+        shell.FrameworkUpdates.Clear()
+
+        Assert.True(shell.SwitchTo(shell.FindContext(ProgId)))
+        Click("Root/1/1")
+        Assert.Contains(shell.FrameworkUpdates, Function(u) u.Key = 2 AndAlso CStr(CType(u.Value, Array).GetValue(0)) = "General Properties|Assay Properties|Chip Summary|Result Flagging|Log Books")
+    End Sub
+
+    <Fact>
+    Public Sub TheReportCarriesTheAssaysTableCount()
+        Dim assayFile As String = CopyAssay("tables.xsy")
+        Dim report As String = Path.Combine(folder, "tables.html")
+        Start()
+        Menu(13001, assayFile)
+
+        Stubs.AnswerQueue.Enqueue(report)
+        Menu(29)
+        Assert.Matches("<td>AssayTableDetails</td><td>[1-9][0-9]*</td>", File.ReadAllText(report))
+    End Sub
 End Class

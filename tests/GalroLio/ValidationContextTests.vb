@@ -303,4 +303,19 @@ Public Class ValidationContextTests
         Assert.Empty(ShownTests())
     End Sub
 
+    ' ---- the shell's menus after another context ----
+
+    <Fact>
+    Public Sub AfterTheDataContextTheFileMenuShowsOnlyThisContextsCommands()
+        Assert.True(shell.SwitchTo(shell.AddContext("ZennoFen.CtrlDataContext", CType(CreateObject("ZennoFen.CtrlDataContext"), IAgtUIContext))))
+        Start()
+
+        Dim shown As List(Of Integer) = (From menu In shell.Form.MainMenuStrip.Items.OfType(Of ToolStripMenuItem)()
+                                         From item In menu.DropDownItems.Cast(Of ToolStripItem)()
+                                         Where item.Available Select CInt(item.Tag)).ToList()
+        Assert.Contains(8, shown)
+        ' Save, Save As, Export and Undo are the Data context's; this context never shows them.
+        Assert.Empty({9, 10, 11, 78}.Intersect(shown))
+    End Sub
+
 End Class

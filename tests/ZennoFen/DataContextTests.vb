@@ -594,4 +594,18 @@ Public Class DataContextTests
         Assert.NotEmpty(Directory.GetFiles(Path.Combine(folder, "Reports"), "run*"))
     End Sub
 
+    ' ---- 7. missing files ----
+
+    <Fact>
+    Public Sub AMissingFileIsReportedAndNotCreated()
+        Dim missing As String = Path.Combine(folder, "missing.xad")
+        Start()
+        Stubs.AnswerQueue.Enqueue("OK")
+        shell.Execute("menu 13001 " & missing)
+
+        Assert.False(Stubs.AnswerQueue.TryDequeue(Nothing))
+        Assert.False(File.Exists(missing))
+        Assert.Empty(OpenFiles())
+    End Sub
+
 End Class

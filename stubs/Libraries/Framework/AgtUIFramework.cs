@@ -109,6 +109,9 @@ namespace Interop.AgtUIFramework
         }
 
         public bool Has(int id) { return values_.ContainsKey(id); }
+
+        /// <summary>Forgets every value set: the items show as their bands give them.</summary>
+        public void Clear() { values_.Clear(); }
     }
 
     public interface IAgtStatusBar
