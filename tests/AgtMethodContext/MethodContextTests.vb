@@ -338,6 +338,7 @@ Public Class MethodContextTests
         Assert.Contains("print.xsy", text)
         Assert.Contains("RNA Nano", text)
         Assert.Contains("AssayClass", text)
+        Assert.Matches("<td>AssayTableDetails</td><td>[1-9][0-9]*</td>", text)
         Assert.Contains(CStr(FirstSample(CurrentAssay()).Name), text)
     End Sub
 
@@ -470,17 +471,5 @@ Public Class MethodContextTests
         Assert.True(shell.SwitchTo(shell.FindContext(ProgId)))
         Click("Root/1/1")
         Assert.Contains(shell.FrameworkUpdates, Function(u) u.Key = 2 AndAlso CStr(CType(u.Value, Array).GetValue(0)) = "General Properties|Assay Properties|Chip Summary|Result Flagging|Log Books")
-    End Sub
-
-    <Fact>
-    Public Sub TheReportCarriesTheAssaysTableCount()
-        Dim assayFile As String = CopyAssay("tables.xsy")
-        Dim report As String = Path.Combine(folder, "tables.html")
-        Start()
-        Menu(13001, assayFile)
-
-        Stubs.AnswerQueue.Enqueue(report)
-        Menu(29)
-        Assert.Matches("<td>AssayTableDetails</td><td>[1-9][0-9]*</td>", File.ReadAllText(report))
     End Sub
 End Class

@@ -244,6 +244,8 @@ Public Class InstrumentContextTests
         Assert.Equal(dataFile, AppUpdates(1002).Single()(0))
         Assert.Equal(dataFile, AppUpdates(1003).Single()(0))
         Assert.Contains("Run Aborted after UI crashed on port -1", IO.File.ReadAllText(dataFile))
+        ' The Data context is handed the file open.
+        Assert.NotNull(CType(AppUpdates(1002).Single()(1), Interop.AgtAssayManagement.Assay).Chipset)
     End Sub
 
     <Fact>
@@ -347,18 +349,6 @@ Public Class InstrumentContextTests
         Assert.Equal("", shell.Setting("DefaultCrashRecoverySettings"))
         Assert.Contains("Run Aborted after UI crashed on port -1", IO.File.ReadAllText(files(0)))
         Assert.Contains("Run Aborted after UI crashed on port -1", IO.File.ReadAllText(files(1)))
-    End Sub
-
-    <Fact>
-    Public Sub Recovery_HandsTheDataContextAnOpenFile()
-        Dim dataFile As String = Path.Combine(folder, "Interrupted.xad")
-        IO.File.Copy(Directory.GetFiles(folder, "*.xad").First(), dataFile)
-        shell.Registry.SetValue("DefaultCrashRecoverySettings", dataFile & ",-1;")
-        Stubs.AnswerQueue.Enqueue("OK")
-        Start()
-        Dim handed As Interop.AgtAssayManagement.Assay = CType(AppUpdates(1002).Single()(1), Interop.AgtAssayManagement.Assay)
-        Assert.Equal(dataFile, handed.FileName)
-        Assert.NotNull(handed.Chipset)
     End Sub
 
     <Fact>

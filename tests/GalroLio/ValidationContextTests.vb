@@ -150,6 +150,7 @@ Public Class ValidationContextTests
         Stubs.AnswerQueue.Enqueue("Yes")    ' "... saved as a read only file. Continue?"
         Menu(15)
         Assert.True(CurrentDC().IsReadOnly)
+        Assert.Contains(AllNodes(), Function(n) CStr(n.GetValue(0)) = Environment.MachineName)
         Assert.Contains(target, shell.AppUpdates.Where(Function(u) u.Key = 1008).Select(Function(u) CStr(CType(u.Value, Array).GetValue(1))))
     End Sub
 
@@ -320,19 +321,6 @@ Public Class ValidationContextTests
         File.Delete(name)
         shell.SendToCurrent(EnumAgtUIEventType.AGT_UI_FILE_IS_DIRTY, New Object() {True})
         Assert.False(File.Exists(name))
-    End Sub
-
-    <Fact>
-    Public Sub ReopenedVerificationShowsTheComputerName()
-        Start()
-        NewVerification(0)
-        Stubs.AnswerQueue.Enqueue(Path.Combine(folder, "computer.xml"))
-        Stubs.AnswerQueue.Enqueue("OK")
-        Menu(401)
-        Stubs.AnswerQueue.Enqueue("Yes")        ' closing reopens it read-only, with the computer name stored in it
-        Menu(15)
-        Assert.True(CurrentDC().IsReadOnly)
-        Assert.Contains(AllNodes(), Function(n) CStr(n.GetValue(0)) = Environment.MachineName)
     End Sub
 
     ' ---- the shell's menus after another context ----
