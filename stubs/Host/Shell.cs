@@ -417,12 +417,9 @@ namespace Host
 
         public void UnlockApp() { if (lockCount_ > 0) lockCount_--; contextSwitch_.Enabled = lockCount_ == 0; }
 
-        /// <summary>A message box; a queued answer (OK, Cancel, Abort, Retry, Ignore, Yes, No) is taken first.</summary>
+        /// <summary>A message box; a queued answer presses its button, as in any other modal dialog.</summary>
         public int Msgbox(string prompt, string title = "", AgtMsgBoxStyle style = AgtMsgBoxStyle.vbOKOnly)
         {
-            string answer;
-            if (Stubs.AnswerQueue.TryDequeue(out answer))
-                return (int)Enum.Parse(typeof(DialogResult), answer, true);
             var buttons = (MessageBoxButtons)((int)style & 7);
             var icon = (MessageBoxIcon)((int)style & 0x70);
             return (int)MessageBox.Show(Form, prompt, string.IsNullOrEmpty(title) ? AppName : title, buttons, icon);
