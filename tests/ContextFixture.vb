@@ -61,7 +61,7 @@ Public MustInherit Class ContextFixture
         Return CopyShipped("*.xsy", name)
     End Function
 
-    Private Function CopyShipped(ByVal pattern As String, ByVal name As String) As String
+    Protected Function CopyShipped(ByVal pattern As String, ByVal name As String) As String
         Dim source As String = Directory.GetFiles(Path.Combine(shell.Setting("InstallDirectory"), "Assays"), pattern).OrderBy(Function(f) f).First()
         Dim target As String = Path.Combine(folder, name)
         File.Copy(source, target)

@@ -7,14 +7,14 @@ Imports Interop.AgtUIFramework
 ''' set-up in ContextFixture), on copies of the shipped assay.
 ''' </summary>
 Public Class MethodContextTests
-    Inherits ContextFixture
+    Inherits FileContextTests
 
     ' Files a test left changed are rolled back in the close dialog at exit.
     Public Sub New()
-        MyBase.New("AgtMethodContext.CtrMethodContext", "agtmethod", "No")
+        MyBase.New("AgtMethodContext.CtrMethodContext", "agtmethod", ".xsy", "No")
     End Sub
 
-    Private Sub Menu(ByVal id As Integer, ByVal ParamArray args() As Object)
+    Protected Overrides Sub Menu(ByVal id As Integer, ByVal ParamArray args() As Object)
         shell.MenuCommand(id, args)
         Wait()
     End Sub
@@ -191,23 +191,6 @@ Public Class MethodContextTests
     End Sub
 
     <Fact>
-    Public Sub SaveInSecureModeIsSignedAndMakesANewVersion()
-        Dim assayFile As String = CopyAssay("secure.xsy")
-        Start(secure:=True)
-        Menu(13001, assayFile)
-        Dim version As Integer = CInt(CurrentAssay().Version)
-        Rename("Signed")
-
-        Stubs.AnswerQueue.Enqueue(Environment.UserName & ";secret;checked")
-        Menu(9)
-
-        Assert.False(IsDirty())
-        Assert.Equal("Signed", SavedSampleName(assayFile))
-        Assert.True(CInt(CurrentAssay().Version) > version)
-        Assert.Contains("checked", CStr(CurrentAssay().VersionInfo.xml))
-    End Sub
-
-    <Fact>
     Public Sub ARefusedSignatureKeepsTheChangesUnsaved()
         Dim assayFile As String = CopyAssay("refused.xsy")
         Start(secure:=True)
@@ -238,54 +221,6 @@ Public Class MethodContextTests
         Assert.Empty(OpenFiles())
         Assert.Equal(saved, SavedSampleName(assayFile))
         Assert.DoesNotContain("Root/1", Keys(Tree().Nodes))
-    End Sub
-
-    <Fact>
-    Public Sub CancelInTheSavePromptKeepsTheFileOpenAndChanged()
-        Dim assayFile As String = CopyAssay("cancel.xsy")
-        Start()
-        Menu(13001, assayFile)
-        Rename("Kept")
-
-        Stubs.AnswerQueue.Enqueue("Cancel")
-        Stubs.AnswerQueue.Enqueue("OK")
-        Menu(15)
-
-        Assert.Equal({assayFile}, OpenFiles())
-        Assert.True(IsDirty())
-        Assert.Equal("Kept", CStr(FirstSample(CurrentAssay()).Name))
-    End Sub
-
-    <Fact>
-    Public Sub CloseAllSavesTheChangedFilesWhenTheCloseDialogSaysYes()
-        Dim first As String = CopyAssay("all1.xsy")
-        Dim second As String = CopyAssay("all2.xsy")
-        Start()
-        Menu(13001, first)
-        Rename("First")
-        Menu(13001, second)
-        Rename("Second")
-
-        Stubs.AnswerQueue.Enqueue("Yes")
-        Menu(50)
-
-        Assert.Empty(OpenFiles())
-        Assert.Equal("First", SavedSampleName(first))
-        Assert.Equal("Second", SavedSampleName(second))
-    End Sub
-
-    <Fact>
-    Public Sub CancelInTheCloseDialogClosesNothing()
-        Dim assayFile As String = CopyAssay("keep.xsy")
-        Start()
-        Menu(13001, assayFile)
-        Rename("Changed")
-
-        Stubs.AnswerQueue.Enqueue("Cancel")
-        Menu(50)
-
-        Assert.Equal({assayFile}, OpenFiles())
-        Assert.True(IsDirty())
     End Sub
 
     <Fact>
@@ -340,14 +275,6 @@ Public Class MethodContextTests
         Assert.Contains("AssayClass", text)
         Assert.Matches("<td>AssayTableDetails</td><td>[1-9][0-9]*</td>", text)
         Assert.Contains(CStr(FirstSample(CurrentAssay()).Name), text)
-    End Sub
-
-    <Fact>
-    Public Sub PageSetupKeepsTheChosenOrientation()
-        Start()
-        Stubs.AnswerQueue.Enqueue("Landscape")
-        Menu(12)
-        Assert.Equal("Landscape", shell.Setting("ReportOrientation"))
     End Sub
 
     ' ---- 7. export and the silent events ----
@@ -421,7 +348,7 @@ Public Class MethodContextTests
         Assert.True(Tree().Enabled)
     End Sub
 
-    ' ---- 9. the shell's menus and context bar, missing files, tab captions, the report ----
+    ' ---- 9. the shell's menus and context bar, tab captions ----
 
     <Fact>
     Public Sub TheMenuBarShowsTheFileMenuWithItsCommandsAndTheRecentAssays()
@@ -445,18 +372,6 @@ Public Class MethodContextTests
 
         Dim bar As Label = shell.Form.Controls.OfType(Of SplitContainer)().Single().Panel2.Controls.OfType(Of Label)().Single()
         Assert.EndsWith("well 2", bar.Text)
-    End Sub
-
-    <Fact>
-    Public Sub AMissingFileIsReportedAndNotCreated()
-        Dim missing As String = Path.Combine(folder, "missing.xsy")
-        Start()
-        Stubs.AnswerQueue.Enqueue("OK")
-        Menu(13001, missing)
-
-        Assert.False(Stubs.AnswerQueue.TryDequeue(Nothing))
-        Assert.False(File.Exists(missing))
-        Assert.Empty(OpenFiles())
     End Sub
 
     <Fact>

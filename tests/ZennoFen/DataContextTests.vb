@@ -7,14 +7,14 @@ Imports Interop.AgtUIFramework
 ''' set-up in ContextFixture), on copies of the shipped chip data file.
 ''' </summary>
 Public Class DataContextTests
-    Inherits ContextFixture
+    Inherits FileContextTests
 
     ' Files a test left changed are rolled back in the close dialog at exit.
     Public Sub New()
-        MyBase.New("ZennoFen.CtrlDataContext", "zennofen", "No")
+        MyBase.New("ZennoFen.CtrlDataContext", "zennofen", ".xad", "No")
     End Sub
 
-    Private Sub Menu(ByVal id As Integer, ByVal ParamArray args() As Object)
+    Protected Overrides Sub Menu(ByVal id As Integer, ByVal ParamArray args() As Object)
         shell.MenuCommand(id, args)
         Application.DoEvents()
     End Sub
@@ -254,22 +254,6 @@ Public Class DataContextTests
     End Sub
 
     <Fact>
-    Public Sub SaveInSecureModeIsSignedAndMakesANewVersion()
-        Dim dataFile As String = CopyData("secure.xad")
-        Start(secure:=True)
-        Menu(13001, dataFile)
-        Dim version As Integer = CInt(CurrentAssay().Version)
-        Rename("Signed")
-
-        Stubs.AnswerQueue.Enqueue(Environment.UserName & ";secret;checked")
-        Menu(9)
-
-        Assert.False(IsDirty())
-        Assert.Equal("Signed", SavedSampleName(dataFile))
-        Assert.True(CInt(CurrentAssay().Version) > version)
-    End Sub
-
-    <Fact>
     Public Sub UndoRollsTheChangesBack()
         Dim dataFile As String = CopyData("undo.xad")
         Start()
@@ -359,54 +343,6 @@ Public Class DataContextTests
         Assert.Equal(saved, SavedSampleName(dataFile))
     End Sub
 
-    <Fact>
-    Public Sub CancelInTheSavePromptKeepsTheFileOpenAndChanged()
-        Dim dataFile As String = CopyData("cancel.xad")
-        Start()
-        Menu(13001, dataFile)
-        Rename("Kept")
-
-        Stubs.AnswerQueue.Enqueue("Cancel")
-        Stubs.AnswerQueue.Enqueue("OK")
-        Menu(15)
-
-        Assert.Equal({dataFile}, OpenFiles())
-        Assert.True(IsDirty())
-        Assert.False(Stubs.AnswerQueue.TryDequeue(Nothing))
-    End Sub
-
-    <Fact>
-    Public Sub CloseAllSavesTheChangedFilesWhenTheCloseDialogSaysYes()
-        Dim first As String = CopyData("all1.xad")
-        Dim second As String = CopyData("all2.xad")
-        Start()
-        Menu(13001, first)
-        Rename("First")
-        Menu(13001, second)
-        Rename("Second")
-
-        Stubs.AnswerQueue.Enqueue("Yes")
-        Menu(50)
-
-        Assert.Empty(OpenFiles())
-        Assert.Equal("First", SavedSampleName(first))
-        Assert.Equal("Second", SavedSampleName(second))
-    End Sub
-
-    <Fact>
-    Public Sub CancelInTheCloseDialogClosesNothing()
-        Dim dataFile As String = CopyData("keep.xad")
-        Start()
-        Menu(13001, dataFile)
-        Rename("Changed")
-
-        Stubs.AnswerQueue.Enqueue("Cancel")
-        Menu(50)
-
-        Assert.Equal({dataFile}, OpenFiles())
-        Assert.True(IsDirty())
-    End Sub
-
     ' ---- 5. print, export, import ----
 
     <Fact>
@@ -475,15 +411,6 @@ Public Class DataContextTests
         Assert.DoesNotContain("Sample 2", File.ReadAllText(selected))
     End Sub
 
-    <Fact>
-    Public Sub PageSetupKeepsTheChosenOrientation()
-        Start()
-        Stubs.AnswerQueue.Enqueue("Landscape")
-        Menu(12)
-
-        Assert.Equal("Landscape", shell.Setting("ReportOrientation"))
-    End Sub
-
     ' ---- 6. files being acquired ----
 
     <Fact>
@@ -510,19 +437,4 @@ Public Class DataContextTests
         Assert.Equal("Measured", SavedSampleName(dataFile))
         Assert.NotEmpty(Directory.GetFiles(Path.Combine(folder, "Reports"), "run*"))
     End Sub
-
-    ' ---- 7. missing files ----
-
-    <Fact>
-    Public Sub AMissingFileIsReportedAndNotCreated()
-        Dim missing As String = Path.Combine(folder, "missing.xad")
-        Start()
-        Stubs.AnswerQueue.Enqueue("OK")
-        shell.Execute("menu 13001 " & missing)
-
-        Assert.False(Stubs.AnswerQueue.TryDequeue(Nothing))
-        Assert.False(File.Exists(missing))
-        Assert.Empty(OpenFiles())
-    End Sub
-
 End Class
