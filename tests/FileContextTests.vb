@@ -1,6 +1,6 @@
 ''' <summary>
-''' The file jobs that the Data and the Assay context do alike (save prompt, close dialog, secure save, page
-''' setup, a missing file), each run by both contexts' test classes on copies of their own shipped file.
+''' The file jobs that the Data and the Assay context do alike (save, undo, save prompt, close dialog, secure
+''' save, page setup, a missing file), each run by both contexts' test classes on copies of their own shipped file.
 ''' </summary>
 Public MustInherit Class FileContextTests
     Inherits ContextFixture
@@ -20,6 +20,38 @@ Public MustInherit Class FileContextTests
     Private Function CopyFile(ByVal name As String) As String
         Return CopyShipped("*" & extension, name & extension)
     End Function
+
+    <Fact>
+    Public Sub SaveCommitsTheChangesAndStartsANewTransaction()
+        Dim file As String = CopyFile("save")
+        Start()
+        Menu(13001, file)
+        Rename("Saved sample")
+        Assert.True(IsDirty())
+
+        Menu(9)
+
+        Assert.False(IsDirty())
+        Assert.Equal("Saved sample", SavedSampleName(file))
+        Rename("Next change")
+        Assert.True(IsDirty())
+    End Sub
+
+    <Fact>
+    Public Sub UndoRollsTheChangesBack()
+        Dim file As String = CopyFile("undo")
+        Start()
+        Menu(13001, file)
+        Dim saved As String = CStr(FirstSample(CurrentAssay()).Name)
+        Rename("Undone")
+
+        Menu(78)
+
+        Assert.False(IsDirty())
+        Assert.Equal(saved, CStr(FirstSample(CurrentAssay()).Name))
+        Rename("Tracked again")
+        Assert.True(IsDirty())
+    End Sub
 
     <Fact>
     Public Sub SaveInSecureModeIsSignedAndMakesANewVersion()

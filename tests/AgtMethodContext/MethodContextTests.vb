@@ -157,22 +157,6 @@ Public Class MethodContextTests
     ' ---- 3. save ----
 
     <Fact>
-    Public Sub SaveCommitsTheChangesAndRestartsTheTransaction()
-        Dim assayFile As String = CopyAssay("save.xsy")
-        Start()
-        Menu(13001, assayFile)
-        Rename("Saved sample")
-        Assert.True(IsDirty())
-
-        Menu(9)
-
-        Assert.False(IsDirty())
-        Assert.Equal("Saved sample", SavedSampleName(assayFile))
-        Rename("Next change")
-        Assert.True(IsDirty())
-    End Sub
-
-    <Fact>
     Public Sub SaveAsWritesTheNewFileAndRenamesItsNode()
         Dim assayFile As String = CopyAssay("old.xsy")
         Dim newFile As String = Path.Combine(folder, "new.xsy")
@@ -221,22 +205,6 @@ Public Class MethodContextTests
         Assert.Empty(OpenFiles())
         Assert.Equal(saved, SavedSampleName(assayFile))
         Assert.DoesNotContain("Root/1", Keys(Tree().Nodes))
-    End Sub
-
-    <Fact>
-    Public Sub UndoRollsTheTransactionBack()
-        Dim assayFile As String = CopyAssay("undo.xsy")
-        Start()
-        Menu(13001, assayFile)
-        Dim saved As String = CStr(FirstSample(CurrentAssay()).Name)
-        Rename("Undone")
-
-        Menu(78)
-
-        Assert.False(IsDirty())
-        Assert.Equal(saved, CStr(FirstSample(CurrentAssay()).Name))
-        Rename("Tracked again")
-        Assert.True(IsDirty())
     End Sub
 
     ' ---- 5. import ----

@@ -204,22 +204,6 @@ Public Class DataContextTests
     ' ---- 3. save ----
 
     <Fact>
-    Public Sub SaveCommitsTheChangesAndStartsANewTransaction()
-        Dim dataFile As String = CopyData("save.xad")
-        Start()
-        Menu(13001, dataFile)
-        Rename("Saved sample")
-        Assert.True(IsDirty())
-
-        Menu(9)
-
-        Assert.False(IsDirty())
-        Assert.Equal("Saved sample", SavedSampleName(dataFile))
-        Rename("Next change")
-        Assert.True(IsDirty())
-    End Sub
-
-    <Fact>
     Public Sub SaveAsWritesTheNewFileAndTellsTheFrameworkOfTheNewName()
         Dim dataFile As String = CopyData("old.xad")
         Dim newFile As String = Path.Combine(folder, "new.xad")
@@ -251,22 +235,6 @@ Public Class DataContextTests
         Assert.True(File.Exists(assayFile))
         Assert.Equal({dataFile}, OpenFiles())
         Assert.Equal(assayFile, CStr(CType(shell.AppUpdates.Last(Function(u) u.Key = 1015).Value, Array).GetValue(0)))
-    End Sub
-
-    <Fact>
-    Public Sub UndoRollsTheChangesBack()
-        Dim dataFile As String = CopyData("undo.xad")
-        Start()
-        Menu(13001, dataFile)
-        Dim saved As String = CStr(FirstSample(CurrentAssay()).Name)
-        Rename("Undone")
-
-        Menu(78)
-
-        Assert.False(IsDirty())
-        Assert.Equal(saved, CStr(FirstSample(CurrentAssay()).Name))
-        Rename("Tracked again")
-        Assert.True(IsDirty())
     End Sub
 
     <Fact>
