@@ -620,8 +620,7 @@ namespace Host
 
         public void SetChipImage(int chipType, string well, bool blnHighlight = false)
         {
-            // The callers clear the image with chip type 0 and no well; any other pair shows.
-            chipImage_ = chipType == 0 && string.IsNullOrWhiteSpace(well) ? "" : "chip " + chipType + (string.IsNullOrWhiteSpace(well) ? "" : ", well " + well.Trim());
+            chipImage_ = chipType == 0 ? "" : "chip " + chipType + (string.IsNullOrWhiteSpace(well) ? "" : ", well " + well.Trim());
             ShowContextBar();
         }
 
