@@ -180,13 +180,12 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments
 		}
 
 		/// <summary>
-		/// Returns a 32-bit integer built from the peak time, start time and end time.
+		/// Returns a constant, since Equals matches fragments whose times differ within a tolerance.
 		/// </summary>
 		public override int GetHashCode()
 		{
-			// Example: peak 1.0, start 0.5, end 2.0 give 100 + 5000 + 2000000 = 2005100.
-			return (int)Math.Abs(PeakTime * 100.0f
-				+ (StartTime * 10000.0f) + (EndTime * 1000000.0f));
+			// Equal fragments may have different peak, start and end times, so no time can be hashed.
+			return 0;
 		}
 		#endregion
 	}
