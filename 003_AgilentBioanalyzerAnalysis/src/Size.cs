@@ -204,8 +204,13 @@ namespace Agilent.Bioanalyzer.Analysis
                 return this.InterpolateSizeBetweenZeroAndFirstStandardCurvePoint(time);
             }
 
-            // Times past the last marker are extrapolated from the last three curve points, so
-            // this path needs at least three; with exactly two, indexing throws.
+            // With only two curve points, the size is taken linearly from those two points.
+            if (this.standardCurve.Count < 3)
+            {
+                return InterpolateSize(time, this.standardCurve);
+            }
+
+            // Times past the last marker are extrapolated from the last three curve points.
             if (this.IsAtOrBeyondEndOfSizeRange(time))
             {
                 return this.GetSizeOutOfLastThreeStandardCurvePoints(time);
@@ -276,8 +281,8 @@ namespace Agilent.Bioanalyzer.Analysis
         private bool IsNearBeginningOfSizeRange()
         {
             // The test uses <= 2, so a time with exactly two markers at or before it still takes
-            // the one-below, two-above fit.
-            return this.nearestStandardCurvePointsToTheLeft.Count() <= 2;
+            // the one-below, two-above fit, as long as two markers lie after it.
+            return this.nearestStandardCurvePointsToTheLeft.Count() <= 2 && this.nearestStandardCurvePointsToTheRight.Count() >= 2;
         }
 
         private bool IsNearEndOfSizeRange()

@@ -29,6 +29,17 @@ namespace Analysis.Tests
                 Assert.Equal(point.Size, size.Calculate(point.Time), 1);
             Assert.InRange(size.Calculate(37.5f), 500, 1000);
             Assert.True(size.Calculate(47) > 2000);
+
+            // Three markers: between the last two, two lie before and one after.
+            var three = new Size(new StandardCurvePointCollection
+            {
+                new StandardCurvePoint(20, 25, 0), new StandardCurvePoint(30, 200, 0), new StandardCurvePoint(35, 500, 0),
+            }, 15);
+            Assert.InRange(three.Calculate(32.5f), 200, 500);
+            // Two markers: sized linearly through both, also past the last.
+            var two = new Size(new StandardCurvePointCollection { new StandardCurvePoint(20, 25, 0), new StandardCurvePoint(30, 200, 0) }, 15);
+            Assert.Equal(112.5, two.Calculate(25), 3);
+            Assert.Equal(287.5, two.Calculate(35), 3);
         }
 
         /// <summary>
