@@ -122,13 +122,18 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
 
             // Calculate points
             int maxPoint = Convert.ToInt32((sample.MaxAnalysisRange / stepX - 1));
-            int minPoint = Math.Max(0, Convert.ToInt32((sample.MinAnalysisRange / stepX - 1)));
+            int minPoint = Convert.ToInt32((sample.MinAnalysisRange / stepX - 1));
 
             // Check analysis range
             if (maxPoint > signal.Count - 1 || maxPoint - minPoint >= signal.Count)
             {
                 minPoint = 0;
                 maxPoint = signal.Count - 1;
+            }
+
+            if (minPoint < 0)
+            {
+                minPoint = 0;
             }
 
             // Calculate noise
