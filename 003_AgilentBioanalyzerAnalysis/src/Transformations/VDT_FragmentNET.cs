@@ -76,7 +76,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         protected override void TransformSample ()
         {
             ReadFromDc ();
-            ResetResults ();
+            if (!measuring) ResetResults ();
 
             if (!IsAnalysisRunning) return;
 
@@ -403,7 +403,6 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         /// </summary>
         void ResetResults ()
         {
-            if (measuring) return;
             float[] tmpVector = new float[0];
             darFragment.RegionEndpoints = tmpVector;
             darFragment.rRNAContamination = 0;
