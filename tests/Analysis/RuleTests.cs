@@ -113,6 +113,14 @@ namespace Analysis.Tests
             Assert.False(file.Results(1).DARNoiseCalculation.ItemEnsure(Ch).Succeeded);
         }
 
+        [Fact]
+        public void PeakPercentOfTotalSwitchedOffLeavesEveryShareAtZero()
+        {
+            DataFile file = Analysed(chip => chip.Setpoints().DAMPeakPercentOfTotal[Ch].Apply = false);
+            Assert.All(file.Peaks(2), peak => Assert.Equal(0, peak.PercentTotal));
+            Assert.False(file.Sample(2).DASampleSetpoints.DAMPeakPercentOfTotal[Ch].Succeeded);
+        }
+
         [Theory]
         [InlineData(1)]
         [InlineData(9)]

@@ -26,7 +26,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             // area are cleared even when no analysis runs.
             ReadFromDC();
             ResetResults();
-            if (!IsAnalysisRunning) { return; }
+            if (!IsAnalysisRunning || !damPeakPercentOfTotal.Apply) { return; }
 
             PeakCollection<DataContainerPeak> peaksOfInterest = peaks.FindUserPeaks(ActiveSample.IsLadder);
 
