@@ -139,7 +139,17 @@ namespace Agilent.Bioanalyzer.Analysis.Types.Collections
 
         public override int GetHashCode()
         {            
-            return base.GetHashCode();
+            var hash = 0;
+
+            foreach (var item in this)
+            {
+                if (item != null)
+                {
+                    hash = unchecked(hash + item.GetHashCode());
+                }
+            }
+
+            return hash;
         }
 
         #region IEnumerable Members
