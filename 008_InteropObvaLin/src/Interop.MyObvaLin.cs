@@ -88,12 +88,21 @@ namespace Interop.ObvaLin {
         }
         
         /// <summary>
-        /// Finalizes the provider and suppresses later finalization.
+        /// Releases the sinks and the connection point and suppresses later finalization.
         /// </summary>
         public void Dispose() {
-            // Finalize runs first, and SuppressFinalize follows so the collector does not run the
+            // Cleanup runs first, and SuppressFinalize follows so the collector does not run the
             // same cleanup a second time.
-            this.Finalize();
+            if (this.m_ConnectionPoint != null) {
+                if (this.m_aEventSinkHelpers != null) {
+                    foreach (Interop.ObvaLin._IAgtUICompLogBookInfoEvents_SinkHelper sink in this.m_aEventSinkHelpers) {
+                        this.m_ConnectionPoint.Unadvise(sink.m_dwCookie);
+                    }
+                    this.m_aEventSinkHelpers = null;
+                }
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                this.m_ConnectionPoint = null;
+            }
             System.GC.SuppressFinalize(this);
         }
     }

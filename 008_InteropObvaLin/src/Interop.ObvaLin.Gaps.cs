@@ -80,18 +80,4 @@ namespace Interop.ObvaLin
     public interface _IAgtUICompLogBookInfoEvents_Event
     {
     }
-
-    internal sealed partial class _IAgtUICompLogBookInfoEvents_EventProvider
-    {
-        private void Finalize()
-        {
-            lock (this)
-            {
-                if (m_ConnectionPoint == null) return;
-                foreach (_IAgtUICompLogBookInfoEvents_SinkHelper sink in m_aEventSinkHelpers) m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(m_ConnectionPoint);
-                m_ConnectionPoint = null;
-            }
-        }
-    }
 }
