@@ -96,8 +96,7 @@ namespace Interop.DataAcqServer
     }
 
     /// <summary>
-    /// The provider's add_/remove_ methods become the accessors of the interface's events, and its
-    /// Finalize unadvises every sink still connected.
+    /// The provider's add_/remove_ methods become the accessors of the interface's events.
     /// </summary>
     internal sealed partial class _IDAQInstrumentControlNotify_EventProvider
     {
@@ -116,31 +115,5 @@ namespace Interop.DataAcqServer
         event _IDAQInstrumentControlNotify_AcquireStateChangedEventHandler _IDAQInstrumentControlNotify_Event.AcquireStateChanged { add { add_AcquireStateChanged(value); } remove { remove_AcquireStateChanged(value); } }
         event _IDAQInstrumentControlNotify_QueryClientPIDEventHandler _IDAQInstrumentControlNotify_Event.QueryClientPID { add { add_QueryClientPID(value); } remove { remove_QueryClientPID(value); } }
         event _IDAQInstrumentControlNotify_ClamShellChangedEventHandler _IDAQInstrumentControlNotify_Event.ClamShellChanged { add { add_ClamShellChanged(value); } remove { remove_ClamShellChanged(value); } }
-
-        private void Finalize()
-        {
-            lock (this)
-            {
-                if (m_ConnectionPoint == null) return;
-                foreach (_IDAQInstrumentControlNotify_SinkHelper sink in m_aEventSinkHelpers) m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-                m_ConnectionPoint = null;
-                m_aEventSinkHelpers = null;
-            }
-        }
-    }
-
-    internal sealed partial class _IInstrumentOptionsEvents_EventProvider
-    {
-        private void Finalize()
-        {
-            lock (this)
-            {
-                if (m_ConnectionPoint == null) return;
-                foreach (_IInstrumentOptionsEvents_SinkHelper sink in m_aEventSinkHelpers) m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-                m_ConnectionPoint = null;
-            }
-        }
     }
 }

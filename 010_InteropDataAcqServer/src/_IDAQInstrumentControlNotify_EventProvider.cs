@@ -959,12 +959,27 @@ namespace Interop.DataAcqServer
         }
         
         /// <summary>
-        /// Cleanup is handed to Finalize, after which finalization is suppressed so it does not run
-        /// a second time.
+        /// Cleanup unadvises every sink and releases the connection point, after which finalization
+        /// is suppressed so it does not run a second time.
         /// </summary>
         public void Dispose()
         {
-            Finalize();
+            lock (this)
+            {
+                if (m_ConnectionPoint != null)
+                {
+                    int nCount = m_aEventSinkHelpers.Count;
+                    for(int i = 0; i < nCount; i++)
+                    {
+                        _IDAQInstrumentControlNotify_SinkHelper sinkHelper = 
+                            (_IDAQInstrumentControlNotify_SinkHelper)m_aEventSinkHelpers[i];
+                        m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+                    }
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(m_ConnectionPoint);
+                    m_ConnectionPoint = null;
+                    m_aEventSinkHelpers = null;
+                }
+            }
             System.GC.SuppressFinalize(this);    
         }
     }
