@@ -52,9 +52,20 @@ namespace Interop.DataAcqServer
 
         public void Dispose()
         {
-            // Dispose runs the finalizer logic directly so sinks are released deterministically,
+            // Dispose unadvises every sink and releases the connection point deterministically,
             // then suppresses the finalizer so that cleanup does not run a second time.
-            this.Finalize();
+            lock (this)
+            {
+                if (this.m_ConnectionPoint != null)
+                {
+                    foreach (_IInstrumentOptionsEvents_SinkHelper sink in this.m_aEventSinkHelpers)
+                    {
+                        this.m_ConnectionPoint.Unadvise(sink.m_dwCookie);
+                    }
+                    Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                    this.m_ConnectionPoint = null;
+                }
+            }
             GC.SuppressFinalize(this);
         }
     }
