@@ -83,8 +83,7 @@ namespace Interop.BioReader
     [ComVisible(false)] public delegate void _IDAQBioReaderEvents_TestPropertyStatusChangedEventHandler(object prevVal, object newVal);
 
     /// <summary>
-    /// The provider's add_/remove_ methods become the accessors of the interface's events, and its
-    /// Finalize unadvises every sink still connected.
+    /// The provider's add_/remove_ methods become the accessors of the interface's events.
     /// </summary>
     internal sealed partial class _IDAQBioReaderEvents_EventProvider
     {
@@ -112,17 +111,5 @@ namespace Interop.BioReader
         event _IDAQBioReaderEvents_NotReadyStatusChangedEventHandler _IDAQBioReaderEvents_Event.NotReadyStatusChanged { add { add_NotReadyStatusChanged(value); } remove { remove_NotReadyStatusChanged(value); } }
         event _IDAQBioReaderEvents_ProgressTaskEventHandler _IDAQBioReaderEvents_Event.ProgressTask { add { add_ProgressTask(value); } remove { remove_ProgressTask(value); } }
         event _IDAQBioReaderEvents_CanHandleNewPacketReceivedEventHandler _IDAQBioReaderEvents_Event.CanHandleNewPacketReceived { add { add_CanHandleNewPacketReceived(value); } remove { remove_CanHandleNewPacketReceived(value); } }
-
-        private void Finalize()
-        {
-            lock (this)
-            {
-                if (m_ConnectionPoint == null) return;
-                foreach (_IDAQBioReaderEvents_SinkHelper sink in m_aEventSinkHelpers) m_ConnectionPoint.Unadvise(sink.m_dwCookie);
-                Marshal.ReleaseComObject(m_ConnectionPoint);
-                m_ConnectionPoint = null;
-                m_aEventSinkHelpers = null;
-            }
-        }
     }
 }

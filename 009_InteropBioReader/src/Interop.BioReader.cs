@@ -1574,12 +1574,24 @@ namespace Interop.BioReader
         }
 
         /// <summary>
-        /// Runs this object's Finalize directly. GC.SuppressFinalize then keeps the runtime from
-        /// running it a second time for the same object.
+        /// Unadvises every sink and releases the connection point. GC.SuppressFinalize then keeps
+        /// the runtime from running a finalizer for the same object.
         /// </summary>
         public void Dispose()
         {
-            this.Finalize();
+            lock (this)
+            {
+                if (m_ConnectionPoint != null)
+                {
+                    foreach (_IDAQBioReaderEvents_SinkHelper sink in m_aEventSinkHelpers)
+                    {
+                        m_ConnectionPoint.Unadvise(sink.m_dwCookie);
+                    }
+                    Marshal.ReleaseComObject(m_ConnectionPoint);
+                    m_ConnectionPoint = null;
+                    m_aEventSinkHelpers = null;
+                }
+            }
             System.GC.SuppressFinalize(this);
         }
 #pragma warning restore 169
