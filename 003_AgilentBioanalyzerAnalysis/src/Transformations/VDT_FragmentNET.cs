@@ -78,7 +78,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             ReadFromDc ();
             if (!measuring) ResetResults ();
 
-            if (!IsAnalysisRunning) return;
+            if (!IsAnalysisRunning || !damFragment.Apply) return;
 
             // The lower marker's span is subtracted so it never counts toward sample area,
             // concentration or the percentages derived from totalArea; with no lower marker
