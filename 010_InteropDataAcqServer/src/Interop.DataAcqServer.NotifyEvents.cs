@@ -27,8 +27,8 @@ namespace Interop.DataAcqServer
 
     /// <summary>
     /// Supporting delegate types for the events of IDAQInstrumentControlNotify that
-    /// Interop.DataAcqServer.2.cs does not hold; like those, each takes hConn first, in the order of
-    /// the sink helper's methods.
+    /// Interop.DataAcqServer.NotifyDelegates.cs does not hold; like those, each takes hConn first,
+    /// in the order of the sink helper's methods.
     /// </summary>
     [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_StatusChangedEventHandler(int hConn, Interop.BioReader.IDAQReaderStatus pStatus);
     [ComVisible(false)] public delegate void _IDAQInstrumentControlNotify_OnErrorEventHandler(int hConn, int number, int level, string description);
