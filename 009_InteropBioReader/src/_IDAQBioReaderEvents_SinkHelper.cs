@@ -97,18 +97,18 @@ namespace Interop.BioReader {
             this.m_CanHandleNewPacketReceivedDelegate = null;
         }
         
-        public void DownloadScriptProgress(int a, int b) {
+        public void DownloadScriptProgress(int value, int maxVal) {
             // Every forwarding method follows the same rule. It calls the delegate only when the
             // field is non-null, and passes the arguments in the same order and form it received
             // them.
             if ((this.m_DownloadScriptProgressDelegate != null)) {
-                this.m_DownloadScriptProgressDelegate(a, b);
+                this.m_DownloadScriptProgressDelegate(value, maxVal);
             }
         }
         
-        public void StatusChanged(IDAQReaderStatus a) {
+        public void StatusChanged(IDAQReaderStatus pStatus) {
             if ((this.m_StatusChangedDelegate != null)) {
-                this.m_StatusChangedDelegate(a);
+                this.m_StatusChangedDelegate(pStatus);
             }
         }
         
@@ -116,9 +116,9 @@ namespace Interop.BioReader {
         /// The two ints and the string are handed over exactly as received. This method does not
         /// read or change them.
         /// </summary>
-        public void OnError(int a, int b, string c) {
+        public void OnError(int errNum, int level, string err) {
             if ((this.m_OnErrorDelegate != null)) {
-                this.m_OnErrorDelegate(a, b, c);
+                this.m_OnErrorDelegate(errNum, level, err);
             }
         }
         
@@ -132,33 +132,33 @@ namespace Interop.BioReader {
         /// All seven arguments are passed through in order. The bool is last, matching the
         /// delegate's signature.
         /// </summary>
-        public void InstrumentWentOnline(string a, string b, string c, string d, string e, string f, bool g) {
+        public void InstrumentWentOnline(string firmware, string productId, string serialNum, string clamShell, string company, string instName, bool downloadRequired) {
             if ((this.m_InstrumentWentOnlineDelegate != null)) {
-                this.m_InstrumentWentOnlineDelegate(a, b, c, d, e, f, g);
+                this.m_InstrumentWentOnlineDelegate(firmware, productId, serialNum, clamShell, company, instName, downloadRequired);
             }
         }
         
-        public void ReplyReceived(string a) {
+        public void ReplyReceived(string reply) {
             if ((this.m_ReplyReceivedDelegate != null)) {
-                this.m_ReplyReceivedDelegate(a);
+                this.m_ReplyReceivedDelegate(reply);
             }
         }
         
-        public void ReplyTimeout(string a) {
+        public void ReplyTimeout(string reply) {
             if ((this.m_ReplyTimeoutDelegate != null)) {
-                this.m_ReplyTimeoutDelegate(a);
+                this.m_ReplyTimeoutDelegate(reply);
             }
         }
         
-        public void InstrumentErrorOccurred(string a, int b, int c) {
+        public void InstrumentErrorOccurred(string desc, int errorCode, int errorLevel) {
             if ((this.m_InstrumentErrorOccurredDelegate != null)) {
-                this.m_InstrumentErrorOccurredDelegate(a, b, c);
+                this.m_InstrumentErrorOccurredDelegate(desc, errorCode, errorLevel);
             }
         }
         
-        public void DownloadFirmwareProgress(int a, int b, string c) {
+        public void DownloadFirmwareProgress(int value, int maxVal, string description) {
             if ((this.m_DownloadFirmwareProgressDelegate != null)) {
-                this.m_DownloadFirmwareProgressDelegate(a, b, c);
+                this.m_DownloadFirmwareProgressDelegate(value, maxVal, description);
             }
         }
         
@@ -167,69 +167,69 @@ namespace Interop.BioReader {
         /// copy of one value. Any write through it lands in memory owned by the COM side. The uint
         /// travels alongside it unchanged.
         /// </summary>
-        public void NewPacketReceived(ref byte a, uint b) {
+        public void NewPacketReceived(ref byte pPacket, uint dwLength) {
             if ((this.m_NewPacketReceivedDelegate != null)) {
-                this.m_NewPacketReceivedDelegate(ref a, b);
+                this.m_NewPacketReceivedDelegate(ref pPacket, dwLength);
             }
         }
         
-        public void IdnChanged(string a, string b, string c, string d, string e, string f) {
+        public void IdnChanged(string firmware, string productId, string serialNum, string clamShell, string company, string instName) {
             if ((this.m_IdnChangedDelegate != null)) {
-                this.m_IdnChangedDelegate(a, b, c, d, e, f);
+                this.m_IdnChangedDelegate(firmware, productId, serialNum, clamShell, company, instName);
             }
         }
         
-        public void TestRunningStatusChanged(bool a) {
+        public void TestRunningStatusChanged(bool newValue) {
             if ((this.m_TestRunningStatusChangedDelegate != null)) {
-                this.m_TestRunningStatusChangedDelegate(a);
+                this.m_TestRunningStatusChangedDelegate(newValue);
             }
         }
         
-        public void LidOpenStatusChanged(bool a) {
+        public void LidOpenStatusChanged(bool newValue) {
             if ((this.m_LidOpenStatusChangedDelegate != null)) {
-                this.m_LidOpenStatusChangedDelegate(a);
+                this.m_LidOpenStatusChangedDelegate(newValue);
             }
         }
         
-        public void ChipPresentStatusChanged(bool a) {
+        public void ChipPresentStatusChanged(bool newVal) {
             if ((this.m_ChipPresentStatusChangedDelegate != null)) {
-                this.m_ChipPresentStatusChangedDelegate(a);
+                this.m_ChipPresentStatusChangedDelegate(newVal);
             }
         }
         
-        public void NoStartStatusChanged(bool a) {
+        public void NoStartStatusChanged(bool newVal) {
             if ((this.m_NoStartStatusChangedDelegate != null)) {
-                this.m_NoStartStatusChangedDelegate(a);
+                this.m_NoStartStatusChangedDelegate(newVal);
             }
         }
         
-        public void HeaterOnStatusChanged(bool a) {
+        public void HeaterOnStatusChanged(bool newVal) {
             if ((this.m_HeaterOnStatusChangedDelegate != null)) {
-                this.m_HeaterOnStatusChangedDelegate(a);
+                this.m_HeaterOnStatusChangedDelegate(newVal);
             }
         }
         
-        public void RedLaserOnStatusChanged(bool a) {
+        public void RedLaserOnStatusChanged(bool newVal) {
             if ((this.m_RedLaserOnStatusChangedDelegate != null)) {
-                this.m_RedLaserOnStatusChangedDelegate(a);
+                this.m_RedLaserOnStatusChangedDelegate(newVal);
             }
         }
         
-        public void BlueLedOnStatusChanged(bool a) {
+        public void BlueLedOnStatusChanged(bool newVal) {
             if ((this.m_BlueLedOnStatusChangedDelegate != null)) {
-                this.m_BlueLedOnStatusChangedDelegate(a);
+                this.m_BlueLedOnStatusChangedDelegate(newVal);
             }
         }
         
-        public void CurrentScriptStepStatusChanged(int a, int b) {
+        public void CurrentScriptStepStatusChanged(int prevVal, int newVal) {
             if ((this.m_CurrentScriptStepStatusChangedDelegate != null)) {
-                this.m_CurrentScriptStepStatusChangedDelegate(a, b);
+                this.m_CurrentScriptStepStatusChangedDelegate(prevVal, newVal);
             }
         }
         
-        public void NumErrorsStatusChanged(int a, int b) {
+        public void NumErrorsStatusChanged(int prevVal, int newVal) {
             if ((this.m_NumErrorsStatusChangedDelegate != null)) {
-                this.m_NumErrorsStatusChangedDelegate(a, b);
+                this.m_NumErrorsStatusChangedDelegate(prevVal, newVal);
             }
         }
         
@@ -237,15 +237,15 @@ namespace Interop.BioReader {
         /// Both values arrive as object and are passed on without conversion. The handler has to
         /// check their runtime types itself.
         /// </summary>
-        public void TestPropertyStatusChanged(object a, object b) {
+        public void TestPropertyStatusChanged(object prevVal, object newVal) {
             if ((this.m_TestPropertyStatusChangedDelegate != null)) {
-                this.m_TestPropertyStatusChangedDelegate(a, b);
+                this.m_TestPropertyStatusChangedDelegate(prevVal, newVal);
             }
         }
         
-        public void NotReadyStatusChanged(bool a) {
+        public void NotReadyStatusChanged(bool newVal) {
             if ((this.m_NotReadyStatusChangedDelegate != null)) {
-                this.m_NotReadyStatusChangedDelegate(a);
+                this.m_NotReadyStatusChangedDelegate(newVal);
             }
         }
         
@@ -253,18 +253,18 @@ namespace Interop.BioReader {
         /// The enum and the three ints are forwarded without range checks. Any value the COM side
         /// sends reaches the handler as-is.
         /// </summary>
-        public void ProgressTask(DAQ_ProgressTaskIds a, string b, int c, int d, int e) {
+        public void ProgressTask(DAQ_ProgressTaskIds TaskID, string Description, int minVal, int maxVal, int actVal) {
             if ((this.m_ProgressTaskDelegate != null)) {
-                this.m_ProgressTaskDelegate(a, b, c, d, e);
+                this.m_ProgressTaskDelegate(TaskID, Description, minVal, maxVal, actVal);
             }
         }
         
-        public void CanHandleNewPacketReceived(ref bool a) {
+        public void CanHandleNewPacketReceived(ref bool value) {
             if ((this.m_CanHandleNewPacketReceivedDelegate != null)) {
                 // The COM caller passes this flag by reference. With no handler registered it goes
                 // back unchanged. A handler is bound by out, so it must assign a value before
                 // returning, and the caller then receives that value.
-                this.m_CanHandleNewPacketReceivedDelegate(out a);
+                this.m_CanHandleNewPacketReceivedDelegate(out value);
             }
         }
     }
