@@ -42,12 +42,12 @@ namespace Interop.DataAcqServer
             this.m_aEventSinkHelpers = new ArrayList();
         }
 
-        public _IInstrumentOptionsEvents_EventProvider(object A_1)
+        public _IInstrumentOptionsEvents_EventProvider(object pContainer)
         {
             // The cast throws InvalidCastException when the object is not a COM connection point
             // container; the constructor only stores it and does not connect, so Init must run
             // before any sink is advised.
-            this.m_ConnectionPointContainer = (IConnectionPointContainer) A_1;
+            this.m_ConnectionPointContainer = (IConnectionPointContainer) pContainer;
         }
 
         public void Dispose()
@@ -94,109 +94,109 @@ namespace Interop.DataAcqServer
         /// </summary>
         public int m_dwCookie;
 
-        public void DownloadScriptProgress(int A_1, int A_2, int A_3)
+        public void DownloadScriptProgress(int hConn, int value, int max)
         {
             // Each callback checks its delegate first because a sink only carries the handlers
             // subscribed to it; an event with no handler is silently dropped instead of throwing.
             if (this.m_DownloadScriptProgressDelegate != null)
             {
-                this.m_DownloadScriptProgressDelegate(A_1, A_2, A_3);
+                this.m_DownloadScriptProgressDelegate(hConn, value, max);
             }
         }
 
-        public void StatusChanged(int A_1, Interop.BioReader.IDAQReaderStatus A_2)
+        public void StatusChanged(int hConn, Interop.BioReader.IDAQReaderStatus pStatus)
         {
             if (this.m_StatusChangedDelegate != null)
             {
-                this.m_StatusChangedDelegate(A_1, A_2);
+                this.m_StatusChangedDelegate(hConn, pStatus);
             }
         }
 
-        public void OnError(int A_1, int A_2, int A_3, string A_4)
+        public void OnError(int hConn, int number, int level, string description)
         {
             if (this.m_OnErrorDelegate != null)
             {
-                this.m_OnErrorDelegate(A_1, A_2, A_3, A_4);
+                this.m_OnErrorDelegate(hConn, number, level, description);
             }
         }
 
-        public void InstrumentWentOffline(int A_1)
+        public void InstrumentWentOffline(int hConn)
         {
             if (this.m_InstrumentWentOfflineDelegate != null)
             {
-                this.m_InstrumentWentOfflineDelegate(A_1);
+                this.m_InstrumentWentOfflineDelegate(hConn);
             }
         }
 
-        public void InstrumentWentOnline(int A_1, string A_2, string A_3, string A_4, string A_5, string A_6, string A_7, bool A_8)
+        public void InstrumentWentOnline(int hConn, string fw, string productId, string serialNum, string clamShell, string company, string instName, bool downloadedFirmware)
         {
             if (this.m_InstrumentWentOnlineDelegate != null)
             {
-                this.m_InstrumentWentOnlineDelegate(A_1, A_2, A_3, A_4, A_5, A_6, A_7, A_8);
+                this.m_InstrumentWentOnlineDelegate(hConn, fw, productId, serialNum, clamShell, company, instName, downloadedFirmware);
             }
         }
 
-        public void ReplyReceived(int A_1, string A_2)
+        public void ReplyReceived(int hConn, string reply)
         {
             if (this.m_ReplyReceivedDelegate != null)
             {
-                this.m_ReplyReceivedDelegate(A_1, A_2);
+                this.m_ReplyReceivedDelegate(hConn, reply);
             }
         }
 
-        public void ReplyTimeout(int A_1, string A_2)
+        public void ReplyTimeout(int hConn, string reply)
         {
             if (this.m_ReplyTimeoutDelegate != null)
             {
-                this.m_ReplyTimeoutDelegate(A_1, A_2);
+                this.m_ReplyTimeoutDelegate(hConn, reply);
             }
         }
 
-        public void InstrumentErrorOccurred(int A_1, string A_2, int A_3, int A_4)
+        public void InstrumentErrorOccurred(int hConn, string desc, int errorCode, int errorLevel)
         {
             if (this.m_InstrumentErrorOccurredDelegate != null)
             {
-                this.m_InstrumentErrorOccurredDelegate(A_1, A_2, A_3, A_4);
+                this.m_InstrumentErrorOccurredDelegate(hConn, desc, errorCode, errorLevel);
             }
         }
 
-        public void NewPacketReceived(int A_1, string A_2)
+        public void NewPacketReceived(int hConn, string packet)
         {
             if (this.m_NewPacketReceivedDelegate != null)
             {
-                this.m_NewPacketReceivedDelegate(A_1, A_2);
+                this.m_NewPacketReceivedDelegate(hConn, packet);
             }
         }
 
-        public void DownloadFirmwareProgress(int A_1, int A_2, int A_3, string A_4)
+        public void DownloadFirmwareProgress(int hConn, int value, int max, string description)
         {
             if (this.m_DownloadFirmwareProgressDelegate != null)
             {
-                this.m_DownloadFirmwareProgressDelegate(A_1, A_2, A_3, A_4);
+                this.m_DownloadFirmwareProgressDelegate(hConn, value, max, description);
             }
         }
 
-        public void UserInteractionRequired(int A_1, string A_2, int A_3, string A_4, string A_5, int A_6)
+        public void UserInteractionRequired(int hConn, string strPrompt, int nButtons, string strTitle, string strHelpFile, int lContext)
         {
             if (this.m_UserInteractionRequiredDelegate != null)
             {
-                this.m_UserInteractionRequiredDelegate(A_1, A_2, A_3, A_4, A_5, A_6);
+                this.m_UserInteractionRequiredDelegate(hConn, strPrompt, nButtons, strTitle, strHelpFile, lContext);
             }
         }
 
-        public void RunStateChanged(int A_1, DAQS_RUN_STATE A_2, DAQS_RUN_STATE A_3)
+        public void RunStateChanged(int hConn, DAQS_RUN_STATE previousState, DAQS_RUN_STATE currentState)
         {
             if (this.m_RunStateChangedDelegate != null)
             {
-                this.m_RunStateChangedDelegate(A_1, A_2, A_3);
+                this.m_RunStateChangedDelegate(hConn, previousState, currentState);
             }
         }
 
-        public void AcquireStateChanged(int A_1, DAQ_ACQUIRE_STATE A_2, DAQ_ACQUIRE_STATE A_3)
+        public void AcquireStateChanged(int hConn, DAQ_ACQUIRE_STATE previousState, DAQ_ACQUIRE_STATE currentState)
         {
             if (this.m_AcquireStateChangedDelegate != null)
             {
-                this.m_AcquireStateChangedDelegate(A_1, A_2, A_3);
+                this.m_AcquireStateChangedDelegate(hConn, previousState, currentState);
             }
         }
 
@@ -204,19 +204,19 @@ namespace Interop.DataAcqServer
         /// The value is passed by reference so the handler can write the client process ID back to
         /// the server; with no handler it goes back unchanged.
         /// </summary>
-        public void QueryClientPID(ref int A_1)
+        public void QueryClientPID(ref int clientPID)
         {
             if (this.m_QueryClientPIDDelegate != null)
             {
-                this.m_QueryClientPIDDelegate(ref A_1);
+                this.m_QueryClientPIDDelegate(ref clientPID);
             }
         }
 
-        public void ClamShellChanged(int A_1, string A_2, string A_3)
+        public void ClamShellChanged(int hConn, string prevClamShell, string currClamShell)
         {
             if (this.m_ClamShellChangedDelegate != null)
             {
-                this.m_ClamShellChangedDelegate(A_1, A_2, A_3);
+                this.m_ClamShellChangedDelegate(hConn, prevClamShell, currClamShell);
             }
         }
 
