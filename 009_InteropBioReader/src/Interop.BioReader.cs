@@ -101,18 +101,18 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
                         // Delegate Equals matches on the same target object and method, so a new
                         // delegate built over the same instance and method still finds the helper.
                         // Helpers made for other events have this field null and are skipped.
-                        if ((null != multicastDiposer.m_DownloadScriptProgressDelegate) && (multicastDiposer.m_DownloadScriptProgressDelegate.Equals(value)))
+                        if ((null != sinkHelper.m_DownloadScriptProgressDelegate) && (sinkHelper.m_DownloadScriptProgressDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
                             // The cookie from Advise identifies this one connection to Unadvise,
                             // and the other helpers' connections stay open. The helper is already
                             // off the list at this point. If Unadvise throws, the list no longer
                             // holds it, and the finally block still releases the lock.
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             // iMax is the count read before RemoveAt, so a value of 1 means the
                             // helper just removed was the last one and the list is now empty. The
                             // connection point is then released and both fields cleared, so the
@@ -181,11 +181,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_StatusChangedDelegate) && (multicastDiposer.m_StatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_StatusChangedDelegate) && (sinkHelper.m_StatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -242,11 +242,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_OnErrorDelegate) && (multicastDiposer.m_OnErrorDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_OnErrorDelegate) && (sinkHelper.m_OnErrorDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -304,11 +304,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_InstrumentWentOfflineDelegate) && (multicastDiposer.m_InstrumentWentOfflineDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_InstrumentWentOfflineDelegate) && (sinkHelper.m_InstrumentWentOfflineDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -366,11 +366,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_InstrumentWentOnlineDelegate) && (multicastDiposer.m_InstrumentWentOnlineDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_InstrumentWentOnlineDelegate) && (sinkHelper.m_InstrumentWentOnlineDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -428,11 +428,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_ReplyReceivedDelegate) && (multicastDiposer.m_ReplyReceivedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_ReplyReceivedDelegate) && (sinkHelper.m_ReplyReceivedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -489,11 +489,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_ReplyTimeoutDelegate) && (multicastDiposer.m_ReplyTimeoutDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_ReplyTimeoutDelegate) && (sinkHelper.m_ReplyTimeoutDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -549,11 +549,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_InstrumentErrorOccurredDelegate) && (multicastDiposer.m_InstrumentErrorOccurredDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_InstrumentErrorOccurredDelegate) && (sinkHelper.m_InstrumentErrorOccurredDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -611,11 +611,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_DownloadFirmwareProgressDelegate) && (multicastDiposer.m_DownloadFirmwareProgressDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_DownloadFirmwareProgressDelegate) && (sinkHelper.m_DownloadFirmwareProgressDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -673,11 +673,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_NewPacketReceivedDelegate) && (multicastDiposer.m_NewPacketReceivedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_NewPacketReceivedDelegate) && (sinkHelper.m_NewPacketReceivedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -735,11 +735,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_IdnChangedDelegate) && (multicastDiposer.m_IdnChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_IdnChangedDelegate) && (sinkHelper.m_IdnChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -797,11 +797,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_TestRunningStatusChangedDelegate) && (multicastDiposer.m_TestRunningStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_TestRunningStatusChangedDelegate) && (sinkHelper.m_TestRunningStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -858,11 +858,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_LidOpenStatusChangedDelegate) && (multicastDiposer.m_LidOpenStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_LidOpenStatusChangedDelegate) && (sinkHelper.m_LidOpenStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -919,11 +919,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_ChipPresentStatusChangedDelegate) && (multicastDiposer.m_ChipPresentStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_ChipPresentStatusChangedDelegate) && (sinkHelper.m_ChipPresentStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -981,11 +981,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_NoStartStatusChangedDelegate) && (multicastDiposer.m_NoStartStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_NoStartStatusChangedDelegate) && (sinkHelper.m_NoStartStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1043,11 +1043,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_HeaterOnStatusChangedDelegate) && (multicastDiposer.m_HeaterOnStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_HeaterOnStatusChangedDelegate) && (sinkHelper.m_HeaterOnStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1105,11 +1105,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_RedLaserOnStatusChangedDelegate) && (multicastDiposer.m_RedLaserOnStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_RedLaserOnStatusChangedDelegate) && (sinkHelper.m_RedLaserOnStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1167,11 +1167,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_BlueLedOnStatusChangedDelegate) && (multicastDiposer.m_BlueLedOnStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_BlueLedOnStatusChangedDelegate) && (sinkHelper.m_BlueLedOnStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1229,11 +1229,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_CurrentScriptStepStatusChangedDelegate) && (multicastDiposer.m_CurrentScriptStepStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_CurrentScriptStepStatusChangedDelegate) && (sinkHelper.m_CurrentScriptStepStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1291,11 +1291,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_NumErrorsStatusChangedDelegate) && (multicastDiposer.m_NumErrorsStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_NumErrorsStatusChangedDelegate) && (sinkHelper.m_NumErrorsStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1353,11 +1353,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_TestPropertyStatusChangedDelegate) && (multicastDiposer.m_TestPropertyStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_TestPropertyStatusChangedDelegate) && (sinkHelper.m_TestPropertyStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1415,11 +1415,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_NotReadyStatusChangedDelegate) && (multicastDiposer.m_NotReadyStatusChangedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_NotReadyStatusChangedDelegate) && (sinkHelper.m_NotReadyStatusChangedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1477,11 +1477,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_ProgressTaskDelegate) && (multicastDiposer.m_ProgressTaskDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_ProgressTaskDelegate) && (sinkHelper.m_ProgressTaskDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
@@ -1539,11 +1539,11 @@ namespace Interop.BioReader
                     iMax = m_aEventSinkHelpers.Count;
                     for (index = 0; index < iMax; ++index)
                     {
-                        _IDAQBioReaderEvents_SinkHelper multicastDiposer = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
-                        if ((null != multicastDiposer.m_CanHandleNewPacketReceivedDelegate) && (multicastDiposer.m_CanHandleNewPacketReceivedDelegate.Equals(value)))
+                        _IDAQBioReaderEvents_SinkHelper sinkHelper = (_IDAQBioReaderEvents_SinkHelper)m_aEventSinkHelpers[index];
+                        if ((null != sinkHelper.m_CanHandleNewPacketReceivedDelegate) && (sinkHelper.m_CanHandleNewPacketReceivedDelegate.Equals(value)))
                         {
                             m_aEventSinkHelpers.RemoveAt(index);
-                            m_ConnectionPoint.Unadvise(multicastDiposer.m_dwCookie);
+                            m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
                             if (iMax <= 1)
                             {
                                 Marshal.ReleaseComObject(m_ConnectionPoint);
