@@ -72,7 +72,7 @@ namespace Interop.ObvaLin {
             // A failing HRESULT from the container surfaces as an exception here, and the sink
             // list below is then never created.
             this.m_ConnectionPointContainer.FindConnectionPoint(ref g, out pCP);
-            this.m_ConnectionPoint = ((System.Runtime.InteropServices.ComTypes.IConnectionPoint)(pCP));
+            this.m_ConnectionPoint = pCP;
             // The list is created only after a successful lookup, so it stays null if the lookup
             // throws.
             this.m_aEventSinkHelpers = new System.Collections.ArrayList();

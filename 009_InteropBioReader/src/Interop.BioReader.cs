@@ -31,7 +31,7 @@ namespace Interop.BioReader
             // m_ConnectionPoint stays null and no list is created, so the next add_ call tries
             // Init again.
             m_ConnectionPointContainer.FindConnectionPoint(ref eventsInterfaceId, out pConnectionPoint);
-            m_ConnectionPoint = (IConnectionPoint)pConnectionPoint;
+            m_ConnectionPoint = pConnectionPoint;
             // Each new connection point gets a new empty list, so helpers tied to a released
             // connection point are never carried over.
             m_aEventSinkHelpers = new ArrayList();
