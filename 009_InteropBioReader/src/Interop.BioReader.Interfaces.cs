@@ -5,11 +5,11 @@ namespace Interop.BioReader
     using System.Runtime.InteropServices;
 
     /// <summary>
-    /// TypeLibType 0x1040 combines the Dual and Dispatchable flags, so this interface can be called
+    /// TypeLibType combines the Dual and Dispatchable flags, so this interface can be called
     /// either through the vtable or through IDispatch. Member order and DispIds must both match the
     /// registered type library, so do not reorder, insert or renumber members.
     /// </summary>
-    [ComImport, TypeLibType((short) 0x1040), Guid("42058061-CC17-11D6-8AEF-00010236D807")]
+    [ComImport, TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable), Guid("42058061-CC17-11D6-8AEF-00010236D807")]
     public interface IDAQBioReader
     {
         [MethodImpl(MethodImplOptions.InternalCall), DispId(100)]
@@ -27,9 +27,9 @@ namespace Interop.BioReader
         [MethodImpl(MethodImplOptions.InternalCall), DispId(0x6f)]
         void ResetBuffers();
         /// <summary>
-        /// This call is Hidden (0x40) in the type library. The timeout is given in milliseconds.
+        /// This call is Hidden in the type library. The timeout is given in milliseconds.
         /// </summary>
-        [MethodImpl(MethodImplOptions.InternalCall), TypeLibFunc(0x40), DispId(0x70)]
+        [MethodImpl(MethodImplOptions.InternalCall), TypeLibFunc(TypeLibFuncFlags.FHidden), DispId(0x70)]
         bool ReSync([In] int timeoutMsec);
         [MethodImpl(MethodImplOptions.InternalCall), DispId(0x71)]
         bool SendCommand([In, MarshalAs(UnmanagedType.BStr)] string command);
@@ -154,11 +154,11 @@ namespace Interop.BioReader
     }
 
     /// <summary>
-    /// TypeLibType 0x100 is the OleAutomation flag, so arguments are limited to
+    /// TypeLibType is the OleAutomation flag, so arguments are limited to
     /// automation-compatible types. The interface has no DispIds, which means it cannot be reached
     /// through late binding and depends on member order.
     /// </summary>
-    [ComImport, Guid("A082D3BC-11C1-40DE-935A-83024FC4583B"), TypeLibType((short) 0x100), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
+    [ComImport, Guid("A082D3BC-11C1-40DE-935A-83024FC4583B"), TypeLibType(TypeLibTypeFlags.FOleAutomation), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IDAQReaderMonitor
     {
         [MethodImpl(MethodImplOptions.InternalCall)]
@@ -170,10 +170,10 @@ namespace Interop.BioReader
         [MethodImpl(MethodImplOptions.InternalCall)]
         float PinTest([In] int pin, [In] float voltage);
         /// <summary>
-        /// TypeLibFunc 0x40 is the Hidden flag, so browsers and late-bound tools do not list this
+        /// TypeLibFunc is the Hidden flag, so browsers and late-bound tools do not list this
         /// call. Passing false suspends the periodic status check and passing true resumes it.
         /// </summary>
-        [MethodImpl(MethodImplOptions.InternalCall), TypeLibFunc(0x40)]
+        [MethodImpl(MethodImplOptions.InternalCall), TypeLibFunc(TypeLibFuncFlags.FHidden)]
         void ResumeStatusCheck([In] bool resume);
         [MethodImpl(MethodImplOptions.InternalCall)][return: MarshalAs(UnmanagedType.BStr)]
         string SendTerminalCommand([In, MarshalAs(UnmanagedType.BStr)] string cmd);
@@ -201,7 +201,7 @@ namespace Interop.BioReader
     /// This is a dual interface like IDAQBioReader. Each property uses one DispId for both get and
     /// set, and those ids, 1 through 12, must stay unique within the interface.
     /// </summary>
-    [ComImport, TypeLibType((short) 0x1040), Guid("42058062-CC17-11D6-8AEF-00010236D807")]
+    [ComImport, TypeLibType(TypeLibTypeFlags.FDual | TypeLibTypeFlags.FDispatchable), Guid("42058062-CC17-11D6-8AEF-00010236D807")]
     public interface IDAQReaderStatus
     {
         /// <summary>
