@@ -5,11 +5,11 @@ namespace Interop.DataAcqServer
     using System.Runtime.InteropServices;
 
     /// <summary>
-    /// InterfaceType 1 is InterfaceIsIUnknown, so calls go through the vtable and not IDispatch.
+    /// InterfaceType is InterfaceIsIUnknown, so calls go through the vtable and not IDispatch.
     /// Declaration order fixes the slot of each method, so members must not be reordered, inserted
     /// or removed.
     /// </summary>
-    [ComImport, Guid("C3307EBE-5116-490B-8C52-0937CD0E08CA"), InterfaceType((short) 1), TypeLibType(TypeLibTypeFlags.FOleAutomation | TypeLibTypeFlags.FNonExtensible)]
+    [ComImport, Guid("C3307EBE-5116-490B-8C52-0937CD0E08CA"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), TypeLibType(TypeLibTypeFlags.FOleAutomation | TypeLibTypeFlags.FNonExtensible)]
     public interface IDAQInstrumentMonitor
     {
         /// <summary>

@@ -5,10 +5,10 @@ namespace Interop.DataAcqServer
     using System.Runtime.InteropServices;
 
     /// <summary>
-    /// InterfaceType 1 is IUnknown-only, so declaration order decides the vtable slots. Keep it in
+    /// InterfaceType is IUnknown-only, so declaration order decides the vtable slots. Keep it in
     /// step with the matching members of InstrumentControlClass.
     /// </summary>
-    [ComImport, Guid("9EF933BE-9A6F-11D6-B708-0008020FAA7E"), TypeLibType(TypeLibTypeFlags.FOleAutomation | TypeLibTypeFlags.FNonExtensible), InterfaceType((short) 1)]
+    [ComImport, Guid("9EF933BE-9A6F-11D6-B708-0008020FAA7E"), TypeLibType(TypeLibTypeFlags.FOleAutomation | TypeLibTypeFlags.FNonExtensible), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]
     public interface IDAQInstrumentState
     {
         /// <summary>

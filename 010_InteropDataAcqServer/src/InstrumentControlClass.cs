@@ -6,11 +6,11 @@ namespace Interop.DataAcqServer
 
     /// <summary>
     /// ComSourceInterfaces names the event source interface as a double-null-terminated list. That
-    /// is how _IDAQInstrumentControlNotify_Event is wired to connection points. ClassInterface 0 is
+    /// is how _IDAQInstrumentControlNotify_Event is wired to connection points. ClassInterface is
     /// ClassInterfaceType.None, so callers reach members only through the implemented interfaces.
     /// FCanCreate lets the class be created with new.
     /// </summary>
-    [ComSourceInterfaces("Interop.DataAcqServer._IDAQInstrumentControlNotify\0\0"), ClassInterface((short) 0), Guid("1E5DA4B2-B398-11D6-8AE7-0050DA2EBF46"), TypeLibType(TypeLibTypeFlags.FCanCreate)]
+    [ComSourceInterfaces("Interop.DataAcqServer._IDAQInstrumentControlNotify\0\0"), ClassInterface(ClassInterfaceType.None), Guid("1E5DA4B2-B398-11D6-8AE7-0050DA2EBF46"), TypeLibType(TypeLibTypeFlags.FCanCreate)]
     public partial class InstrumentControlClass : IDAQInstrumentControl, InstrumentControl, _IDAQInstrumentControlNotify_Event, IDAQInstrumentState, IDAQInstrumentMonitor
     {
         /// <summary>

@@ -5,7 +5,7 @@ namespace Interop.DataAcqServer
     using System.Runtime.InteropServices;
     using System.Runtime.InteropServices.ComTypes;
 
-    [ClassInterface(ClassInterfaceType.None), TypeLibType((short) 0x10)]
+    [ClassInterface(ClassInterfaceType.None), TypeLibType(TypeLibTypeFlags.FHidden)]
     public sealed class _IInstrumentOptionsEvents_SinkHelper : _IInstrumentOptionsEvents
     {
         /// <summary>
@@ -70,7 +70,7 @@ namespace Interop.DataAcqServer
         }
     }
 
-    [ClassInterface(ClassInterfaceType.None), TypeLibType((short) 0x10)]
+    [ClassInterface(ClassInterfaceType.None), TypeLibType(TypeLibTypeFlags.FHidden)]
     public sealed class _IDAQInstrumentControlNotify_SinkHelper : _IDAQInstrumentControlNotify
     {
         public _IDAQInstrumentControlNotify_DownloadScriptProgressEventHandler m_DownloadScriptProgressDelegate;
