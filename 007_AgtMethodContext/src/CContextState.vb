@@ -266,7 +266,6 @@ Friend Class CContextState
         Dim arrParsedNodeKey() As String
         Dim saveNode As DevExpress.XtraTreeList.Nodes.TreeListNode
 
-        'For MOT-757
         On Error GoTo errHandler
 
         m_tmrPopupMenu.Enabled = False
@@ -1342,7 +1341,6 @@ ErrorHandler:
                 RaiseEvent UpdateFileBand()
 
                 ' If no more files are opened, disable the "save as" item in the file menu.
-                ' Bug MOT-785
                 If mcollOpenFiles.Count = 0 Then
                     mifcAgtUIFWInteraction.Menu.Enable(ContextMenuItems.UIFW_MENU_ITEM_SAVE_AS) = False
                 End If
@@ -1624,8 +1622,7 @@ ErrorHandler:
     End Sub
 
 
-    'Supporting code for DMPS 716
-    ' -- Purpose of modification is to not display a signature dialog if we are in the mass context agent
+    ' Purpose of modification is to not display a signature dialog if we are in the mass context agent
     Public Function PromptForSaveOfCurrentUIComp(Optional ByVal strFileName As String = "", Optional ByVal bAskConfirmation As Boolean = False, Optional ByVal bSaveAs As Boolean = False, Optional ByVal bClosing As Boolean = False) As Boolean
         Dim lngFileId As Integer
 

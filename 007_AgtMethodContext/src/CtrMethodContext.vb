@@ -128,7 +128,7 @@ Imports Microsoft.VisualBasic.Compatibility
             '****************************************************************************************
             '** Fire a tree node expand on the root node for silent open scenario case.
             '** If the root node is not expanded, all plate files are attempted to be loaded during
-            '** expansion of the root node. Bug #3265
+            '** expansion of the root node.
             '****************************************************************************************
             ProcessTreeNodeClick(treDataContext.FocusedNode)
 
@@ -1093,7 +1093,7 @@ ErrHandler:
                 clsVespucciDC.Open(strFileName, blnReadOnly)
 
                 '******************************************************************************************
-                '** TP-409. Sanity check for manipulated file here. If file manipulated but we can apply note then 
+                '** Sanity check for manipulated file here. If file manipulated but we can apply note then 
                 '** allow effect open.Only when we cannot apply note, do we have to give error.
                 '******************************************************************************************
                 If clsVespucciDC.IsFileModified Then
