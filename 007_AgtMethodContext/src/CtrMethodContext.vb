@@ -47,9 +47,6 @@ Imports Microsoft.VisualBasic.Compatibility
     '******************************************************************************
     Private Const METHOD_CONTEXT_TAB_CAPTION_CELL As String = "General Properties|Assay Properties|Chip Summary|Dummy|Log Books"
 
-    ''' <summary>
-    ''' UpdateContextToolBarInUIFramework also uses the literal 551, so both must change together.
-    ''' </summary>
     Private Const AGT_CONTEXT_MENU_ITEM_METHOD_PROPERTIES As Short = 551
 
     '******************************************************************************
@@ -123,7 +120,7 @@ Imports Microsoft.VisualBasic.Compatibility
 
             ' Menu id 37, key "RecentAssay" and count 5 must match the AddToRecentFileList call in
             ' OpenFile.
-            mclsContextState.UpdateRecentFileMenu(37, "RecentAssay", 5)
+            mclsContextState.UpdateRecentFileMenu(modAppConstants.AGT_UI_FW_MENU_ITEM_RECENTFILE1, "RecentAssay", 5)
 
             '****************************************************************************************
             '** Fire a tree node expand on the root node for silent open scenario case.
@@ -137,7 +134,7 @@ Imports Microsoft.VisualBasic.Compatibility
             '****************************************************************************************
             '** Enable menu item only if files are open
             '****************************************************************************************
-            mclsContextState.mifcAgtUIFWInteraction.Menu.Enable(22) = IIf(mclsContextState.mcollOpenFiles.Count <> 0, True, False)
+            mclsContextState.mifcAgtUIFWInteraction.Menu.Enable(modAppConstants.AGT_UI_FW_MENU_WINDOWS) = IIf(mclsContextState.mcollOpenFiles.Count <> 0, True, False)
 
             If m_clsRSManager Is Nothing Then
                 m_clsRSManager = m_ifcAppContext.RSManager
@@ -542,17 +539,17 @@ Imports Microsoft.VisualBasic.Compatibility
         '** Handle Menu Items that pertain to Molecular File Operations
         '***************************************************************************
         Select Case lngId
-            Case 8
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_OPEN
                 '***********************************************************************
                 '** Open File
                 '***********************************************************************
                 ProcessOpenFile()
-            Case 9
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_SAVE
                 '***********************************************************************
                 '** Prompt for save of the current component
                 '***********************************************************************
                 mclsContextState.PromptForSaveOfCurrentUIComp()
-            Case 10
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_SAVEAS
                 '*****************************************************
                 '** Save Upper Dirty Panel to file.
                 '*****************************************************
@@ -560,7 +557,7 @@ Imports Microsoft.VisualBasic.Compatibility
                     ' The RS manager is refreshed only when the save went through.
                     m_clsRSManager.Refresh()
                 End If
-            Case 15
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_CLOSE
                 '***********************************************************************
                 '** Close Current File
                 '***********************************************************************
@@ -572,7 +569,7 @@ Imports Microsoft.VisualBasic.Compatibility
                 Else
                     mclsContextState.ProcessCloseFile(mclsContextState.CurrentFileName, False)
                 End If
-            Case 13001
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_ASSAYFILE
                 '***********************************************************************
                 '** Open the given file
                 '***********************************************************************
@@ -585,12 +582,12 @@ Imports Microsoft.VisualBasic.Compatibility
                 Else
                     OpenFile(strFileName, DoOpenFileInReadOnlyMode(strFileName))
                 End If
-            Case 50
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_CLOSEALL
                 '*****************************************************
                 '** Close all files
                 '*****************************************************
                 ProcessCloseAllFiles()
-            Case 49
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_IMPORT
                 '*****************************************************
                 '** Import a scan file
                 '*****************************************************
@@ -603,12 +600,12 @@ Imports Microsoft.VisualBasic.Compatibility
                 End If
 
                 mclsContextState.ProcessImport(Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_ASSAY)
-            Case 12
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_PAGESETUP
                 '*****************************************************
                 '** Page Setup
                 '*****************************************************
                 mclsContextState.LaunchPageSetupDialog()
-            Case 29
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_PRINT
                 If (mclsContextState.mifcAppContext.IsSecureMode) Then
                     If (Not mclsContextState.PromptForSaveOfCurrentUIComp()) Then
                         MessageBox.Show(mclsContextState.m_strErrMsgOnCancelChanges, "2100 Expert", _
@@ -617,7 +614,7 @@ Imports Microsoft.VisualBasic.Compatibility
                     End If
                 End If
                 mclsContextState.LaunchPrintDialog()
-            Case 11
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_EXPORT
                 '*****************************************************
                 '** Show export dialog
                 '*****************************************************
@@ -641,7 +638,7 @@ Imports Microsoft.VisualBasic.Compatibility
                     End If
                 End If
 
-            Case 54
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_EXPORTTODB
                 If (mclsContextState.mifcAppContext.IsSecureMode) Then
                     If (Not mclsContextState.PromptForSaveOfCurrentUIComp()) Then
                         MessageBox.Show(mclsContextState.m_strErrMsgOnCancelChanges, "2100 Expert", _
@@ -670,7 +667,7 @@ Imports Microsoft.VisualBasic.Compatibility
                     mclsContextState.mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, vntArgs)
                 End If
 
-            Case 78
+            Case modAppConstants.AGT_UI_FW_MENU_ITEM_UNDO_SAVE
 
                 ProcessUndoSave()
 
@@ -683,16 +680,16 @@ Imports Microsoft.VisualBasic.Compatibility
     ''' </summary>
     Private Sub InitializeMenuForContext()
         With mclsContextState.mifcAgtUIFWInteraction.Menu
-            .Visible(8) = True
-            .Visible(15) = True
-            .Visible(50) = True
-            .Visible(9) = True
-            .Visible(78) = True
-            .Visible(10) = True
-            .Visible(49) = True
-            .Visible(11) = True
-            .Visible(12) = True
-            .Visible(29) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_OPEN) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_CLOSE) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_CLOSEALL) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_SAVE) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_UNDO_SAVE) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_SAVEAS) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_IMPORT) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_EXPORT) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_PAGESETUP) = True
+            .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_PRINT) = True
         End With
     End Sub
 
@@ -1160,7 +1157,7 @@ ErrHandler:
                     '** If opening the 1st file then enable save Current File menu item
                     '****************************************************************************************
                     If mclsContextState.mcollOpenFiles.Count <> 0 Then
-                        mclsContextState.mifcAgtUIFWInteraction.Menu.Enable(22) = True
+                        mclsContextState.mifcAgtUIFWInteraction.Menu.Enable(modAppConstants.AGT_UI_FW_MENU_WINDOWS) = True
                     End If
                 Else
                     ' This variable cleared to zero indicated that when a file is closed and operation attempts to 
@@ -1172,7 +1169,7 @@ ErrHandler:
 
                 ' This is the last step, after the tree and RS manager updates. The last argument
                 ' is False for silent opens.
-                mclsContextState.AddToRecentFileList(37, "RecentAssay", 5, strFileName, Not blnSilentMode)
+                mclsContextState.AddToRecentFileList(modAppConstants.AGT_UI_FW_MENU_ITEM_RECENTFILE1, "RecentAssay", 5, strFileName, Not blnSilentMode)
             End Using
         End Using
 
@@ -1461,8 +1458,8 @@ ErrorExit:
                 mclsContextState.mlngCurrentSample = rfmAssay.Chipset.Chips.First().Files.First().Samples.Keys()(0) + 1
 
                 With mclsContextState.mifcAgtUIFWInteraction.Menu
-                    .Enable(9) = retTypeToSet And mclsContextState.IsFileDirty(mclsContextState.CurrentFileName)
-                    .Enable(78) = retTypeToSet And mclsContextState.IsFileDirty(mclsContextState.CurrentFileName)
+                    .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_SAVE) = retTypeToSet And mclsContextState.IsFileDirty(mclsContextState.CurrentFileName)
+                    .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_UNDO_SAVE) = retTypeToSet And mclsContextState.IsFileDirty(mclsContextState.CurrentFileName)
                 End With
 
                 ' This is to update the current file on the agtOLAP for the merge tool bar
@@ -1716,10 +1713,10 @@ ErrorHandler:
         objMenu = mclsContextState.mifcAgtUIFWInteraction.Menu
 
         If mclsContextState.mnodPreviouslyClickedTreeNode(1) = "Root" Then
-            objMenu.Visible(551) = False
+            objMenu.Visible(AGT_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = False
         Else
-            objMenu.Visible(551) = m_ifcAppContext.IsSecureMode
-            objMenu.Checked(551) = False
+            objMenu.Visible(AGT_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = m_ifcAppContext.IsSecureMode
+            objMenu.Checked(AGT_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = False
 
             lngMenuId = ProgIdToMenuId(strProgID)
             If lngMenuId Then
@@ -1752,11 +1749,11 @@ ErrorHandler:
         objMenu = objUIFW.Menu
 
         With objMenu
-            .Enable(15) = blnEnabled
-            .Enable(10) = blnEnabled
-            .Enable(29) = blnEnabled
-            .Enable(9) = blnEnabled
-            .Enable(78) = blnEnabled
+            .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_CLOSE) = blnEnabled
+            .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_SAVEAS) = blnEnabled
+            .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_PRINT) = blnEnabled
+            .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_SAVE) = blnEnabled
+            .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_UNDO_SAVE) = blnEnabled
 
             '*****************************************************
             '** Enable export commands.
@@ -1765,16 +1762,16 @@ ErrorHandler:
                 clsAssay = mclsContextState.CurrentAssay
                 blnCellTypeEnabled = blnEnabled And clsAssay.Chipset.FileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_CELLULAR
 
-                .Enable(11) = blnCellTypeEnabled
-                .Enable(54) = blnCellTypeEnabled
-                .Enable(72) = blnCellTypeEnabled
+                .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_EXPORT) = blnCellTypeEnabled
+                .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_EXPORTTODB) = blnCellTypeEnabled
+                .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_SAVESELECTEDSAMPLE) = blnCellTypeEnabled
             Else
-                .Enable(11) = blnEnabled
-                .Enable(54) = blnEnabled
-                .Enable(72) = blnEnabled
+                .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_EXPORT) = blnEnabled
+                .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_EXPORTTODB) = blnEnabled
+                .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_SAVESELECTEDSAMPLE) = blnEnabled
             End If
 
-            .Enable(50) = (mclsContextState.mcollOpenFiles.Count > 0)
+            .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_CLOSEALL) = (mclsContextState.mcollOpenFiles.Count > 0)
         End With
     End Sub
 
