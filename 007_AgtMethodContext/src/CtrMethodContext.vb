@@ -319,7 +319,7 @@ Imports Microsoft.VisualBasic.Compatibility
 
                 ' Both the body (type 0) and the dialog container are emptied while the app lock
                 ' is held. As the note below says, this also rebuilds the tree.
-                mclsContextState.mifcAgtUIContainer.InvokeUIComp("", lngEvents, vntArgs, CType(0, Interop.AgtUIFramework.AgtUIContainerTypes))
+                mclsContextState.mifcAgtUIContainer.InvokeUIComp("", lngEvents, vntArgs, Interop.AgtUIFramework.AgtUIContainerTypes.UIFW_CONTAINER_TYPE_BODY)
                 mclsContextState.mifcAgtUIContainer.InvokeUIComp("", lngEvents, vntArgs, Interop.AgtUIFramework.AgtUIContainerTypes.UIFW_CONTAINER_TYPE_DIALOG)
                 ' Clearing the stored progID, node and file id makes the next Enter treat every
                 ' click as new. OnTabSwitch will not find the same component, ProcessTreeNodeClick
@@ -633,7 +633,7 @@ Imports Microsoft.VisualBasic.Compatibility
                     ' An implied commit was done on the Close under the MiscExportBefore()
                     ' method. Must begin a new transaction since the file is still open.
                     If Not clsDCTransaction Is Nothing Then
-                        clsDCTransaction.Initialize(mclsContextState.CurrentAssay.AgtVespucciDC, 3)
+                        clsDCTransaction.Initialize(mclsContextState.CurrentAssay.AgtVespucciDC, Interop.AgtDataContainer.DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT)
                         clsDCTransaction.Begin(mclsContextState.mifcAppContext.IsSecureMode)
                     End If
                 End If
@@ -711,7 +711,7 @@ Imports Microsoft.VisualBasic.Compatibility
         strFullHtmlHelpPath = ""
         If Len(strProgID) = 0 Then
             mclsContextState.mifcAgtUIContainer.InvokeUIComp("", lngEvents, vntArgs, Interop.AgtUIFramework.AgtUIContainerTypes.UIFW_CONTAINER_TYPE_DIALOG)
-            mclsContextState.mifcAgtUIContainer.InvokeUIComp("", lngEvents, vntArgs, CType(0, Interop.AgtUIFramework.AgtUIContainerTypes))
+            mclsContextState.mifcAgtUIContainer.InvokeUIComp("", lngEvents, vntArgs, Interop.AgtUIFramework.AgtUIContainerTypes.UIFW_CONTAINER_TYPE_BODY)
         ElseIf strProgID = "gartevia.agtdisplayhtml" Then
             ' The help page replaces any open dialog and goes into the default container (type 0).
             ' The page depends on secure mode; outside it the path is
@@ -732,7 +732,7 @@ Imports Microsoft.VisualBasic.Compatibility
             vntValue(0) = strFullHtmlHelpPath
             vntArgs(1) = VB6.CopyArray(vntValue)
 
-            mclsContextState.mifcAgtUIContainer.InvokeUIComp(strProgID, lngEvents, vntArgs, CType(0, Interop.AgtUIFramework.AgtUIContainerTypes))
+            mclsContextState.mifcAgtUIContainer.InvokeUIComp(strProgID, lngEvents, vntArgs, Interop.AgtUIFramework.AgtUIContainerTypes.UIFW_CONTAINER_TYPE_BODY)
         ElseIf (strProgID = "agtuicompdotplot.agtdotplot" _
             Or strProgID = "agtuicomphistogram.agthistogram" _
             Or strProgID = "agtuicomprawdata.agtrawdata" _
@@ -874,9 +874,9 @@ Imports Microsoft.VisualBasic.Compatibility
         If m_ifcAppContext.IsSecureMode Then
             objDCVerInfo = New Interop.ObvaLin.DCVersionInfo
             objAuditTrail = objDCVerInfo.GetAuditTrail(clsAssay, Interop.ObvaLin.DC_TYPE.DC_TYPE_UNKNOWN)
-            objAUInfo.SetAuditTrail("Audit Trail", 500000000, objAuditTrail)
+            objAUInfo.SetAuditTrail("Audit Trail", modAppConstants.IDH_LOGBOOK_GENERAL, objAuditTrail)
             objSignatureLog = objDCVerInfo.GetSignatureLog(clsAssay, Interop.ObvaLin.DC_TYPE.DC_TYPE_UNKNOWN)
-            objAUInfo.SetSignatureLog("Signature Log", 500000000, objSignatureLog)
+            objAUInfo.SetSignatureLog("Signature Log", modAppConstants.IDH_LOGBOOK_GENERAL, objSignatureLog)
         End If
         vntValue(0) = objAUInfo
         vntArgs(1) = VB6.CopyArray(vntValue)
@@ -1116,7 +1116,7 @@ ErrHandler:
                 With clsFileInfo
                     ' A transaction begins as soon as the file is opened. The export path restarts
                     ' it with the same arguments.
-                    .DCTransaction.Initialize(clsVespucciDC, 3)
+                    .DCTransaction.Initialize(clsVespucciDC, Interop.AgtDataContainer.DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT)
                     .DCTransaction.Begin(m_ifcAppContext.IsSecureMode)
                     '****************************************************************************************
                     '** Add it to the collection

@@ -153,6 +153,6 @@ eh:
 	End Sub
 	
     Private Sub frmClose_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        Me.HtmlHelpControl1.HelpTopic = CStr(100090020)
+        Me.HtmlHelpControl1.HelpTopic = CStr(modAppConstants.IDH_UI_FRAMEWORK_2100_EXPERT_CLOSE_DIALOG)
     End Sub
 End Class
