@@ -90,7 +90,7 @@ Friend Class CExport
         On Error GoTo NoImageCreated
 
         ' Matched by Update(0, 1010) on both exits.
-        mifcAgtAppContext.Update(0, 1009)
+        mifcAgtAppContext.Update(0, AgtVespucciEventTypes.eUIFW_EVENT_LOCKUI_FOR_EXPORT_PRINT)
 
         ' Both InvokeUIComp arrays hold one element at index 1.
         aryEntityID = CreateOneBasedArray(GetType(System.Int32), 1)
@@ -212,12 +212,12 @@ Friend Class CExport
             End If
         Next i
 
-        mifcAgtAppContext.Update(0, 1010)
+        mifcAgtAppContext.Update(0, AgtVespucciEventTypes.eUIFW_EVENT_UNLOCKUI_FOR_EXPORT_PRINT)
         Exit Sub
 
 NoImageCreated:
     
-        mifcAgtAppContext.Update(0, 1010)
+        mifcAgtAppContext.Update(0, AgtVespucciEventTypes.eUIFW_EVENT_UNLOCKUI_FOR_EXPORT_PRINT)
 
     End Sub
 

@@ -84,7 +84,7 @@ Friend Class CReporting
     End Property
 
     Sub ReportStart() Implements Interop.AgtReportManager._IAgtReporterCallBack.ReportStart
-        mifcAgtAppContext.Update(0, 1009)
+        mifcAgtAppContext.Update(0, modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_LOCKUI_FOR_EXPORT_PRINT)
         ' Set after the start update so ReportEnd knows a start was signalled.
         mbReportStarted = True
     End Sub
@@ -93,7 +93,7 @@ Friend Class CReporting
         ' 1010 is only sent after a matching 1009 from ReportStart, so extra or unpaired
         ' ReportEnd calls do nothing.
         If Not mbReportStarted Then Exit Sub
-        mifcAgtAppContext.Update(0, 1010)
+        mifcAgtAppContext.Update(0, modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_UNLOCKUI_FOR_EXPORT_PRINT)
         mbReportStarted = False
     End Sub
 
