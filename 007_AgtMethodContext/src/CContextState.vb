@@ -593,7 +593,7 @@ errHandler:
     ''' </summary>
     Private Sub mclsAssay_EnterSampleRun(ByVal WellID As Integer) Handles mclsAssay.EnterSampleRun
         Try
-            mifcAgtUIFWInteraction.ContextBar.SetChipImage(CType(Me.meCurrType, TypeConstants), CStr(WellID + 1), True)
+            mifcAgtUIFWInteraction.ContextBar.SetChipImage(Me.meCurrType, CStr(WellID + 1), True)
         Catch ex As Exception
             modAppConstants.Codesite.TraceWarning(ex.ToString())
 
@@ -1100,7 +1100,7 @@ ErrorHandler:
             mifcAgtUIFWInteraction.ContextBar.SetChipImage(0, "", False)
         ElseIf UBound(keyFields) = 2 Then
             If CInt(keyFields(2)) <> 0 Then
-                mifcAgtUIFWInteraction.ContextBar.SetChipImage(CType(Me.meCurrType, Interop.AgtDataContainer.TypeConstants), keyFields(2), False)
+                mifcAgtUIFWInteraction.ContextBar.SetChipImage(Me.meCurrType, keyFields(2), False)
             Else
                 mifcAgtUIFWInteraction.ContextBar.SetChipImage(0, "", False)
             End If
@@ -1117,7 +1117,7 @@ ErrorHandler:
         If Me.meCurrDisplayMode = eDisplayMode Then
             Exit Sub
         End If
-        Me.meCurrDisplayMode = CType(eDisplayMode, modAppConstants.AgtVespucciDisplayModeTypes)
+        Me.meCurrDisplayMode = eDisplayMode
         strNodeKey = String.Format("{0}/{1}", "Root", CurrentFileId)
         If eDisplayMode = modAppConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_GRID Then
             strNodeKey = String.Format("{0}/{1}", strNodeKey, "0")
@@ -1324,8 +1324,8 @@ ErrorHandler:
                 End If
 
                 m_TreeView.Nodes.Remove(FindNode(m_TreeView, strNodeKey))
-                strFileName = mcollOpenFiles.Item(CType(lngFileId, Integer)).Name
-                mcollOpenFiles.Remove(CType(lngFileId, Integer))
+                strFileName = mcollOpenFiles.Item(lngFileId).Name
+                mcollOpenFiles.Remove(lngFileId)
 
                 ' Framework payload for a closed file: old name, empty new name, flag True. A
                 ' rename after Save As sends the old name, the new name and False instead.
@@ -1422,7 +1422,7 @@ ErrorHandler:
                 End If
 
 
-                ifcCAAssay = CType(CType(clsAssay, Object), Interop.AgtDataContainer.IAgtVespucciDC)
+                ifcCAAssay = CType(clsAssay, Interop.AgtDataContainer.IAgtVespucciDC)
                 varOpenFileInfo = Nothing
 
                 If clsAssay.ReadOnlyMode Or bSaveAs Then
@@ -1444,7 +1444,7 @@ ErrorHandler:
                         Exit Function
                     Else
                         'This code has to be checked out when trying to open the file in Assay context
-                        clsFileInfo = Me.mcollOpenFiles.Item(CInt(lngFileId))
+                        clsFileInfo = Me.mcollOpenFiles.Item(lngFileId)
                         ' Saving a data file as an .xsy assay in the non-secure Data context
                         ' writes a separate assay. The current file is saved, then a fresh copy is
                         ' opened from the old name, its transactions are purged and it is saved
@@ -1550,7 +1550,7 @@ ErrorHandler:
 
                     ifcCAAssay.Save()
 
-                    UpdateUIOnChangingFileLocation(strFileName, Me.mcollOpenFiles.Item(CInt(lngFileId)).Name)
+                    UpdateUIOnChangingFileLocation(strFileName, Me.mcollOpenFiles.Item(lngFileId).Name)
                     ProcessSaveFile = True
                 End If
 
@@ -1642,7 +1642,7 @@ ErrorHandler:
             End If
 
             If Me.mcollOpenFiles.ContainsKey(lngFileId) Then
-                PromptForSaveOfCurrentUIComp = Me.PromptForSignature(CInt(lngFileId), bAskConfirmation, bSaveAs, bClosing)
+                PromptForSaveOfCurrentUIComp = Me.PromptForSignature(lngFileId, bAskConfirmation, bSaveAs, bClosing)
                 CType(mifcAppContext.RSManager, Interop.RSManager.IRSM).Refresh()
             End If
         End If
@@ -1876,7 +1876,7 @@ ErrorHandler:
             'Get a SafeArray of variants from all of the Agt_Method_Context's UIComps, one variant holding one property bag.
             mifcAgtUIContainer.NotifyUIComp(mlngCookie, AgtFWUIEvents.AGT_FW_UI_EVENT_IS_DIRTY, varTemp)
         End If
-        lngNumOfTrans = CType(clsAssay.AgtVespucciDC.GetNumOfChangesInTransaction(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT), Integer)
+        lngNumOfTrans = clsAssay.AgtVespucciDC.GetNumOfChangesInTransaction(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT)
         If (lngNumOfTrans > 0) And (clsAssay.AgtVespucciDC.TransactionStarted(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT)) Then
             IsFileDirty = True
         End If
@@ -2120,7 +2120,7 @@ ErrorHandler:
             Exit Sub
         End If
 
-        ifcAssay = CType(mcollOpenFiles.Item(CInt(lngFileId)).Assay, Interop.AgtDataContainer.IAgtVespucciDC)
+        ifcAssay = CType(mcollOpenFiles.Item(lngFileId).Assay, Interop.AgtDataContainer.IAgtVespucciDC)
         If Not ifcAssay Is Nothing Then
 
             If ifcAssay.Chipset.FileType() = FileTypeConstants.FILE_TYPE_DATA Then
