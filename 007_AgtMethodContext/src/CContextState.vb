@@ -2008,7 +2008,6 @@ ErrorHandler:
                 ' save as...
                 'System default handling of unknown file type will be handled by this function
                 bFileSaved = SaveFileAs(strFileName, strNewFileName)
-                Dim msg As String
                 If Not bFileSaved And mifcAppContext.IsSecureMode And clsAssay.ReadOnlyMode Then
                     System.Windows.Forms.MessageBox.Show("Your changes will not be committed. Please save the read-only file.", "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
@@ -2018,8 +2017,7 @@ ErrorHandler:
                         'Necessary since process 'save as' must be finished without changes committing step present
                         'and flag must be reset again. When assay file is created from 'data' context changes committing
                         'message weren't displayed so user doesn't expect that operation comes with changes committing
-                        msg = "In order to create an assay from a data file you need to save your changes. Do you want to proceed?"
-                        eAns = System.Windows.Forms.MessageBox.Show(msg, "2100 Expert", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                        eAns = System.Windows.Forms.MessageBox.Show("In order to create an assay from a data file you need to save your changes. Do you want to proceed?", "2100 Expert", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                         If eAns = DialogResult.No Then
                             Exit Function
                         End If

@@ -178,18 +178,14 @@ Imports Microsoft.VisualBasic.Compatibility
 
     Private ReadOnly Property Interop_AgtUIFramework_IAgtUIContext_Image() As Object Implements Interop.AgtUIFramework.IAgtUIContext.Image
         Get
-            Dim vntRetVal As Object
-
             ' The framework takes the context icon as an IPicture, so image 0 of contextImageList
             ' must stay that icon.
-            vntRetVal = VB6.ImageToIPicture(contextImageList.Images.Item(0))
-            Return vntRetVal
+            Return VB6.ImageToIPicture(contextImageList.Images.Item(0))
         End Get
     End Property
 
     Private ReadOnly Property Interop_AgtUIFramework_IAgtUIContext_MenuItems() As Object Implements Interop.AgtUIFramework.IAgtUIContext.MenuItems
         Get
-            Dim vntRetVal As Object
             Dim vntSubBand As Object
 
             vntSubBand = Nothing
@@ -197,9 +193,7 @@ Imports Microsoft.VisualBasic.Compatibility
             ' "AGT_CONTEXT_TOOLBAR" the same way.
             GetSubBands(AxActiveBar21, "AGT_CONTEXT_MENU", vntSubBand)
 
-            vntRetVal = vntSubBand
-
-            Return vntRetVal
+            Return vntSubBand
         End Get
     End Property
 
@@ -215,15 +209,12 @@ Imports Microsoft.VisualBasic.Compatibility
 
     Private ReadOnly Property Interop_AgtUIFramework_IAgtUIContext_ToolBarItems() As Object Implements Interop.AgtUIFramework.IAgtUIContext.ToolBarItems
         Get
-            Dim vntRetVal As Object
             Dim vntSubBand As Object
 
             vntSubBand = Nothing
             GetSubBands(AxActiveBar21, "AGT_CONTEXT_TOOLBAR", vntSubBand)
 
-            vntRetVal = vntSubBand
-
-            Return vntRetVal
+            Return vntSubBand
         End Get
     End Property
 
@@ -286,9 +277,7 @@ Imports Microsoft.VisualBasic.Compatibility
             '** Check for changes and save if needed.
             '****************************************************************************************
             If (mclsContextState.mifcAppContext.IsSecureMode And Not mclsContextState.CurrentAssay Is Nothing) Then
-                Dim blnCancelled As Boolean
-                blnCancelled = mclsContextState.PromptForSaveOfCurrentUIComp()
-                If (Not blnCancelled) Then
+                If (Not mclsContextState.PromptForSaveOfCurrentUIComp()) Then
                     blnCancel = True
                     Exit Sub
                 End If
