@@ -155,20 +155,20 @@ Friend Class CContextState
             If Me.CurrentFileId <> 0 Then
                 SetAssayMember(Me.CurrentAssay)
                 Dim strReadOnly As String = IIf(Me.CurrentAssay.ReadOnlyMode, " (Read-Only)", "")
-                Dim dummy(0) As Object
-                With dummy
+                Dim varCaption(0) As Object
+                With varCaption
                     .SetValue(String.Format(" - {0}{1}", modAppConstants.TruncatePath(Me.CurrentFileName, 100), strReadOnly), 0)
                 End With
-                mifcAgtUIFramework.Update(AgtFWAppContextItems.AGT_FW_APCONTEXT_SUPPORTED_ACTIONS, dummy)
+                mifcAgtUIFramework.Update(AgtFWAppContextItems.AGT_FW_APCONTEXT_SUPPORTED_ACTIONS, varCaption)
                 mclsAnalysisProgress = New CAssayAnalysisProgress(Me.CurrentAssay, Me.CurrentFileName, mifcAgtUIFWInteraction, Me.mifcAgtUIFramework)
             Else
                 SetAssayMember(Nothing)
                 mclsAnalysisProgress = Nothing
-                Dim dummy(0) As Object
-                With dummy
+                Dim varCaption(0) As Object
+                With varCaption
                     .SetValue("", 0)
                 End With
-                mifcAgtUIFramework.Update(AgtFWAppContextItems.AGT_FW_APCONTEXT_SUPPORTED_ACTIONS, dummy)
+                mifcAgtUIFramework.Update(AgtFWAppContextItems.AGT_FW_APCONTEXT_SUPPORTED_ACTIONS, varCaption)
             End If
             RaiseEvent UpdateFileBand()
         End Set
@@ -192,13 +192,13 @@ Friend Class CContextState
 
     Public m_strErrMsgOnCancelChanges As String
 
-    Dim m_lmlngCurrentSample As Integer
+    Dim m_lngCurrentSample As Integer
     Public Property mlngCurrentSample() As Integer
         Get
-            mlngCurrentSample = m_lmlngCurrentSample
+            mlngCurrentSample = m_lngCurrentSample
         End Get
         Set(ByVal Value As Integer)
-            m_lmlngCurrentSample = Value
+            m_lngCurrentSample = Value
         End Set
     End Property
 
@@ -304,7 +304,7 @@ errHandler:
         Dim clsDCTransaction As CDCTransactn
         Try
             Using clsHourglass As New Hourglass, _
-            modAppLock As New CAppLock(mifcAppContext)
+            clsAppLock As New CAppLock(mifcAppContext)
 
                 arrParsedNodeKey = Split(CType(m_TreeView.FocusedNode.Item(1), String), "/", , CompareMethod.Text)
                 lngFileId = CInt(arrParsedNodeKey(1))
@@ -940,25 +940,25 @@ ErrorHandler:
             clsExport = New CExport
             Call clsExport.Init(clsAssay, mifcAgtUIContainer, mifcAppContext, mifcAgtUIFWInteraction)
 
-            Dim clsAgtRepMgr As Interop.AgtCellularExport._IAgtExport = Nothing
+            Dim clsAgtExport As Interop.AgtCellularExport._IAgtExport = Nothing
             Try
                 If clsAssay.Chipset.Type = Interop.AgtDataContainer.TypeConstants.TYPE_CA Then
-                    clsAgtRepMgr = New Interop.AgtCellularExport.CAgtCellularExport
+                    clsAgtExport = New Interop.AgtCellularExport.CAgtCellularExport
                 ElseIf clsAssay.Chipset.Type = Interop.AgtDataContainer.TypeConstants.TYPE_MO Then
-                    clsAgtRepMgr = New Interop.AgtMolecularExport.CAgtMolecularExport
+                    clsAgtExport = New Interop.AgtMolecularExport.CAgtMolecularExport
                 End If
                 If Not mclsAnalysisProgress Is Nothing Then
                     mclsAnalysisProgress.Disable = True
                 End If
-                If Not clsAgtRepMgr Is Nothing Then
-                    If clsAgtRepMgr.Initialize(clsExport, mifcAppContext, clsAssay, m_hWnd) Then
-                        If clsAgtRepMgr.ShowExportDialog() Then
-                            clsAgtRepMgr.DoExport()
+                If Not clsAgtExport Is Nothing Then
+                    If clsAgtExport.Initialize(clsExport, mifcAppContext, clsAssay, m_hWnd) Then
+                        If clsAgtExport.ShowExportDialog() Then
+                            clsAgtExport.DoExport()
                         End If
                     End If
                 End If
             Finally
-                If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtRepMgr) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
+                If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtExport) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtExport)
             End Try
 
         Finally
@@ -1280,7 +1280,7 @@ ErrorHandler:
 
             strNodeKey = String.Format("{0}/{1}", "Root", lngFileId)
 
-            Using modAppLock As CAppLock = New CAppLock(mifcAppContext)
+            Using clsAppLock As CAppLock = New CAppLock(mifcAppContext)
                 nodSvNode = Nothing
                 ' When closing all files the caller handles the focus, so no node is picked or
                 ' processed here. Otherwise, closing a file that is not current returns the focus
@@ -1378,7 +1378,7 @@ ErrorHandler:
         Dim clsFileInfo As CFileInfo
         Dim strNodeKey As String
         Dim strReadOnly As String
-        Dim varOpenFileInfo As Object
+        Dim varDataFileFormat As Object
 
         Using clsHourglass As New Hourglass
             lngFileId = Me.LookupFileIdUsingFileName(strFileName)
@@ -1396,7 +1396,7 @@ ErrorHandler:
             mifcAppContext.UIFWInteraction.StatusBar.Text = String.Format("Saving {0}..", modAppConstants.TruncatePath(strFileName, 30))
             System.Windows.Forms.Application.DoEvents()
 
-            Using modAppLock As CAppLock = New CAppLock(mifcAppContext)
+            Using clsAppLock As CAppLock = New CAppLock(mifcAppContext)
                 clsDCTransaction = mcollOpenFiles.Item(lngFileId).DCTransaction
 
                 ReDim varNewParams(0)
@@ -1423,7 +1423,7 @@ ErrorHandler:
 
 
                 ifcCAAssay = CType(clsAssay, Interop.AgtDataContainer.IAgtVespucciDC)
-                varOpenFileInfo = Nothing
+                varDataFileFormat = Nothing
 
                 If clsAssay.ReadOnlyMode Or bSaveAs Then
                     If Len(strNewFileName) = 0 Then
@@ -1491,14 +1491,14 @@ ErrorHandler:
                                 End If
                             End If
                             'get current data file format regval
-                            mclsAppRegistry.GetValue("DataFileFormat", varOpenFileInfo)
+                            mclsAppRegistry.GetValue("DataFileFormat", varDataFileFormat)
 
                             ' The registry value is compared case-insensitively. Any value other
                             ' than "binary" or "xml" leaves the current compression setting
                             ' unchanged.
-                            If StrComp(CType(varOpenFileInfo, String), "binary", CompareMethod.Text) = 0 Then
+                            If StrComp(CType(varDataFileFormat, String), "binary", CompareMethod.Text) = 0 Then
                                 ifcCAAssay.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_BINARY
-                            ElseIf StrComp(CType(varOpenFileInfo, String), "xml", CompareMethod.Text) = 0 Then
+                            ElseIf StrComp(CType(varDataFileFormat, String), "xml", CompareMethod.Text) = 0 Then
                                 ifcCAAssay.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_NONE
                             End If
                             ifcCAAssay.Save(strNewFileName)
@@ -1534,12 +1534,12 @@ ErrorHandler:
                             'Update RO label and main form caption
                             strReadOnly = IIf(Me.CurrentAssay.ReadOnlyMode, " (Read-Only)", "")
 
-                            Dim dummy2(0) As Object
-                            With dummy2
+                            Dim varCaption(0) As Object
+                            With varCaption
                                 .SetValue(String.Format(" - {0}{1}", modAppConstants.TruncatePath(CurrentFileName, 100), strReadOnly), 0)
 
                             End With
-                            mifcAgtUIFramework.Update(AgtFWAppContextItems.AGT_FW_APCONTEXT_SUPPORTED_ACTIONS, dummy2)
+                            mifcAgtUIFramework.Update(AgtFWAppContextItems.AGT_FW_APCONTEXT_SUPPORTED_ACTIONS, varCaption)
 
                         End If
                     End If
@@ -1672,21 +1672,21 @@ ErrorHandler:
         Me.mlngCurrentFileId = lngFileId
         clsAssay = Me.CurrentAssay
         clsExport = New CExport
-        Dim clsAgtRepMgr As Interop.AgtCellularExport.IAgtExport = Nothing
+        Dim clsAgtExport As Interop.AgtCellularExport.IAgtExport = Nothing
         Try
             Call clsExport.Init(clsAssay, mifcAgtUIContainer, mifcAppContext, mifcAgtUIFWInteraction)
             If clsAssay.Chipset.Type = Interop.AgtDataContainer.TypeConstants.TYPE_CA Then
-                clsAgtRepMgr = New Interop.AgtCellularExport.CAgtCellularExport
+                clsAgtExport = New Interop.AgtCellularExport.CAgtCellularExport
             ElseIf clsAssay.Chipset.Type = Interop.AgtDataContainer.TypeConstants.TYPE_MO Then
-                clsAgtRepMgr = New Interop.AgtMolecularExport.CAgtMolecularExport
+                clsAgtExport = New Interop.AgtMolecularExport.CAgtMolecularExport
             End If
-            If Not clsAgtRepMgr Is Nothing Then
-                If clsAgtRepMgr.Initialize(clsExport, mifcAppContext, clsAssay, m_hWnd) Then
-                    clsAgtRepMgr.DoAutoExport()
+            If Not clsAgtExport Is Nothing Then
+                If clsAgtExport.Initialize(clsExport, mifcAppContext, clsAssay, m_hWnd) Then
+                    clsAgtExport.DoAutoExport()
                 End If
             End If
         Finally
-            If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtRepMgr) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtRepMgr)
+            If System.Runtime.InteropServices.Marshal.IsComObject(clsAgtExport) Then System.Runtime.InteropServices.Marshal.FinalReleaseComObject(clsAgtExport)
         End Try
 
         Me.mlngCurrentFileId = lngFocusFileId
@@ -1695,17 +1695,17 @@ ErrorHandler:
     Public Sub SilentImport(ByVal strOldFileName As String, ByVal strNewFileName As String)
         Dim clsAssay As Assay = New Assay
         Dim ifcAssay As Interop.AgtDataContainer.IAgtVespucciDC
-        Dim varTemp As Object = Nothing
+        Dim varDataFileFormat As Object = Nothing
 
         clsAssay.AppVersion = mifcAppContext.AppVersion
 
         ifcAssay = CType(clsAssay, Interop.AgtDataContainer.IAgtVespucciDC)
 
-        Me.mclsAppRegistry.GetValue("DataFileFormat", varTemp)
+        Me.mclsAppRegistry.GetValue("DataFileFormat", varDataFileFormat)
 
-        If StrComp(CType(varTemp, String), "binary", CompareMethod.Text) = 0 Then
+        If StrComp(CType(varDataFileFormat, String), "binary", CompareMethod.Text) = 0 Then
             ifcAssay.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_BINARY
-        ElseIf StrComp(CType(varTemp, String), "xml", CompareMethod.Text) = 0 Then
+        ElseIf StrComp(CType(varDataFileFormat, String), "xml", CompareMethod.Text) = 0 Then
             ifcAssay.CompressionTechnique = DM_COMPRESSION_TECHNIQUES.DM_COMPRESSION_NONE
         End If
 
@@ -2107,7 +2107,7 @@ ErrorHandler:
         Dim lngFileId As Integer
         Dim strReadOnly As String
         Dim ifcAssay As IAgtVespucciDC
-        Dim dummy2() As Object
+        Dim varCaption() As Object
 
         If StrComp(strOldFileName, strNewFileName, CompareMethod.Text) = 0 Then
             Exit Sub
@@ -2143,11 +2143,11 @@ ErrorHandler:
             mifcAppContext.Update(mlngCookie, AgtFWAppContextItems.AGT_FW_APCONTEXT_OPEN_FILES, varOldFilename)
             strReadOnly = IIf(Me.CurrentAssay.ReadOnlyMode, " (Read-Only)", "")
 
-            ReDim dummy2(0)
-            With dummy2
+            ReDim varCaption(0)
+            With varCaption
                 .SetValue(String.Format(" - {0}{1}", modAppConstants.TruncatePath(Me.CurrentFileName, 100), strReadOnly), 0)
             End With
-            mifcAgtUIFramework.Update(AgtFWAppContextItems.AGT_FW_APCONTEXT_SUPPORTED_ACTIONS, dummy2)
+            mifcAgtUIFramework.Update(AgtFWAppContextItems.AGT_FW_APCONTEXT_SUPPORTED_ACTIONS, varCaption)
 
         End If
 
