@@ -903,7 +903,7 @@ Imports Microsoft.VisualBasic.Compatibility
         '****************************************************************************************
         '** Invoke the UI component
         '****************************************************************************************
-        Dim lngNode As String
+        Dim strNodeKey As String
         Dim strProgID As String
 
         strProgID = TabIdToProgId(lngTabId)
@@ -914,7 +914,7 @@ Imports Microsoft.VisualBasic.Compatibility
             Exit Function
         End If
 
-        lngNode = String.Format("{0}/{1}", "Root", CStr(mclsContextState.CurrentFileId))
+        strNodeKey = String.Format("{0}/{1}", "Root", CStr(mclsContextState.CurrentFileId))
 
         ' Of the defined tabs, only Assay Properties (1) passes this test. Its progID is
         ' remembered per file type as the default for later window clicks. The focused node
@@ -936,18 +936,18 @@ Imports Microsoft.VisualBasic.Compatibility
             End If
 
             If mclsContextState.meCurrDisplayMode = modAppConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_GRID Then
-                lngNode = String.Format("{0}/0", lngNode)
+                strNodeKey = String.Format("{0}/0", strNodeKey)
             Else
-                lngNode = String.Format("{0}/{1}", lngNode, CStr(mclsContextState.mlngCurrentSample))
+                strNodeKey = String.Format("{0}/{1}", strNodeKey, CStr(mclsContextState.mlngCurrentSample))
             End If
         End If
 
         Using clsAppLock As New CAppLock(mclsContextState.mifcAppContext)
             ' Storing the node first means a node click for it matches the stored key and returns
             ' early, so the component is not invoked twice.
-            mclsContextState.mnodPreviouslyClickedTreeNode = CContextState.FindNode(treDataContext, lngNode)
-            treDataContext.MakeNodeVisible(CContextState.FindNode(treDataContext, lngNode))
-            treDataContext.FocusedNode = CContextState.FindNode(treDataContext, lngNode)
+            mclsContextState.mnodPreviouslyClickedTreeNode = CContextState.FindNode(treDataContext, strNodeKey)
+            treDataContext.MakeNodeVisible(CContextState.FindNode(treDataContext, strNodeKey))
+            treDataContext.FocusedNode = CContextState.FindNode(treDataContext, strNodeKey)
             '****************************************************************************************
             '** Invoke the UIComp.
             '****************************************************************************************
@@ -958,15 +958,15 @@ Imports Microsoft.VisualBasic.Compatibility
             '** Grid Display,when the UI comps are either present or invoked it will ensure that the latest
             '** Display Mode is set
             '****************************************************************************************
-            Dim lngEvent(0) As Object
+            Dim vntArgs(0) As Object
 
             ' Only Assay Properties is told the display mode after the invoke.
             If lngTabId = METHOD_CONTEXT_TAB_ASSAY_PROPERTIES Then
-                lngEvent(0) = mclsContextState.meCurrDisplayMode
-                mclsContextState.mifcAgtUIContainer.NotifyUIComp(mclsContextState.ContextCookie, modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED, lngEvent)
+                vntArgs(0) = mclsContextState.meCurrDisplayMode
+                mclsContextState.mifcAgtUIContainer.NotifyUIComp(mclsContextState.ContextCookie, modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED, vntArgs)
             End If
 
-            mclsContextState.UpdateChipImageForNode(lngNode)
+            mclsContextState.UpdateChipImageForNode(strNodeKey)
             OnTabSwitch = True
         End Using
         Exit Function
@@ -1342,7 +1342,7 @@ ErrorExit:
         Dim arrSplitCurrent() As String
         Dim arrSplitPrevious() As String
         Dim vntArgs() As Object
-        Dim args() As String
+        Dim arrParsedNodeKey() As String
         Dim vntArgument As Array
         Dim retTypeToSet As Boolean = True
 
@@ -1424,27 +1424,27 @@ ErrorExit:
             '********************************************************************************
             '** Split NodeId, find file id and category
             '********************************************************************************
-            args = Split(node(1), "/", -1, CompareMethod.Text)
+            arrParsedNodeKey = Split(node(1), "/", -1, CompareMethod.Text)
 
             '****************************************************************************************
             '** Activate steps that deal with file changes ONLY IF the
             '** user clicks on a node belonging to another file
             '****************************************************************************************
 
-            If mclsContextState.CurrentFileId <> CInt(args(1)) Then
+            If mclsContextState.CurrentFileId <> CInt(arrParsedNodeKey(1)) Then
                 ' The per-file work runs only when the clicked file differs from CurrentFileId,
                 ' and blnSameNode is True in exactly that case. Setting CurrentFileId to 0
                 ' elsewhere is what forces this branch on the next click.
                 blnSameNode = True
 
-                mclsContextState.CurrentFileId = CInt(args(1))
+                mclsContextState.CurrentFileId = CInt(arrParsedNodeKey(1))
 
-                Dim rfmAssay As Interop.AgtDataContainer.IAgtVespucciDC
-                rfmAssay = mclsContextState.CurrentAssay
+                Dim ifcCurrentAssay As Interop.AgtDataContainer.IAgtVespucciDC
+                ifcCurrentAssay = mclsContextState.CurrentAssay
                 ' Switching files restarts at the first sample of the first file of the first
                 ' chip. Sample keys are zero-based and mlngCurrentSample is one-based, so key 0
                 ' becomes sample 1. First() throws when the chipset has no chips or no files.
-                mclsContextState.mlngCurrentSample = rfmAssay.Chipset.Chips.First().Files.First().Samples.Keys()(0) + 1
+                mclsContextState.mlngCurrentSample = ifcCurrentAssay.Chipset.Chips.First().Files.First().Samples.Keys()(0) + 1
 
                 With mclsContextState.mifcAgtUIFWInteraction.Menu
                     .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_SAVE) = retTypeToSet And mclsContextState.IsFileDirty(mclsContextState.CurrentFileName)
@@ -1465,7 +1465,7 @@ ErrorExit:
                 m_clsRSManager.Active = False
                 ' The RS manager is made inactive while its data container is swapped, and
                 ' m_lFileIDInRSM records which file it now holds.
-                m_clsRSManager.SetDC(rfmAssay)
+                m_clsRSManager.SetDC(ifcCurrentAssay)
                 m_clsRSManager.Active = True
                 mclsContextState.m_lFileIDInRSM = mclsContextState.CurrentFileId
 
@@ -1543,7 +1543,7 @@ ErrorExit:
             ' secure and non-secure mode. A three-part key (a window) uses the last progID
             ' remembered for the file's type. For a type that is neither cellular nor molecular,
             ' strProgID stays empty: tab 0 is selected and InvokeUIComp clears both containers.
-            If UBound(args) = 1 Then
+            If UBound(arrParsedNodeKey) = 1 Then
                 '********************************************************
                 '** User clicked on root of window.
                 '** If not first time and user is coming from calling
@@ -1556,7 +1556,7 @@ ErrorExit:
                     strProgID = "AgtUICompMethodProps.MethodPropsCtr"
                 End If
             Else
-                If UBound(args) = 2 Then
+                If UBound(arrParsedNodeKey) = 2 Then
                     '********************************************************
                     '*** User clicked on a specific window
                     '********************************************************
@@ -1572,7 +1572,7 @@ ErrorExit:
                     '***************************************************
                     '** Set display mode enum to current window mode
                     '***************************************************
-                    If CInt(args(2)) = 0 Then
+                    If CInt(arrParsedNodeKey(2)) = 0 Then
                         '********************************************************
                         '** display mode is grid
                         '********************************************************
@@ -1583,7 +1583,7 @@ ErrorExit:
                         '********************************************************
                         mclsContextState.meCurrDisplayMode = modAppConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_SINGLE
                         ' In grid view (n = 0) the previous sample number is kept.
-                        mclsContextState.mlngCurrentSample = CInt(args(2))
+                        mclsContextState.mlngCurrentSample = CInt(arrParsedNodeKey(2))
                     End If
                 End If
             End If
@@ -1610,14 +1610,14 @@ ErrorExit:
                 ' This path runs when the file is unchanged and the component is already showing.
                 ' The component is not invoked again; it is only told the new sample and display
                 ' mode.
-                If UBound(args) = 1 Then
+                If UBound(arrParsedNodeKey) = 1 Then
                     mclsContextState.meCurrDisplayMode = modAppConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_GRID
                 Else
-                    If CInt(args(2)) = 0 Then
+                    If CInt(arrParsedNodeKey(2)) = 0 Then
                         mclsContextState.meCurrDisplayMode = modAppConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_GRID
                     Else
                         mclsContextState.meCurrDisplayMode = modAppConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_SINGLE
-                        mclsContextState.mlngCurrentSample = CInt(args(2))
+                        mclsContextState.mlngCurrentSample = CInt(arrParsedNodeKey(2))
                     End If
                 End If
 
