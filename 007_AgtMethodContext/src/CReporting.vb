@@ -11,7 +11,7 @@ Friend Class CReporting
     Private Const ASSAY_CLASS As String = "AssayClass"
     Private Const ASSAY_TYPE As String = "AssayType"
     Private Const LADDERID As String = "LadderId"
-    Private Const SMAEAR_SPECIFIED As String = "SmearSpecified"
+    Private Const SMEAR_SPECIFIED As String = "SmearSpecified"
     Private Const PRODUCT_INFO As String = "ProductInfo"
     Private Const PRODUCT_VERSION As String = "ProductVersion"
     Private Const COPYRIGHT_INFO As String = "CopyrightInfo"
@@ -49,7 +49,7 @@ Friend Class CReporting
         mobjProperties.WriteProperty(ASSAY_CLASS, mdc.Chipset.Chips.First.AssayHeader.Class)
         mobjProperties.WriteProperty(ASSAY_TYPE, mdc.Chipset.Type)
         mobjProperties.WriteProperty(FILE_TYPE, mdc.Chipset.FileType)
-        mobjProperties.WriteProperty(SMAEAR_SPECIFIED, GetSmearSpecifiedSampleString())
+        mobjProperties.WriteProperty(SMEAR_SPECIFIED, GetSmearSpecifiedSampleString())
         mobjProperties.WriteProperty(ASSAY_TABLE_DETAILS, GetNoOfTablesForAssayDetails())
     End Sub
 
@@ -100,45 +100,45 @@ Friend Class CReporting
     Function GetImages(ByVal eImageType As Interop.AgtReportManager.enumUIComponentImageType, ByRef objVarImageArray As System.Array, ByVal blnAsInGridMode As Boolean) As Boolean Implements Interop.AgtReportManager._IAgtReporterCallBack.GetImages
         On Error GoTo GetImagesErr
 
-        Dim arrArgLen As System.Array
+        Dim arrEventIds As System.Array
         Dim arrArgs As System.Array
-        Dim intFileTempArr() As Object
+        Dim vntArgValues() As Object
         Dim intIndex As Short
 
         ' The argument arrays are one-based single-element arrays, because only index 1 is
         ' ever set.
-        arrArgLen = CreateOneBasedArray(GetType(Integer), 1)
+        arrEventIds = CreateOneBasedArray(GetType(Integer), 1)
         arrArgs = CreateOneBasedArray(GetType(Object), 1)
 
-        arrArgLen(1) = modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_GET_IMAGES_FOR_PRINT
+        arrEventIds(1) = modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_GET_IMAGES_FOR_PRINT
 
         ' The temp array is one slot longer than the caller's so the flag can ride as the last
         ' element. An array the caller never dimensioned makes UBound fail, and the error
         ' handler returns False.
-        ReDim intFileTempArr(UBound(objVarImageArray) + 1)
+        ReDim vntArgValues(UBound(objVarImageArray) + 1)
         For intIndex = 0 To UBound(objVarImageArray)
-            intFileTempArr(intIndex) = objVarImageArray(intIndex)
+            vntArgValues(intIndex) = objVarImageArray(intIndex)
         Next
         ' After the loop intIndex is UBound + 1, the extra slot. For example, a caller array
         ' of 0..2 gives a temp array of 0..3 with the grid-mode flag at 3.
-        intFileTempArr(intIndex) = blnAsInGridMode
-        arrArgs(1) = VB6.CopyArray(intFileTempArr)
+        vntArgValues(intIndex) = blnAsInGridMode
+        arrArgs(1) = VB6.CopyArray(vntArgValues)
 
         Select Case eImageType
             Case Interop.AgtReportManager.enumUIComponentImageType.eAgtReportDotPlotCtrl
-                mifcAgtUIContainer.InvokeUIComp("agtuicompdotplot.agtdotplot", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicompdotplot.agtdotplot", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentImageType.eAgtReportHistoCtrl
-                mifcAgtUIContainer.InvokeUIComp("agtuicomphistogram.agthistogram", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicomphistogram.agthistogram", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentImageType.eAgtReportGelCtrl
-                mifcAgtUIContainer.InvokeUIComp("agtuicompgelcontrol.agtuicompgel", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicompgelcontrol.agtuicompgel", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentImageType.eAgtReportEPGCtrl
-                mifcAgtUIContainer.InvokeUIComp("agtuicompelectropherogram.agtuicompepg", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicompelectropherogram.agtuicompepg", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentImageType.eAgtReportChipSummaryCtrl
-                mifcAgtUIContainer.InvokeUIComp("agtuicompchipsummary.agtchipsummary", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicompchipsummary.agtchipsummary", arrEventIds, arrArgs)
 
             ' Unknown image types invoke no component and report False.
             Case Else
@@ -190,40 +190,40 @@ GetImagesErr:
     Function GetTables(ByVal eTableType As Interop.AgtReportManager.enumUIComponentTableType, ByRef objVarTableArray As System.Array, Optional ByRef bExcludeMarker As Boolean = False) As Boolean Implements Interop.AgtReportManager._IAgtReporterCallBack.GetTables
         On Error GoTo GetTablesErr
 
-        Dim arrArgLen As System.Array
+        Dim arrEventIds As System.Array
         Dim arrArgs As System.Array
-        Dim intFileTempArr() As Object
+        Dim vntArgValues() As Object
         Dim intIndex As Short
 
-        arrArgLen = CreateOneBasedArray(GetType(Integer), 1)
+        arrEventIds = CreateOneBasedArray(GetType(Integer), 1)
         arrArgs = CreateOneBasedArray(GetType(Object), 1)
 
-        arrArgLen(1) = modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_GET_TABLE_FOR_PRINT
+        arrEventIds(1) = modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_GET_TABLE_FOR_PRINT
 
-        ReDim intFileTempArr(UBound(objVarTableArray) + 1)
+        ReDim vntArgValues(UBound(objVarTableArray) + 1)
         For intIndex = 0 To UBound(objVarTableArray)
-            intFileTempArr(intIndex) = objVarTableArray(intIndex)
+            vntArgValues(intIndex) = objVarTableArray(intIndex)
         Next
         ' The same extra-slot layout as GetImages: the caller's entries first, then
         ' bExcludeMarker last.
-        intFileTempArr(intIndex) = bExcludeMarker
-        arrArgs(1) = VB6.CopyArray(intFileTempArr)
+        vntArgValues(intIndex) = bExcludeMarker
+        arrArgs(1) = VB6.CopyArray(vntArgValues)
 
         Select Case eTableType
             Case Interop.AgtReportManager.enumUIComponentTableType.eAgtReportChipSummaryTable
-                mifcAgtUIContainer.InvokeUIComp("agtuicompchipsummary.agtchipsummary", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicompchipsummary.agtchipsummary", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentTableType.eAgtReportAssayPropertiesTable
-                mifcAgtUIContainer.InvokeUIComp("agtuicompassayprop.agtassayproperties", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicompassayprop.agtassayproperties", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentTableType.eAgtReportOutRangeMarkerTable
-                mifcAgtUIContainer.InvokeUIComp("agtuicompdotplot.agtdotplot", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicompdotplot.agtdotplot", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentTableType.eAgtReportHistogramTable
-                mifcAgtUIContainer.InvokeUIComp("agtuicomphistogram.agthistogram", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicomphistogram.agthistogram", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentTableType.eAgtReportEPGPeakTable
-                mifcAgtUIContainer.InvokeUIComp("agtuicompelectropherogram.agtuicompepg", arrArgLen, arrArgs)
+                mifcAgtUIContainer.InvokeUIComp("agtuicompelectropherogram.agtuicompepg", arrEventIds, arrArgs)
 
             Case Interop.AgtReportManager.enumUIComponentTableType.eAgtReportChipLogbookTable, _
                  Interop.AgtReportManager.enumUIComponentTableType.eAgtReportAssayLogbookTable, _
@@ -231,9 +231,9 @@ GetImagesErr:
                 ' Log book components get the table type in the last slot instead of
                 ' bExcludeMarker. arrArgs(1) is rebuilt so the invoked component sees that
                 ' value.
-                intFileTempArr(intIndex) = eTableType
-                arrArgs(1) = VB6.CopyArray(intFileTempArr)
-                mifcAgtUIContainer.InvokeUIComp("agtuicomplogbook.agtlogbook", arrArgLen, arrArgs)
+                vntArgValues(intIndex) = eTableType
+                arrArgs(1) = VB6.CopyArray(vntArgValues)
+                mifcAgtUIContainer.InvokeUIComp("agtuicomplogbook.agtlogbook", arrEventIds, arrArgs)
 
             Case Else
                 Exit Function
