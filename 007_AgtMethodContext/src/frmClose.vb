@@ -140,16 +140,16 @@ eh:
 		Dim lngCtr As Integer
 		Dim sngCurWidth As Single
 		' The extent is the widest item in pixels plus 5; a widest item of 300 gives 305.
-		Dim sngMaxWidth As Integer
+		Dim lngMaxWidth As Integer
 		
 		For lngCtr = 0 To lst.Items.Count - 1
 			sngCurWidth = CreateGraphics.MeasureString(VB6.GetItemString(lst, lngCtr), Font).Width
-			If sngCurWidth > sngMaxWidth Then sngMaxWidth = CInt(sngCurWidth)
+			If sngCurWidth > lngMaxWidth Then lngMaxWidth = CInt(sngCurWidth)
 		Next 
 		
 		'Add horizontal scroll bar to listbox (the list box's own LB_SETHORIZONTALEXTENT)
 		lst.HorizontalScrollbar = True
-		lst.HorizontalExtent = sngMaxWidth + 5
+		lst.HorizontalExtent = lngMaxWidth + 5
 	End Sub
 	
     Private Sub frmClose_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
