@@ -16,8 +16,8 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations.Obsolete
         public override void DoTransform(ref object chipset, ref DTAction action, ref DTResult result, ref string errorMessage)
         {
             // A fresh delegate is used for each call, so no state carries over between runs.
-            var rin = new VDT_StandardCurveNET();
-            rin.DoTransform(ref chipset, ref action, ref result, ref errorMessage);
+            var standardCurve = new VDT_StandardCurveNET();
+            standardCurve.DoTransform(ref chipset, ref action, ref result, ref errorMessage);
         }
         #endregion
     }
