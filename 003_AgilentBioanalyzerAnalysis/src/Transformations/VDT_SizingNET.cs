@@ -88,14 +88,11 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         /// </summary>
         private void ReadFromDC()
         {
-            Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant setpointChannel = (Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant)this.SetpointChannel;
-
             // Uses the indexer rather than ItemEnsure, so the sizing setpoint for this channel has
             // to exist already.
-            this.damSizing = this.ActiveSample.SampleSetpoints.DAMSizing[setpointChannel];
+            this.damSizing = this.ActiveSample.SampleSetpoints.DAMSizing[this.SetpointChannel];
 
-            Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant resultChannel = (Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant)this.ResultChannel;
-            this.darSizing = this.ActiveSample.ResultStructures.DARSizing.ItemEnsure(resultChannel);
+            this.darSizing = this.ActiveSample.ResultStructures.DARSizing.ItemEnsure(this.ResultChannel);
 
             this.separationLength = this.Assay.DAMAssayInfoMolecular.SeparationLength;
             this.peaks = this.ActiveSample.Peaks;
