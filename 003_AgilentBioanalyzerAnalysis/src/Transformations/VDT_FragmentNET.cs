@@ -326,8 +326,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
                 fragmentRatio = 0.0f;
             }
 
-			FragmentRegionsDecorator decor = new FragmentRegionsDecorator(analysisStartTime,analysisEndTime,fragments);
-			regionBounds = decor.ToRegionPoints();
+			regionBounds = new FragmentRegionsDecorator(analysisStartTime,analysisEndTime,fragments).ToRegionPoints();
 		}
 
         #endregion
@@ -403,8 +402,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         /// </summary>
         void ResetResults ()
         {
-            float[] tmpVector = new float[0];
-            darFragment.RegionEndpoints = tmpVector;
+            darFragment.RegionEndpoints = new float[0];
             darFragment.rRNAContamination = 0;
             darFragment.rRNARatio = 0;
             darFragment.Succeeded = false;
