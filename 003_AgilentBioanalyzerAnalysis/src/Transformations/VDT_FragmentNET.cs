@@ -223,17 +223,17 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             
             float maxHeight = s.MaxYValue (analysisStartTime, analysisEndTime);
 
-            float bl = ActiveSample.Baseline.Niveau;
-            if (maxHeight > bl) {
-                fragmentDetectionSlope = (maxHeight - bl) * 0.1f;
+            float baselineNiveau = ActiveSample.Baseline.Niveau;
+            if (maxHeight > baselineNiveau) {
+                fragmentDetectionSlope = (maxHeight - baselineNiveau) * 0.1f;
             }
 
             // The lower-marker slope is raised only when the detection slope already exceeds it,
             // and never drops below 0.8.
             if (fragmentDetectionSlope > lowerMarkerSlope) {
-                float tmp = maxHeight * 0.0127f;
-                if (tmp > lowerMarkerSlope) {
-                    lowerMarkerSlope = tmp;
+                float heightSlope = maxHeight * 0.0127f;
+                if (heightSlope > lowerMarkerSlope) {
+                    lowerMarkerSlope = heightSlope;
                 }
             }
         }
@@ -443,33 +443,33 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             foreach (IFragment dcf in fragments) {
                 if (dcf.CopyToResults) {
                     number++;
-                    Fragment tmpFrag;
+                    Fragment storedFragment;
                     // Each fragment is written twice with the same number: once to the results
                     // using aligned times, once to the setpoints using raw times.
                     for (int i = 0; i < 2; i++) {
                         if (i == 0) {
-                            tmpFrag = darFragment.Fragments.Add(number);
-                            tmpFrag.StartTime = dcf.AlignedStartTime;
-                            tmpFrag.EndTime = dcf.AlignedEndTime;
+                            storedFragment = darFragment.Fragments.Add(number);
+                            storedFragment.StartTime = dcf.AlignedStartTime;
+                            storedFragment.EndTime = dcf.AlignedEndTime;
                         } else {
-                            tmpFrag = damFragment.Fragments.Add(number);
-                            tmpFrag.StartTime = dcf.RawStartTime;
-                            tmpFrag.EndTime = dcf.RawEndTime;
+                            storedFragment = damFragment.Fragments.Add(number);
+                            storedFragment.StartTime = dcf.RawStartTime;
+                            storedFragment.EndTime = dcf.RawEndTime;
                         }
-                        tmpFrag.Number = number;
-                        tmpFrag.Area = dcf.Area;
-                        tmpFrag.Color = dcf.Color;
-                        tmpFrag.FragmentPeakTime = dcf.PeakTime;
-                        tmpFrag.Name = dcf.Name;
-                        tmpFrag.PercentTotal = dcf.PercentTotal;
-                        tmpFrag.FragmentType = dcf.FragmentType;
-                        tmpFrag.Succeeded = true;
+                        storedFragment.Number = number;
+                        storedFragment.Area = dcf.Area;
+                        storedFragment.Color = dcf.Color;
+                        storedFragment.FragmentPeakTime = dcf.PeakTime;
+                        storedFragment.Name = dcf.Name;
+                        storedFragment.PercentTotal = dcf.PercentTotal;
+                        storedFragment.FragmentType = dcf.FragmentType;
+                        storedFragment.Succeeded = true;
 
                         // Sizes are optional; if the ladder's standard curve cannot size a time,
                         // the fragment keeps its other values and sizes are left unset.
                         try {
-                            tmpFrag.StartSize = (int)ReferenceLadder.StandardCurve.Size(dcf.AlignedStartTime);
-                            tmpFrag.EndSize = (int)ReferenceLadder.StandardCurve.Size(dcf.AlignedEndTime);
+                            storedFragment.StartSize = (int)ReferenceLadder.StandardCurve.Size(dcf.AlignedStartTime);
+                            storedFragment.EndSize = (int)ReferenceLadder.StandardCurve.Size(dcf.AlignedEndTime);
                         } catch (AnalysisException) {
                         }
                     }
