@@ -74,11 +74,11 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments
 
 			// The search starts at the lower marker time, or at the first peak's time if there is
 			// no marker. This value stays fixed for every setpoint.
-			float prevTime = 0.0f;
+			float lowerMarkerTime = 0.0f;
 			if (null != peaks.GetLowerMarker())
-				prevTime = peaks.GetLowerMarker().Time;
+				lowerMarkerTime = peaks.GetLowerMarker().Time;
 			else if (peaks.Count > 0) // in case there is no lower marker
-				prevTime = peaks[0].Time;
+				lowerMarkerTime = peaks[0].Time;
 
 			// The finder instance is reused across Detect calls. It is cleared first so that data
 			// loaded by an earlier call is not mixed in.
@@ -92,10 +92,10 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments
 
 			// This detection mode assumes that the setpoints are ordered by increasing migration times.
 			float prevPeakTime = 0.0f;
-			// These hold the previous fragment's start time (lo) and end time (hi). They are
-			// assigned at the bottom of the loop.
-			float loPeakEndTime = 0.0f;
-			float hiPeakStartTime = 0.0f;
+			// These hold the previous fragment's start time and end time. They are assigned at the
+			// bottom of the loop.
+			float previousStartTime = 0.0f;
+			float previousEndTime = 0.0f;
 			foreach (FragmentSelectionSetpoint fragmentSelectionSetpoint in fragmentSelectionSetpoints)
 			{
 				var setpointsAdapter = new SetpointsAdapter(resultChannel, fragmentSelectionSetpoint);
@@ -104,7 +104,7 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments
 				var rnaFragmentAdapter = new RnaFragmentAdapter(signal.Alignment, false);
 				IRNAFragment rnaFragment = rnaFragmentAdapter;
 
-				rnaFragmentFinder.getPeakFragment(setpointsAdapter, prevTime, prevPeakTime, true, rnaFragment);
+				rnaFragmentFinder.getPeakFragment(setpointsAdapter, lowerMarkerTime, prevPeakTime, true, rnaFragment);
 				
 				if (usePeakTimeCorrection)
 					rnaFragmentFinder.correctPeakFragment(rnaFragment);
@@ -122,13 +122,13 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments
 					// before the previous start.
 					if (rnaFragmentAdapter.PeakTime >= prevPeakTime)
 					{
-						if (rnaFragmentAdapter.StartTime - hiPeakStartTime < fragmentMinDistance)
-							rnaFragmentAdapter.StartTime = hiPeakStartTime + fragmentMinDistance;
+						if (rnaFragmentAdapter.StartTime - previousEndTime < fragmentMinDistance)
+							rnaFragmentAdapter.StartTime = previousEndTime + fragmentMinDistance;
 					}
 					else
 					{
-						if (loPeakEndTime - rnaFragmentAdapter.EndTime < fragmentMinDistance)
-							rnaFragmentAdapter.EndTime = loPeakEndTime - fragmentMinDistance;
+						if (previousStartTime - rnaFragmentAdapter.EndTime < fragmentMinDistance)
+							rnaFragmentAdapter.EndTime = previousStartTime - fragmentMinDistance;
 					}
 
 					// Clamping runs last, so it overrides the width and gap rules. A start before
@@ -150,8 +150,8 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments
 				fragments.Add(rnaFragmentAdapter);
 				// Unfound fragments also update these, so the next gap is measured against
 				// whatever times the unfound adapter holds.
-				loPeakEndTime = rnaFragmentAdapter.StartTime;
-				hiPeakStartTime = rnaFragmentAdapter.EndTime;
+				previousStartTime = rnaFragmentAdapter.StartTime;
+				previousEndTime = rnaFragmentAdapter.EndTime;
 				prevPeakTime = rnaFragmentAdapter.PeakTime;
 			}
 			return fragments;
