@@ -334,8 +334,7 @@ namespace Agilent.Bioanalyzer.Analysis
             float stepX = this.StepX;
             foreach (var value in values)
             {
-                float actualValue = value;
-                signal.Add(new SignalPoint(alignedStartX + (alignedStepX * i), startX + (stepX * i), actualValue));
+                signal.Add(new SignalPoint(alignedStartX + (alignedStepX * i), startX + (stepX * i), value));
                 i++;
             }
 

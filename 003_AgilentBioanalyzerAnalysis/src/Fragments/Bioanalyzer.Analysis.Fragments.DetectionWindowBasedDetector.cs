@@ -219,9 +219,7 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments
 			if (null == signal)
 				throw new ArgumentNullException("signal");
 
-			float[] signalValues = signal.ProcessedSignal.YValues();
-
-			rnaFragmentFinder.setSignal(signalValues, signal.StepX, signal.StartX);
+			rnaFragmentFinder.setSignal(signal.ProcessedSignal.YValues(), signal.StepX, signal.StartX);
 		}
 
 		private void Dispose(bool disposing)

@@ -38,8 +38,7 @@ namespace Agilent.Bioanalyzer.Analysis.Mathematical {
                 double z = x * x;
                 // The numerator carries the factor x, so ErrorFunction(0) is exactly 0 and the
                 // result is odd in x.
-                double y = x * PolynomEvaluation(z, P, 4) / P1Evl(z, Q, 5);
-                return y;
+                return x * PolynomEvaluation(z, P, 4) / P1Evl(z, Q, 5);
             }
         }
 
@@ -310,7 +309,6 @@ namespace Agilent.Bioanalyzer.Analysis.Mathematical {
                             3.36907645100081516050E0};
 
             double x, y, z, p, q;
-            double t3;
 
             if (a < 0)
                 x = -a;

@@ -74,8 +74,7 @@ namespace Agilent.Bioanalyzer.Analysis.Peaks {
             // The native peak collection is 1-based, so the loop runs from 1 through Count
             // inclusive.
             for (int i = 1; i <= peakCollection.Count(); i++) {
-                var p = peakCollection.Item(i);
-                var instance = new DAPeak(p);
+                var instance = new DAPeak(peakCollection.Item(i));
                 // check, if the requested and created PeakType are compatible
                 if (!(instance is T)) {
                     throw new AnalysisException("Integrate called with incompatible PeakType class.");

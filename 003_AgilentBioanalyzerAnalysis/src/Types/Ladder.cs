@@ -227,8 +227,7 @@ namespace Agilent.Bioanalyzer.Analysis.Types
 
             foreach (AlignmentMapping alignmentmapping in darAlignmnet.AlignmentMappings)
             {
-                var mapping = new TimeMapping { From = alignmentmapping.From, To = alignmentmapping.To };
-                result.Add(mapping);
+                result.Add(new TimeMapping { From = alignmentmapping.From, To = alignmentmapping.To });
             }
             return result;
         }

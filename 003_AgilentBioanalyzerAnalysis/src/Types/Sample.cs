@@ -266,8 +266,7 @@ namespace Agilent.Bioanalyzer.Analysis.Types
             {
                 // Inverse of the getter's packing: R + 256·G + 65536·B, so RGB(1, 2, 3) stores
                 // 197121; alpha is not kept.
-                int guiColor = value.R + 256 * value.G + 256 * 256 * value.B;
-                sample.ResultFlagColor = guiColor;
+                sample.ResultFlagColor = value.R + 256 * value.G + 256 * 256 * value.B;
             }
         }
 

@@ -48,8 +48,7 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments.Integrity
         {
             // The list is rebuilt on every call from the network's current state. The read-only
             // wrapper keeps callers from adding or removing anomalies.
-            var anomalies = new ReadOnlyCollection<Anomaly>(new AnomalyCollection(rinNeuralNetwork, anomalyThresholds, totalRNAConcentrationMinimum, currentTotalRNAConcentration));
-            return anomalies;
+            return new ReadOnlyCollection<Anomaly>(new AnomalyCollection(rinNeuralNetwork, anomalyThresholds, totalRNAConcentrationMinimum, currentTotalRNAConcentration));
         }
 
         /// <summary>
