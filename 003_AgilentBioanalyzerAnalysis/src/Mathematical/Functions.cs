@@ -161,7 +161,7 @@ namespace Agilent.Bioanalyzer.Analysis.Mathematical {
                 sumX += valuesX[i];
                 sumY += valuesY[i];
             }
-            double X = (double)valuesX.Length;
+            double X = valuesX.Length;
             double avgX = sumX/X;
             double xx = 0;
 
@@ -251,17 +251,15 @@ namespace Agilent.Bioanalyzer.Analysis.Mathematical {
         /// <param name="mean">Output variable for mean value of input array.</param>
         /// <param name="stdv">Output variable for standard deviation of values in array.</param>
         internal static void StdDev(Double[] data, ref Double mean, ref Double stdv) {
-            double dd;
             mean = 0;
             foreach (var o in data) {
-                dd = o;
-                mean = mean + dd;
+                mean = mean + o;
             }
             // An empty array yields NaN for both mean and stdv.
             mean = mean / data.Length;
             double sigma = 0;
             foreach (var o in data) {
-                var dreal = (double)o;
+                var dreal = o;
                 sigma += (dreal - mean) * (dreal - mean);
             };
             // This divides by N, not N-1, giving the population deviation. Example: {2,4} gives

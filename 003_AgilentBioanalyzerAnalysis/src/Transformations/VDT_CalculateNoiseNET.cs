@@ -150,8 +150,8 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             darNoiseCalculation.Noise = (float)noise;
             // Start and end are stored as sample indices, even though the fields are named as
             // times.
-            darNoiseCalculation.StartTime = (float)leftPoint;
-            darNoiseCalculation.EndTime = (float)rightPoint;
+            darNoiseCalculation.StartTime = leftPoint;
+            darNoiseCalculation.EndTime = rightPoint;
             darNoiseCalculation.Interval = (float)ConfidenceLevel();
             darNoiseCalculation.Succeeded = true;
 

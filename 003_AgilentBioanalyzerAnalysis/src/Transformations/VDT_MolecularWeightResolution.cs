@@ -47,8 +47,8 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         private void CalculateResolution(DataContainerPeak peak1, DataContainerPeak peak2)
         {
             //first calculate the size resolution
-            float sigma1 = ((float)(peak1.NotTimeCorrectedArea / peak1.Height));
-            float sigma2 = ((float)(peak2.NotTimeCorrectedArea / peak2.Height));
+            float sigma1 = peak1.NotTimeCorrectedArea / peak1.Height;
+            float sigma2 = peak2.NotTimeCorrectedArea / peak2.Height;
             float combinedSigma = sigma1 + sigma2;
             float peaktime1 = peak1.RawTime;
             float peaktime2 = peak2.RawTime;
