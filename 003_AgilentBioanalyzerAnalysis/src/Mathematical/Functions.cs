@@ -75,13 +75,13 @@ namespace Agilent.Bioanalyzer.Analysis.Mathematical {
                 throw new AnalysisException("xValues and yValues differ in size.");
             }
             // The matrix is a fixed 20 x 20 row-major grid addressed as arrayDimension*row+col.
-            // The degree must stay at 19 or below, because 20 indexes past both coeffs and matrix.
+            // The degree must stay at 19 or below, because 20 indexes past both rightHandSide and matrix.
             const int arrayDimension = 20;
 
             var matrix  = new double[arrayDimension * arrayDimension];
-            // b receives degree+1 coefficients, lowest power first, so b[0] is the constant term.
-            var b= new double[degree+1];
-            var coeffs = new double[arrayDimension];
+            // coefficients receives degree+1 values, lowest power first, so coefficients[0] is the constant term.
+            var coefficients= new double[degree+1];
+            var rightHandSide = new double[arrayDimension];
             //create matrix x^i*x^(i+1)+..+x^(i+degree)
             for(int i=0;i<=degree;i++)
                 for(int j=i;j<=degree;j++) {
@@ -97,18 +97,18 @@ namespace Agilent.Bioanalyzer.Analysis.Mathematical {
                 }
             // create vector x^0*y+x^1*y+x^2*y+...+x^degree*y
             for(int i=0;i<=degree;i++) {
-                coeffs[i]=0;
+                rightHandSide[i]=0;
                 for(int n=0;n<valuesX.Length;n++) {
                     if(valuesX[n]!=0)
-                        coeffs[i]=coeffs[i]+Math.Pow(valuesX[n],i)*valuesY[n];
+                        rightHandSide[i]=rightHandSide[i]+Math.Pow(valuesX[n],i)*valuesY[n];
                 }
             }
 
-            // The argument order matters: coeffs is the right-hand side that Gauss reduces in
-            // place, and b receives the solution. Both matrix and coeffs are overwritten.
-            Gauss(degree, matrix, arrayDimension, coeffs, b);
+            // The argument order matters: rightHandSide is the right-hand side that Gauss reduces in
+            // place, and coefficients receives the solution. Both matrix and rightHandSide are overwritten.
+            Gauss(degree, matrix, arrayDimension, rightHandSide, coefficients);
 
-            return b;
+            return coefficients;
         }
 
         /// <summary>
