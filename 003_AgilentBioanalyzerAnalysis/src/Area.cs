@@ -61,25 +61,25 @@ namespace Agilent.Bioanalyzer.Analysis
                 // be clipped or time corrected on its own before summing.
                 float halfWidth = (bX - aX)/2F;
 
-                float offsetPart = halfWidth*aY;
+                float leftHalf = halfWidth*aY;
                 // Clipping is per half, so an interval crossing the baseline keeps its positive
                 // half and drops only the negative one.
-                if (IgnoreNegativeAreas && offsetPart < 0)
+                if (IgnoreNegativeAreas && leftHalf < 0)
                 {
-                    offsetPart = 0;
+                    leftHalf = 0;
                 }
                 // Divides by the point's own X, so an X of zero gives infinity or NaN; the factor
                 // 100 scales the result, e.g. half area 2 at X 40 becomes 5.
-                if (UseTimeCorrection) offsetPart = 100*offsetPart / aX;
+                if (UseTimeCorrection) leftHalf = 100*leftHalf / aX;
 
-                float apex = halfWidth*bY;
-                if (IgnoreNegativeAreas && apex < 0)
+                float rightHalf = halfWidth*bY;
+                if (IgnoreNegativeAreas && rightHalf < 0)
                 {
-                    apex = 0;
+                    rightHalf = 0;
                 }
-                if (UseTimeCorrection) apex = 100*apex / bX;
+                if (UseTimeCorrection) rightHalf = 100*rightHalf / bX;
 
-                slices[i - startIndex]= offsetPart + apex;
+                slices[i - startIndex]= leftHalf + rightHalf;
             }
             return slices;
         }
