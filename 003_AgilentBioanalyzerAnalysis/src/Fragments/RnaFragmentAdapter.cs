@@ -16,68 +16,68 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments
         /// </summary>
         private readonly bool useAlignedTimes;
         private readonly Alignment alignment;
-        private readonly RNAFragment fragmentClass;
+        private readonly RNAFragment rnaFragment;
 
         public RnaFragmentAdapter(Alignment alignment, bool useAlignedTimes)
         {
             if (alignment == null) throw new ArgumentNullException("alignment");
-            fragmentClass = new RNAFragment();
+            rnaFragment = new RNAFragment();
             this.useAlignedTimes = useAlignedTimes;
             this.alignment = alignment;
         }
 
         public float startTime
         {
-            get { return fragmentClass.startTime; }
-            set { fragmentClass.startTime = value; }
+            get { return rnaFragment.startTime; }
+            set { rnaFragment.startTime = value; }
         }
 
         public float endTime
         {
-            get { return fragmentClass.endTime; }
-            set { fragmentClass.endTime = value; }
+            get { return rnaFragment.endTime; }
+            set { rnaFragment.endTime = value; }
         }
 
         public float peakTime
         {
-            get { return fragmentClass.peakTime; }
-            set { fragmentClass.peakTime = value; }
+            get { return rnaFragment.peakTime; }
+            set { rnaFragment.peakTime = value; }
         }
 
         public bool found
         {
-            get { return fragmentClass.found; }
-            set { fragmentClass.found = value; }
+            get { return rnaFragment.found; }
+            set { rnaFragment.found = value; }
         }
 
         public float height
         {
-            get { return fragmentClass.height; }
-            set { fragmentClass.height = value; }
+            get { return rnaFragment.height; }
+            set { rnaFragment.height = value; }
         }
 
         public int color
         {
-            get { return fragmentClass.color; }
-            set { fragmentClass.color = value; }
+            get { return rnaFragment.color; }
+            set { rnaFragment.color = value; }
         }
 
         public string name
         {
-            get { return fragmentClass.name; }
-            set { fragmentClass.name = value; }
+            get { return rnaFragment.name; }
+            set { rnaFragment.name = value; }
         }
 
         public int number
         {
-            get { return fragmentClass.number; }
-            set { fragmentClass.number = value; }
+            get { return rnaFragment.number; }
+            set { rnaFragment.number = value; }
         }
 
         public float estTime
         {
-            get { return fragmentClass.estTime; }
-            set { fragmentClass.estTime = value; }
+            get { return rnaFragment.estTime; }
+            set { rnaFragment.estTime = value; }
         }
 
         public override float StartTime
