@@ -41,10 +41,9 @@ namespace Agilent.Bioanalyzer.Analysis
         /// <summary>
         /// Generic error
         /// </summary>
-        public static readonly Flag Default = new Flag(4000, "Generic error code");
+        public static readonly Flag Default = new Flag(DefaultCode, "Generic error code");
         /// <summary>
-        /// Must equal the code of Default; the two are kept apart and are not linked by the
-        /// compiler.
+        /// The code of Default, also given to a flag constructed from a description only.
         /// </summary>
         public const int DefaultCode = 4000;
 

@@ -27,7 +27,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         /// <summary>
         /// Error code reported for exceptions that carry no own error code.
         /// </summary>
-        private const int UnknownErrorCode = 4000;
+        private const int UnknownErrorCode = Flag.DefaultCode;
 
         /// <summary>
         /// The codesite trace object.

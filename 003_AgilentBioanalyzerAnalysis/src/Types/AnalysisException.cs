@@ -13,7 +13,7 @@ namespace Agilent.Bioanalyzer.Analysis.Types
         /// <summary>
         /// Stays 4000 unless built from a Flag or deserialised.
         /// </summary>
-        private readonly int errorCode = 4000;
+        private readonly int errorCode = Flag.DefaultCode;
 
         public AnalysisException()
         {
