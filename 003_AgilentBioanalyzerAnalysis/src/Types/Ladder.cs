@@ -165,7 +165,7 @@ namespace Agilent.Bioanalyzer.Analysis.Types
             var leftClosestLadderPeaks = this.CopyPeaksFromSample(sample1);
             var rightClosestLadderPeaks = this.CopyPeaksFromSample(sample2);
 
-            //interpolate peaks of the closest ladder; this is done even if sample1 == sample2 (distanceFraction == 0) to make sure interpolated peaks (time-)aligned (example: sample26 in Cluster 4238)
+            //interpolate peaks of the closest ladder; this is done even if sample1 == sample2 (distanceFraction == 0) to make sure interpolated peaks (time-)aligned
             return GetInterpolatedPeaks(this.ladderSizes, leftClosestLadderPeaks, rightClosestLadderPeaks, distanceBetweenLeftAndRightLadder, distanceBetweenLeftLadderAndActiveSample);
         }
 
