@@ -122,17 +122,17 @@ namespace Agilent.Bioanalyzer.Analysis.Types
         /// Same linear interpolation as for peaks, applied to each From/To pair; unequal mapping
         /// counts give an empty result.
         /// </summary>
-        private static Collection<TimeMapping> GetInterpolatedAlignmentMappings(IList<TimeMapping> leftNeighboringAlignmentMappings, IList<TimeMapping> rightNeighboringAlignemtMappings, uint distanceBetweenLeftAndRightLadder, uint distanceBetweenLeftLadderAndActiveSample)
+        private static Collection<TimeMapping> GetInterpolatedAlignmentMappings(IList<TimeMapping> leftNeighboringAlignmentMappings, IList<TimeMapping> rightNeighboringAlignmentMappings, uint distanceBetweenLeftAndRightLadder, uint distanceBetweenLeftLadderAndActiveSample)
         {
             var result = new Collection<TimeMapping>();
-            if (leftNeighboringAlignmentMappings.Count != rightNeighboringAlignemtMappings.Count)
+            if (leftNeighboringAlignmentMappings.Count != rightNeighboringAlignmentMappings.Count)
                 return result;
             //calculate distanceFraction
             var distanceFraction = distanceBetweenLeftAndRightLadder > 0 ? (float)distanceBetweenLeftLadderAndActiveSample / distanceBetweenLeftAndRightLadder : 0;
             for (int i = 0; i < leftNeighboringAlignmentMappings.Count; i++)
             {
                 var leftNeighbor = leftNeighboringAlignmentMappings[i];
-                var rightNeighbor = rightNeighboringAlignemtMappings[i];
+                var rightNeighbor = rightNeighboringAlignmentMappings[i];
 
                 float interpolatedFrom = leftNeighbor.From + distanceFraction * (rightNeighbor.From - leftNeighbor.From);
                 float interpolatedTo = leftNeighbor.To + distanceFraction * (rightNeighbor.To - leftNeighbor.To);
@@ -158,27 +158,27 @@ namespace Agilent.Bioanalyzer.Analysis.Types
 
         private PeakCollection<ISizeablePeak> InterpolatePeaks()
         {
-            DCSample sample1, sample2;
+            DCSample leftLadder, rightLadder;
             uint distanceBetweenLeftAndRightLadder, distanceBetweenLeftLadderAndActiveSample;
-            this.GetSurroundingLadders(out sample1, out sample2, out distanceBetweenLeftAndRightLadder, out distanceBetweenLeftLadderAndActiveSample);
+            this.GetSurroundingLadders(out leftLadder, out rightLadder, out distanceBetweenLeftAndRightLadder, out distanceBetweenLeftLadderAndActiveSample);
 
-            var leftClosestLadderPeaks = this.CopyPeaksFromSample(sample1);
-            var rightClosestLadderPeaks = this.CopyPeaksFromSample(sample2);
+            var leftClosestLadderPeaks = this.CopyPeaksFromSample(leftLadder);
+            var rightClosestLadderPeaks = this.CopyPeaksFromSample(rightLadder);
 
-            //interpolate peaks of the closest ladder; this is done even if sample1 == sample2 (distanceFraction == 0) to make sure interpolated peaks (time-)aligned
+            //interpolate peaks of the closest ladder; this is done even if leftLadder == rightLadder (distanceFraction == 0) to make sure interpolated peaks (time-)aligned
             return GetInterpolatedPeaks(this.ladderSizes, leftClosestLadderPeaks, rightClosestLadderPeaks, distanceBetweenLeftAndRightLadder, distanceBetweenLeftLadderAndActiveSample);
         }
 
         private Collection<TimeMapping> InterpolateAlignmentMappings()
         {
-            DCSample sample1, sample2;
+            DCSample leftLadder, rightLadder;
             uint distanceBetweenLeftAndRightLadder, distanceBetweenLeftLadderAndActiveSample;
-            this.GetSurroundingLadders(out sample1, out sample2, out distanceBetweenLeftAndRightLadder, out distanceBetweenLeftLadderAndActiveSample);
+            this.GetSurroundingLadders(out leftLadder, out rightLadder, out distanceBetweenLeftAndRightLadder, out distanceBetweenLeftLadderAndActiveSample);
 
-            var leftClosestLadderAlignmentMappings = this.CopyAlignmentMappingsFromSample(sample1);
-            var rightClosestLadderAlignmentMappings = this.CopyAlignmentMappingsFromSample(sample2);
+            var leftClosestLadderAlignmentMappings = this.CopyAlignmentMappingsFromSample(leftLadder);
+            var rightClosestLadderAlignmentMappings = this.CopyAlignmentMappingsFromSample(rightLadder);
 
-            //interpolate alignment mappings of the closest ladder; this is done even if sample1 == sample2 (distanceFraction == 0)
+            //interpolate alignment mappings of the closest ladder; this is done even if leftLadder == rightLadder (distanceFraction == 0)
             return GetInterpolatedAlignmentMappings(leftClosestLadderAlignmentMappings, rightClosestLadderAlignmentMappings, distanceBetweenLeftAndRightLadder, distanceBetweenLeftLadderAndActiveSample);
         }
 
@@ -221,11 +221,11 @@ namespace Agilent.Bioanalyzer.Analysis.Types
             var collDARAlignment = ladderSample.DAResultStructures.DARAlignment;
             if (!collDARAlignment.Exists(this.ladderChannel))
                 return result;
-            var darAlignmnet = collDARAlignment.Item(this.ladderChannel);
-            if (!darAlignmnet.Succeeded || darAlignmnet.AlignmentMappings == null)
+            var darAlignment = collDARAlignment.Item(this.ladderChannel);
+            if (!darAlignment.Succeeded || darAlignment.AlignmentMappings == null)
                 return result;
 
-            foreach (AlignmentMapping alignmentmapping in darAlignmnet.AlignmentMappings)
+            foreach (AlignmentMapping alignmentmapping in darAlignment.AlignmentMappings)
             {
                 result.Add(new TimeMapping { From = alignmentmapping.From, To = alignmentmapping.To });
             }
@@ -302,17 +302,17 @@ namespace Agilent.Bioanalyzer.Analysis.Types
 
             // When no ladder lies on one side the sentinel index remains, e.g. left -1 with sample
             // index 3 gives distance 4.
-            var distance = rightClosestLadderIndex - leftClosestLadderIndex;
-            if (distance < 0)
+            var distanceBetweenLadders = rightClosestLadderIndex - leftClosestLadderIndex;
+            if (distanceBetweenLadders < 0)
                 throw new AnalysisException(Flag.SurroundingLaddersIndexMismatch1);
             // Both distances are checked non-negative before the uint casts so a negative value
             // cannot wrap to a huge count.
-            distanceBetweenLeftAndRightLadder = (uint)distance;
+            distanceBetweenLeftAndRightLadder = (uint)distanceBetweenLadders;
 
-            var distance2 = this.activeSample.Index - leftClosestLadderIndex;
-            if (distance2 < 0)
+            var distanceToActiveSample = this.activeSample.Index - leftClosestLadderIndex;
+            if (distanceToActiveSample < 0)
                 throw new AnalysisException(Flag.SurroundingLaddersIndexMismatch2);
-            distanceBetweenLeftLadderAndActiveSample = (uint)distance2;
+            distanceBetweenLeftLadderAndActiveSample = (uint)distanceToActiveSample;
         }
     }
 }
