@@ -103,16 +103,16 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             // the last becomes 34. With a single peak it is set to 100.
             if (peaksOfInterest.Count > 0)
             {
-                float peakedArea = 0;
+                float roundedPercentSum = 0;
                 int decs = damPeakPercentOfTotal.NumberOfDecimals;
                 for (int i = 0; i < peaksOfInterest.Count-1; i++)
                 {
                     var peak = peaksOfInterest[i];
                     peak.PercentOfTotal = (float) Math.Round(peak.PercentOfTotal, decs);
-                    peakedArea += peak.PercentOfTotal;
+                    roundedPercentSum += peak.PercentOfTotal;
                 }
                 // restitution to 100 %
-                peaksOfInterest[peaksOfInterest.Count - 1].PercentOfTotal = (float) Math.Round(100 - peakedArea, decs);
+                peaksOfInterest[peaksOfInterest.Count - 1].PercentOfTotal = (float) Math.Round(100 - roundedPercentSum, decs);
             }
         }
 
