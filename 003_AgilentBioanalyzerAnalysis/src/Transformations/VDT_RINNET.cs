@@ -85,10 +85,10 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
 
             // The version text pads minor and revision to two digits. Example: minor 5, revision
             // 12 gives "<major>.05.12", where major is the MajorConstant name.
-            DataContainer.Version maxVersion = damRIN.Version;
-            string major = Enum.GetName(typeof(MajorConstant), maxVersion.Major);
-            string minor = (maxVersion.Minor >= 10) ? maxVersion.Minor.ToString(Helper.InvariantProvider) : string.Format(CultureInfo.InvariantCulture, "0{0}", maxVersion.Minor.ToString(Helper.InvariantProvider));
-            string revision = (maxVersion.Revision >= 10) ? maxVersion.Revision.ToString(Helper.InvariantProvider) : string.Format(CultureInfo.InvariantCulture, "0{0}", maxVersion.Revision.ToString(Helper.InvariantProvider));
+            DataContainer.Version version = damRIN.Version;
+            string major = Enum.GetName(typeof(MajorConstant), version.Major);
+            string minor = (version.Minor >= 10) ? version.Minor.ToString(Helper.InvariantProvider) : string.Format(CultureInfo.InvariantCulture, "0{0}", version.Minor.ToString(Helper.InvariantProvider));
+            string revision = (version.Revision >= 10) ? version.Revision.ToString(Helper.InvariantProvider) : string.Format(CultureInfo.InvariantCulture, "0{0}", version.Revision.ToString(Helper.InvariantProvider));
 
             rinSupplement = string.Format(CultureInfo.InvariantCulture, "{0}.{1}.{2}", major, minor, revision);
             // Uses the Equals override of AnomalyThresholds, if one exists, to compare the global
