@@ -31,7 +31,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             channelMapping[1] = new KeyValuePair<Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant, Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant>(Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant.Channel2, Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant.Channel2);
             channelMapping[2] = new KeyValuePair<Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant, Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant>(Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant.Channel1, Agilent.Bioanalyzer.DataContainer.DCEnum.ChannelIdConstant.ChannelPC);
             Analysis.Types.Sample sample = this.ActiveSample;
-            Bioanalyzer.DataContainer.DetectorChannelCollection destChannelCollection = sample.DetectorChannels;
+            Bioanalyzer.DataContainer.DetectorChannelCollection detectorChannels = sample.DetectorChannels;
             for (int i = 0; i < channelMapping.Length; i++)
             {
                 DataContainer.DCEnum.ChannelIdConstant from = channelMapping[i].Key;
@@ -43,15 +43,15 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
                 {
                     // A channel with no source data is skipped, so no empty destination channel is
                     // created.
-                    if (destChannelCollection.Exists(from))
+                    if (detectorChannels.Exists(from))
                     {
-                        if (!destChannelCollection.Exists(to))
+                        if (!detectorChannels.Exists(to))
                         {
-                            destChannelCollection.Add(to);
+                            detectorChannels.Add(to);
                         }
 
-                        DataContainer.SignalData sourceSignalData = destChannelCollection[from].SignalData;
-                        DataContainer.SignalData destSignalData = destChannelCollection[to].SignalData;
+                        DataContainer.SignalData sourceSignalData = detectorChannels[from].SignalData;
+                        DataContainer.SignalData destSignalData = detectorChannels[to].SignalData;
 
                         // using reflection, copy values from signal data's setpoints
                         // from sourceSignalData into destSignalData
