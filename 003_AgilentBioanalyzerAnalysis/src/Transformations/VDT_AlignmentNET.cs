@@ -324,7 +324,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
                 scalesPerTimepoint[index] = 1.0f;
             }
 
-            var minSig = int.MaxValue;
+            var firstSectionStart = int.MaxValue;
 
             foreach (var section in this.alignmentSections)
             {
@@ -348,9 +348,9 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
                     currentSectionEnd = result.Count - 1;
                 }
 
-                if (currentSectionStart < minSig)
+                if (currentSectionStart < firstSectionStart)
                 {
-                    minSig = currentSectionStart;
+                    firstSectionStart = currentSectionStart;
                 }
 
                 for (var i = currentSectionStart; i <= currentSectionEnd; i++)
@@ -361,9 +361,9 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
 
             // Accumulation starts from the point just before the first section, so the times up to
             // that point stay unchanged.
-            var curTime = minSig > 0 ? result[minSig - 1].UnalignedX : result[minSig].UnalignedX; //initial time
+            var curTime = firstSectionStart > 0 ? result[firstSectionStart - 1].UnalignedX : result[firstSectionStart].UnalignedX; //initial time
 
-            for (var i = minSig; i < result.Count; i++)
+            for (var i = firstSectionStart; i < result.Count; i++)
             {
                 // For example, with stepX 0.05 and a section scale of 1.02, each point in that
                 // section moves forward by 0.051.
