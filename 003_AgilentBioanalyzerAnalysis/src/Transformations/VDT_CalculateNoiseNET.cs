@@ -161,7 +161,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         /// <summary>
         /// Calculates the noise.
         /// </summary>
-        private bool DoCalculateNoise(int startPoint, int endPoint, float[] tempData, out double noise, out int leftIdx, out int rightIdx)
+        private bool DoCalculateNoise(int startPoint, int endPoint, float[] signalValues, out double noise, out int leftIdx, out int rightIdx)
         {
             noise = double.PositiveInfinity;
             leftIdx = 0;
@@ -173,7 +173,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             for (int windowStart = startPoint; windowStart <= endPoint - winSize; windowStart += winStep)
             {
                 var values = new double[winSize];
-                Array.Copy(tempData, windowStart, values, 0, winSize);
+                Array.Copy(signalValues, windowStart, values, 0, winSize);
 
                 if (IsArtificialSignal(values)) continue;
                 double offset;
