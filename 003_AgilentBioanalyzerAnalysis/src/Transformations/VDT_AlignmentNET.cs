@@ -367,9 +367,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             {
                 // For example, with stepX 0.05 and a section scale of 1.02, each point in that
                 // section moves forward by 0.051.
-                var stepSizeCurrent = this.stepX * scalesPerTimepoint[i];
-
-                curTime += stepSizeCurrent;
+                curTime += this.stepX * scalesPerTimepoint[i];
                 result[i].UnalignedX = curTime;
             }
 

@@ -95,9 +95,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
                 return;
             }
 
-            PropertyInfo[] propertyInfos = sourceObject.GetType().GetProperties();
-
-            foreach (PropertyInfo propertyInfo in propertyInfos)
+            foreach (PropertyInfo propertyInfo in sourceObject.GetType().GetProperties())
             {
                 CopySetpoint(propertyInfo, sourceObject, targetObject);
             }

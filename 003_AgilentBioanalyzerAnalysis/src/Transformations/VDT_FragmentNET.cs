@@ -219,9 +219,7 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
             lowerMarkerSlope = 0.8f;
             fragmentDetectionSlope = 1.0f;
 
-            SignalPointCollection s = ActiveSample.Signal.ProcessedSignal;
-            
-            float maxHeight = s.MaxYValue (analysisStartTime, analysisEndTime);
+            float maxHeight = ActiveSample.Signal.ProcessedSignal.MaxYValue (analysisStartTime, analysisEndTime);
 
             float baselineNiveau = ActiveSample.Baseline.Niveau;
             if (maxHeight > baselineNiveau) {
