@@ -337,7 +337,6 @@ Partial Public NotInheritable Class ctrlInstContextClass
                         arrEventArgs1(0) = ProgIdToTabId("agtuicomplogbook.agtlogbook")
                         m_ifcAgtUIFramework.Update(AgtUIFramework.EventID.UIFW_DO_NOT_PROCESS_PRIORITY_ENABLE_TAB_EVENT, arrEventArgs1)
 
-                        ' Bug Id:4572
                         ' In order to give a research mode user the ability to able to acknowledge the error message box  during a run,
                         ' the log book tab should be changed to activate mood.
                         InvokeUIComp("agtuicomplogbook.agtlogbook")
@@ -371,7 +370,6 @@ Partial Public NotInheritable Class ctrlInstContextClass
                     UpdateContextBarEvent(currentState, 0, False)
                 End If
 
-                ' Bug ID:4557
                 ' If there is no ongoing instrument run and user is logged in under research mode then only turn on the Autorun functionality.
 
                 If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ONLINE And hconn > 0 And Not m_ifcAppContext.IsSecureMode Then
