@@ -254,7 +254,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
         Me.Invoke(New RunStateChangedEvent(AddressOf OnRunStateChanged), New Object() {hconn, previousState, currentState})
     End Sub
     Private Sub OnRunStateChanged(ByVal hconn As Integer, ByVal previousState As DataAcqServer.DAQS_RUN_STATE, ByVal currentState As DataAcqServer.DAQS_RUN_STATE)
-        Dim ucPineInfo As CInstPaneInfoClass
+        Dim clsInstPaneInfo As CInstPaneInfoClass
 
         Dim enumEventType As enumRunLogItemType
         Dim enumVespucciRunType As AgtVespucciRunTypes
@@ -265,11 +265,11 @@ Partial Public NotInheritable Class ctrlInstContextClass
             ' The Using block disposes the freeze helper on every path, including the early Exit
             ' Sub for an unknown connection and any exception.
             Using freezeUI As New FreezeUI(m_ifcAgtUIFramework, m_ifcAgtUIContainer, m_lngContextCookie)
-                ucPineInfo = GetInstPaneInfo(hconn)
-                If ucPineInfo Is Nothing Then Exit Sub
+                clsInstPaneInfo = GetInstPaneInfo(hconn)
+                If clsInstPaneInfo Is Nothing Then Exit Sub
 
 
-                If (currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED Or currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED) AndAlso ucPineInfo.IsOnGoingInstRun Then
+                If (currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED Or currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED) AndAlso clsInstPaneInfo.IsOnGoingInstRun Then
                     If IsCurrentConnectionUIAndContext(hconn) Then
                         Using New Hourglass
                             ' The UI is frozen only when the finished run belongs to the
@@ -283,7 +283,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
                     ' The crash-recovery registry entries are updated before the data file is
                     ' queued or the run is marked complete.
-                    Call UpdateCrashRecoveryRegEntries(ucPineInfo)
+                    Call UpdateCrashRecoveryRegEntries(clsInstPaneInfo)
 
 
                     If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_COMPLETED Then
@@ -298,13 +298,13 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
                     CheckRawDataLimit()
 
-                    If Not String.IsNullOrEmpty(ucPineInfo.DataFile) Then
+                    If Not String.IsNullOrEmpty(clsInstPaneInfo.DataFile) Then
                         ' The signature node goes out only for a manual stop that aborted in
                         ' secure mode; every other finished file is queued with two arguments and
                         ' no signature.
-                        If m_ifcAppContext.IsSecureMode And ucPineInfo.IsManualStopRun And currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Then
+                        If m_ifcAppContext.IsSecureMode And clsInstPaneInfo.IsManualStopRun And currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Then
                             arrEventArgs3 = Array.CreateInstance(GetType(Object), 3)
-                            arrEventArgs3(0) = ucPineInfo.DataFile
+                            arrEventArgs3(0) = clsInstPaneInfo.DataFile
                             arrEventArgs3(1) = enumVespucciRunType
                             arrEventArgs3(2) = m_ifcSignatureDOMNode
 
@@ -317,17 +317,17 @@ Partial Public NotInheritable Class ctrlInstContextClass
                             m_ifcSignatureDOMNode = Nothing
                         Else
                             arrEventArgs2 = Array.CreateInstance(GetType(Object), 2)
-                            arrEventArgs2(0) = ucPineInfo.DataFile
+                            arrEventArgs2(0) = clsInstPaneInfo.DataFile
                             arrEventArgs2(1) = enumVespucciRunType
 
                             m_ifcAppContext.Update(m_lngContextCookie, 1004, arrEventArgs2)
                         End If
                     End If
 
-                    If ucPineInfo.ErrorAcknowledgeRequired And
-                      ucPineInfo.Port > 0 And
+                    If clsInstPaneInfo.ErrorAcknowledgeRequired And
+                      clsInstPaneInfo.Port > 0 And
                       m_blnIsCurrentContext And
-                      IsCurrentConnectionUIAndContext(ucPineInfo.ConnectionHandle) AndAlso m_lngDisplayMode = TALLALOR_SINGLE_MODE Then
+                      IsCurrentConnectionUIAndContext(clsInstPaneInfo.ConnectionHandle) AndAlso m_lngDisplayMode = TALLALOR_SINGLE_MODE Then
 
                         ' The UI is unfrozen before the logbook tab is enabled and shown, so the
                         ' user can act on the error acknowledgement.
@@ -347,7 +347,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                     ' only after it returns.
                     HandleRunComplete(hconn)
 
-                    ucPineInfo.IsOnGoingInstRun = False
+                    clsInstPaneInfo.IsOnGoingInstRun = False
 
                     ' The status and progress bars are cleared only when this run froze the UI;
                     ' otherwise the display belongs to another connection.
@@ -361,7 +361,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
                 ' The tree node image follows every state change for every connection, not only
                 ' the one displayed.
-                UpdateInstNodeImage(ucPineInfo, currentState)
+                UpdateInstNodeImage(clsInstPaneInfo, currentState)
 
                 If IsCurrentConnectionUIAndContext(hconn) Then
                     Call DisableDiagTab(True)
@@ -375,7 +375,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 If currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_ONLINE And hconn > 0 And Not m_ifcAppContext.IsSecureMode Then
                     ' Auto-run starts only from IDLE on a real port, outside secure mode, and with
                     ' no run still marked ongoing.
-                    If Not ucPineInfo.IsOnGoingInstRun Then
+                    If Not clsInstPaneInfo.IsOnGoingInstRun Then
                         ' The registry value goes through CInt and then CBool, so any nonzero
                         ' number turns auto-run on. A non-numeric value throws and is only traced
                         ' by the outer Catch.
