@@ -28,7 +28,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
     ''' connection, start run, security request, cookie and ongoing-run status. Any exception here
     ''' is shown to the user rather than traced.
     ''' </summary>
-    Private Sub UpdateA(ByVal lngEventType As Integer, ByRef args As System.Array) Implements AgtUIFramework.IAgtUIContext.Update
+    Private Sub IAgtUIContext_Update(ByVal lngEventType As Integer, ByRef args As System.Array) Implements AgtUIFramework.IAgtUIContext.Update
         Dim lngHconn As Integer
         Try
 
