@@ -473,14 +473,14 @@ StartRunErr:
         ' Items 503 and 504 are checked to match the single and multi display modes, and are
         ' hidden while the diagnostics component is current.
         If StrComp(m_strCurrentProgId, "agtuicompinstrdiag.agtinstrdiag", vbTextCompare) = 0 Then
-            ifcMenu.Visible(503) = False
-            ifcMenu.Visible(504) = False
+            ifcMenu.Visible(TALLALOR_CONTEXT_MENU_ITEM_SINGLEVIEW) = False
+            ifcMenu.Visible(TALLALOR_COMPONENT_MENU_ITEM_GRIDVIEW) = False
         Else
-            ifcMenu.Visible(503) = True
-            ifcMenu.Visible(504) = True
+            ifcMenu.Visible(TALLALOR_CONTEXT_MENU_ITEM_SINGLEVIEW) = True
+            ifcMenu.Visible(TALLALOR_COMPONENT_MENU_ITEM_GRIDVIEW) = True
         End If
-        ifcMenu.Checked(503) = CBool(m_lngDisplayMode = TALLALOR_SINGLE_MODE)
-        ifcMenu.Checked(504) = CBool(m_lngDisplayMode = TALLALOR_GRID_MODE)
+        ifcMenu.Checked(TALLALOR_CONTEXT_MENU_ITEM_SINGLEVIEW) = CBool(m_lngDisplayMode = TALLALOR_SINGLE_MODE)
+        ifcMenu.Checked(TALLALOR_COMPONENT_MENU_ITEM_GRIDVIEW) = CBool(m_lngDisplayMode = TALLALOR_GRID_MODE)
 
         ifcMenu = Nothing
 
