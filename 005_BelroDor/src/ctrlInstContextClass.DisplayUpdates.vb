@@ -500,18 +500,18 @@ StartRunErr:
                 strItemCaption = System.Convert.ToString(GetRegistryValue(String.Format("{0}{1}", "RecentAssay", i)))
                 If Not String.IsNullOrEmpty(strItemCaption) Then
                     ' The caption is cut to 40 characters; the tooltip keeps the full path.
-                    .Caption(37 + (i - 1)) = TruncatePath(strItemCaption, 40)
-                    .ToolTipText(37 + (i - 1)) = strItemCaption
-                    .Visible(37 + (i - 1)) = True
+                    .Caption(AGT_UI_FW_MENU_ITEM_RECENTFILE1 + (i - 1)) = TruncatePath(strItemCaption, 40)
+                    .ToolTipText(AGT_UI_FW_MENU_ITEM_RECENTFILE1 + (i - 1)) = strItemCaption
+                    .Visible(AGT_UI_FW_MENU_ITEM_RECENTFILE1 + (i - 1)) = True
                 Else
-                    .Visible(37 + (i - 1)) = False
+                    .Visible(AGT_UI_FW_MENU_ITEM_RECENTFILE1 + (i - 1)) = False
                 End If
             Next
 
             'make sure all other items are invisible
             For i = 6 To 10
                 ' IDs 42 to 46 are always hidden.
-                .Visible(37 + (i - 1)) = False
+                .Visible(AGT_UI_FW_MENU_ITEM_RECENTFILE1 + (i - 1)) = False
             Next
         End With
 

@@ -60,8 +60,8 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
 
             For lngCntr = 0 To 9
-                .Visible(37 + lngCntr) = True
-                .Enable(37 + lngCntr) = True
+                .Visible(modAppConstants.AGT_UI_FW_MENU_ITEM_RECENTFILE1 + lngCntr) = True
+                .Enable(modAppConstants.AGT_UI_FW_MENU_ITEM_RECENTFILE1 + lngCntr) = True
             Next lngCntr
 
         End With
