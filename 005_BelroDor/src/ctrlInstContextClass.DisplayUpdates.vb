@@ -129,7 +129,7 @@ StartRunErr:
                 ' Notification 3027 is sent only when this context is visible, in single
                 ' display mode, with the single-instrument component as default.
                 If (m_blnIsCurrentContext) And (m_lngDisplayMode = TALLALOR_SINGLE_MODE) And (StrComp(m_strDefaultUIComp, "agtuicompsingleinstrument.agtsingleinst", vbTextCompare) = 0) Then
-                    Call m_ifcAgtUIContainer.NotifyUIComp(m_lngContextCookie, 3027, lngMode)
+                    Call m_ifcAgtUIContainer.NotifyUIComp(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_IC_TERMINATING_CONNECTION, lngMode)
                 End If
             End If
 
@@ -173,7 +173,7 @@ StartRunErr:
                         ' The port list is wrapped as the single element of an Object array,
                         ' the argument shape SendEventToUIComp takes here.
                         lngMode2(0) = Microsoft.VisualBasic.Compatibility.VB6.Support.CopyArray(lngPorts2)
-                        Call m_ifcAgtUIContainer.SendEventToUIComp("agtuicompsingleinstrument.agtsingleinst", m_lngContextCookie, 3029, lngMode2)
+                        Call m_ifcAgtUIContainer.SendEventToUIComp("agtuicompsingleinstrument.agtsingleinst", m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_RESET_UI_CONNECTION_TERMINATED, lngMode2)
                     End If
                 End If
             End If
@@ -615,7 +615,7 @@ StartRunErr:
         If m_clsCurrentInstPaneInfo.ConnectionHandle <> 0 AndAlso Not m_clsCurrentInstPaneInfo.IsOnGoingInstRun Then
             ReDim laPort(0)
             laPort(0) = True
-            Call m_ifcAppContext.Update(m_lngContextCookie, 3038, laPort)
+            Call m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_START_BUTTON, laPort)
         Else
             'freezes and unfreezes (FreezeUI uses IDisposable)
             Using clsFreezeUI As New FreezeUI(m_ifcAgtUIFramework, m_ifcAgtUIContainer, m_lngContextCookie)

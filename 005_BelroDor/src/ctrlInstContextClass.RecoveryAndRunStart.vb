@@ -203,7 +203,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                                 m_arrOpenInfo = Array.CreateInstance(GetType(Object), 2)
                                 m_arrOpenInfo(0) = clsInfo.DataFileName
                                 m_arrOpenInfo(1) = m_clsAssay
-                                m_ifcAppContext.Update(m_lngContextCookie, 1002, m_arrOpenInfo)
+                                m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_ADD_FILE_IN_DATACONTEXT, m_arrOpenInfo)
                                 m_clsAssay.ReleaseDC()
 
                             End If
@@ -225,7 +225,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 arrOpens(0) = strRcvryFileName
                 ' Only the file from RecoveryInfo(0) is opened. bIsSwitchToDC is only ever set to
                 ' True here, so otherwise the caller's value is kept.
-                m_ifcAppContext.Update(m_lngContextCookie, 1003, arrOpens)
+                m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_SELECT_NODE_IN_CONTEXT, arrOpens)
                 bIsSwitchToDC = True
             End If
         End If
@@ -275,7 +275,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
             'clear progress and context bar
 
             Dim vals() As Object = {m_lngCurrentInst + 1, m_clsCurrentInstPaneInfo, VB6.CopyArray(lngFreePorts), m_DAQ, m_clsInstFeature}
-            Me.m_ifcAgtUIContainer.SendEventToUIComp("agtuicompsingleinstrument.agtsingleinst", m_lngContextCookie, 4003, vals)
+            Me.m_ifcAgtUIContainer.SendEventToUIComp("agtuicompsingleinstrument.agtsingleinst", m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED, vals)
 
             m_ifcAgtUIFWInteraction.ProgressBar.Value = 0
             m_ifcAgtUIFWInteraction.ContextBar.SetEventState(AgtUIFramework.AgtEventLevel.EVENT_LEVEL_filler, "", "")
@@ -564,7 +564,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
             args = New Object(0) {}
             If m_clsCurrentInstPaneInfo.ConnectionHandle = clsInstInfo.ConnectionHandle Then
-                m_ifcAgtUIContainer.NotifyUIComp(m_lngContextCookie, 3012, args)
+                m_ifcAgtUIContainer.NotifyUIComp(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_RUN_STARTED, args)
             End If
         End Using
 
@@ -677,14 +677,14 @@ ErrorHandler:
         arrOpens(0) = clsInstInfo.DataFile
         arrOpens(1) = clsInstInfo.IAssayPtr
 
-        m_ifcAppContext.Update(m_lngContextCookie, 1002, arrOpens)
+        m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_ADD_FILE_IN_DATACONTEXT, arrOpens)
         clsInstInfo.IsOnGoingInstRun = True
         'disable AssayRun menu in DoRunTitleToolbar
         m_ifcAgtUIFWInteraction.Menu.Enable(55) = False
         arrOpens(0) = clsInstInfo.DataFile
         arrOpens(1) = AgtVespucciRunTypes.UIFW_RUNNING
 
-        m_ifcAppContext.Update(m_lngContextCookie, 1004, arrOpens)
+        m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_UPDATE_FILE_RUN_STATE, arrOpens)
         With clsInstInfo
             If (.IAssayPtr.AgtVespucciDC.Chipset IsNot Nothing) Then
 

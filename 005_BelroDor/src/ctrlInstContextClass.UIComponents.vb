@@ -15,9 +15,9 @@ Partial Public NotInheritable Class ctrlInstContextClass
 #Region "Private Methods"
     Private Sub HandleStartRun()
         Dim vntInfo(0) As Object
-        vntInfo(0) = 1751
+        vntInfo(0) = modAppConstants.AGT_UI_FW_MENU_ITEM_START
 
-        m_ifcAgtUIContainer.SendEventToUIComp("agtuicompsingleinstrument.agtsingleinst", m_lngContextCookie, 4002, vntInfo)
+        m_ifcAgtUIContainer.SendEventToUIComp("agtuicompsingleinstrument.agtsingleinst", m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_MENU_ITEM_CLICKED, vntInfo)
     End Sub
 
     Private Sub HandleTabSwitchEvent(ByVal lngTabId As Integer)
@@ -514,7 +514,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                     Dim vntInfo As System.Array
                     vntInfo = System.Array.CreateInstance(GetType(System.Object), 1)
                     vntInfo(0) = ProgIdToTabId("agtuicompsingleinstrument.agtsingleinst")
-                    m_ifcAgtUIFramework.Update(3, vntInfo)
+                    m_ifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, vntInfo)
                     InvokeUIComp("agtuicompsingleinstrument.agtsingleinst")
                 End If
             End If

@@ -311,7 +311,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
                             ' Event 1004 queues the finished data file with its run type,
                             ' completed or aborted.
-                            m_ifcAppContext.Update(m_lngContextCookie, 1004, arrEventArgs3)
+                            m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_UPDATE_FILE_RUN_STATE, arrEventArgs3)
                             ' The signature node is dropped after one use, so a later aborted run
                             ' cannot send the same signature again.
                             m_ifcSignatureDOMNode = Nothing
@@ -320,7 +320,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                             arrEventArgs2(0) = clsInstPaneInfo.DataFile
                             arrEventArgs2(1) = enumVespucciRunType
 
-                            m_ifcAppContext.Update(m_lngContextCookie, 1004, arrEventArgs2)
+                            m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_UPDATE_FILE_RUN_STATE, arrEventArgs2)
                         End If
                     End If
 
