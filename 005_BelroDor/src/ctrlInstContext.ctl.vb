@@ -367,7 +367,7 @@ DefaultRunBlank:
     Private Sub HandleDownloadFirmwareEvent(ByVal strFWFile As String)
         Try
             'disable the tab
-            HandleEnableDisableTab(False, 1)
+            HandleEnableDisableTab(False, ContextTabConstants.TAB_DIAGNOSTICS)
             m_DAQ.DownloadFirmware(m_clsCurrentInstPaneInfo.ConnectionHandle, strFWFile)
         Catch ex As Exception
             ShowError(ex)

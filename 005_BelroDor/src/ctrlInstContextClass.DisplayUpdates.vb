@@ -646,7 +646,7 @@ StartRunErr:
             Call TerminateConnection(clsInstPaneInfo)
         End If
         ' booIsLaunch is always True, so the tab state follows CanSeeDiagnosticsTab alone.
-        Call HandleEnableDisableTab(booIsLaunch And m_clsInstFeature.CanSeeDiagnosticsTab(), 1)
+        Call HandleEnableDisableTab(booIsLaunch And m_clsInstFeature.CanSeeDiagnosticsTab(), ContextTabConstants.TAB_DIAGNOSTICS)
     End Sub
 
 

@@ -603,7 +603,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
         End If
         ' The tab state is pushed to the UI only for the active context.
         If m_blnIsCurrentContext And blnIsMakeUIChange Then
-            HandleEnableDisableTab(Not blnRetVal, 1)
+            HandleEnableDisableTab(Not blnRetVal, ContextTabConstants.TAB_DIAGNOSTICS)
         End If
         DisableDiagTab = blnRetVal
 

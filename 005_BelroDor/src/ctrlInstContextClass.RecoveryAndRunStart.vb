@@ -511,7 +511,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
                 Using hg As New Hourglass
                     freezeObj.Freeze()
-                    HandleEnableDisableTab(False, 1)
+                    HandleEnableDisableTab(False, ContextTabConstants.TAB_DIAGNOSTICS)
                 End Using
             End If
 

@@ -387,7 +387,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
                 If (currentState = DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_WAIT_START_CMD) Then
                     ' Tab index 1 is disabled while the instrument waits for the start command.
-                    HandleEnableDisableTab(False, 1)
+                    HandleEnableDisableTab(False, ContextTabConstants.TAB_DIAGNOSTICS)
                 End If
             End Using
         Catch ex As Exception

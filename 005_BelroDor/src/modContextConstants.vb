@@ -24,7 +24,7 @@ Module modContextConstants
         enum_CRASH_RECOVERY_RUN_OVER = 10
     End Enum
 
-    ''' <summary>The context's tabs; the diagnostics tab is 1 (HandleEnableDisableTab(…, 1)).</summary>
+    ''' <summary>The context's tabs; the diagnostics tab is 1.</summary>
     Public Enum ContextTabConstants
         TAB_SINGLE = 0
         TAB_DIAGNOSTICS = 1
