@@ -353,11 +353,11 @@ DefaultRunBlank:
             m_clsCurrentInstPaneInfo = m_collInstrumentInfo(m_lngCurrentInst)
         End If
 
-        If lngNodeType = 0 Then
-            m_lngDisplayMode = 0
+        If lngNodeType = NODE_TYPE_ROOT Then
+            m_lngDisplayMode = TALLALOR_GRID_MODE
             nodeInstrument = rootNode
-        ElseIf lngNodeType = 1 Then
-            m_lngDisplayMode = 1
+        ElseIf lngNodeType = NODE_TYPE_INSTRUMENT Then
+            m_lngDisplayMode = TALLALOR_SINGLE_MODE
             nodeInstrument = GetInstrumentNode(m_lngCurrentInst)
         End If
         instrumentsTree.MakeNodeVisible(nodeInstrument)
@@ -806,7 +806,7 @@ TerminateLine:
         'Is root node selected?
         If lngPaneIndex = 0 Then
             'Is the node already selected?
-            If m_lngDisplayMode = 0 Then
+            If m_lngDisplayMode = TALLALOR_GRID_MODE Then
                 Exit Sub
             End If
             nodeInstrument = rootNode

@@ -46,7 +46,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 Case AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
                     ' The display mode index is shifted down by one in the same way, so 1 becomes
                     ' 0.
-                    Call HandleDisplayModeChangeEvent(1, CInt(args(0)) - 1)
+                    Call HandleDisplayModeChangeEvent(NODE_TYPE_INSTRUMENT, CInt(args(0)) - 1)
 
                 Case AgtVespucciEventTypes.eUIFW_EVENT_MENU_ITEM_CLICKED
                     Call HandleMenuItemClick(args)
