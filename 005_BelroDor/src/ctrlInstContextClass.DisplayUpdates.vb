@@ -413,10 +413,10 @@ StartRunErr:
         lngImageKey = CInt(ifcTreeNode(KeyColumn.AbsoluteIndex))
         Select Case lngRunState
             Case DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE
-                lngKey = 3
+                lngKey = Image_offline
             Case DataAcqServer.DAQS_RUN_STATE.DAQS_ONLINE, DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_STOPPING
                 If lngConnHandle > 0 Then
-                    lngKey = 4
+                    lngKey = Image_online
                 End If
             Case DataAcqServer.DAQS_RUN_STATE.DAQS_CHIP_DETECTED
                 If lngConnHandle > 0 Then
@@ -424,7 +424,7 @@ StartRunErr:
                 End If
             Case DataAcqServer.DAQS_RUN_STATE.DAQS_INITIALIZING
                 If lngConnHandle > 0 Then
-                    lngKey = 5
+                    lngKey = Image_Inst
                 End If
             Case DataAcqServer.DAQS_RUN_STATE.DAQS_RUN_OFFLINE_DEMO 'enmDAQS_RUN_OFFLINE_DEMO
                 lngKey = lngImageType
@@ -435,11 +435,11 @@ StartRunErr:
                 If lngConnHandle > 0 Then
                     ' An open lid takes precedence over chip detection.
                     If m_clsInstUtils.IsLidOpen(lngConnHandle) Then
-                        lngKey = 0
+                        lngKey = Image_lidopen
                     ElseIf m_clsInstUtils.IsChipDetected(lngConnHandle) Then
                         lngKey = lngImageType
                     Else
-                        lngKey = 4
+                        lngKey = Image_online
                     End If
                 ElseIf lngConnHandle < 0 Then
                     lngKey = lngImageType

@@ -426,32 +426,32 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
             ' Several chip types share an image key. Any type not listed gets 1.
             Case ChipControl.ChipType.CT_DMFIA
-                GetImageKeyForAssay = 2
+                GetImageKeyForAssay = Image_cellchip
             Case ChipControl.ChipType.ReservedType
-                GetImageKeyForAssay = 1
+                GetImageKeyForAssay = Image_dnachip
             Case ChipControl.ChipType.CT_ACCQTOF
-                GetImageKeyForAssay = 10
+                GetImageKeyForAssay = Image_rnachip
             Case ChipControl.ChipType.CT_TOFLC
-                GetImageKeyForAssay = 10
+                GetImageKeyForAssay = Image_rnachip
             Case ChipControl.ChipType.CT_ICTOF
-                GetImageKeyForAssay = 10
+                GetImageKeyForAssay = Image_rnachip
             Case ChipControl.ChipType.CT_TOFLCPRECOL
-                GetImageKeyForAssay = 10
+                GetImageKeyForAssay = Image_rnachip
             Case ChipControl.ChipType.CT_ACCQTOFLC
-                GetImageKeyForAssay = 9
+                GetImageKeyForAssay = Image_proteinchip
             Case ChipControl.ChipType.CT_LC_TAP_VALVE
-                GetImageKeyForAssay = 12
+                GetImageKeyForAssay = Image_diversilabchip
             Case ChipControl.ChipType.CT_ANALOG_TAP_VALVE
-                GetImageKeyForAssay = 13
+                GetImageKeyForAssay = Image_lipidchip
             Case ChipControl.ChipType.CT_LC_DMFIA_GEN1
-                GetImageKeyForAssay = 9
+                GetImageKeyForAssay = Image_proteinchip
             Case ChipControl.ChipType.CT_XDR1_ONLY
-                GetImageKeyForAssay = 1
+                GetImageKeyForAssay = Image_dnachip
             Case ChipControl.ChipType.CT_CAPCON_DMFIA
-                GetImageKeyForAssay = 1
+                GetImageKeyForAssay = Image_dnachip
 
             Case Else
-                GetImageKeyForAssay = 1
+                GetImageKeyForAssay = Image_dnachip
 
         End Select
 
