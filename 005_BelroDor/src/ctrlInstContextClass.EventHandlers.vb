@@ -158,7 +158,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                                                                lngHandle), "Demo run aborted ")
 
                 strLogString += ",after DAQ crash"
-                AddLogItem(2, enumRunLogItemType.enum_RUN_ABORTED, lngConnHandle:=lngHandle, cs:=clsAssayDataCont.Chipset, strLogItemDesc:=strLogString)
+                AddLogItem(Interop.AgtLogObject.LogBook.LOGBOOK_Run_Log, enumRunLogItemType.enum_RUN_ABORTED, lngConnHandle:=lngHandle, cs:=clsAssayDataCont.Chipset, strLogItemDesc:=strLogString)
                 ' Saves the data container so the run data is kept after the abort entry is
                 ' written.
                 clsInstPaneInfo.IAssayPtr.AgtVespucciDC.Save()
