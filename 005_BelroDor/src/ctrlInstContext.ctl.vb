@@ -578,11 +578,11 @@ TerminateLine:
                     Exit Sub
 
                 Case TALLALOR_CONTEXT_MENU_ITEM_SINGLEVIEW
-                    HandleDisplayModeChangeEvent(CType(NODE_TYPE_INSTRUMENT, Integer))
+                    HandleDisplayModeChangeEvent(NODE_TYPE_INSTRUMENT)
 
                 Case TALLALOR_COMPONENT_MENU_ITEM_GRIDVIEW
 
-                    HandleDisplayModeChangeEvent(CType(NODE_TYPE_ROOT, Integer))
+                    HandleDisplayModeChangeEvent(NODE_TYPE_ROOT)
 
                 Case modAppConstants.AGT_UI_FW_MENU_ITEM_ASSAYFILE
                     HandleOpenAssay(Convert.ToString(args(1)), True)

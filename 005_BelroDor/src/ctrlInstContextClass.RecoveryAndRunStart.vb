@@ -626,17 +626,17 @@ ErrorHandler:
                             m_strSerialNumber, m_strModelName, m_strProductNumber)
             'update logbook 
             AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                        CStr(String.Format("Cartridge : {0}", m_clsInstUtils.GetCartridgeName(m_strType))), Nothing, Nothing, Nothing)
+                        String.Format("Cartridge : {0}", m_clsInstUtils.GetCartridgeName(m_strType)), Nothing, Nothing, Nothing)
             AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                       CStr(String.Format("Firmware  : {0}", m_strFWRevision)), Nothing, Nothing, Nothing)
+                       String.Format("Firmware  : {0}", m_strFWRevision), Nothing, Nothing, Nothing)
             AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                      CStr(String.Format("Serial# : {0}", m_strSerialNumber)), Nothing, Nothing, Nothing)
+                      String.Format("Serial# : {0}", m_strSerialNumber), Nothing, Nothing, Nothing)
             AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                       CStr("Vendor : Agilent Technologies"), Nothing, Nothing, Nothing)
+                       "Vendor : Agilent Technologies", Nothing, Nothing, Nothing)
             AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                      CStr(String.Format("Name : {0}", m_strModelName)), Nothing, Nothing, Nothing)
+                      String.Format("Name : {0}", m_strModelName), Nothing, Nothing, Nothing)
             AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                      CStr(String.Format("Product Number : {0}", m_strProductNumber)), Nothing, Nothing, Nothing)
+                      String.Format("Product Number : {0}", m_strProductNumber), Nothing, Nothing, Nothing)
         End If
         AddLogItem(AgtLogObject.LogBook.LOGBOOK_Both, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, " ", Nothing, Nothing, Nothing)
 
