@@ -91,8 +91,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
     Private Sub m_clsInstFeature_SetFeatures(ByVal pFSAccess As Interop.RSManager.IFSAccess) Handles m_clsInstFeature.SetFeatures
         Try
-            Dim canSeeDiagnosticsTab As Boolean = m_clsInstFeature.CanSeeDiagnosticsTab()
-            If Not canSeeDiagnosticsTab Then
+            If Not m_clsInstFeature.CanSeeDiagnosticsTab() Then
                 'Disable and switch from Active DiagTab to Config tab
                 If StrComp(m_strCurrentProgId, "agtuicompinstrdiag.agtinstrdiag", CompareMethod.Text) = 0 Then
                     HandleTabSwitchEvent(ContextTabConstants.TAB_SINGLE)
