@@ -236,8 +236,7 @@ Module modAppConstants
         ' with the T between date and time.
         Dim doc As Interop.msxml4.DOMDocument40 = New Interop.msxml4.DOMDocument40Class()
         doc.preserveWhiteSpace = True
-        Dim doc2 As Interop.msxml4.DOMDocument40 = doc
-        Dim tmpNode As Interop.msxml4.IXMLDOMNode = doc2.createNode(Interop.msxml4.DOMNodeType.NODE_ELEMENT, "DATETIME", "")
+        Dim tmpNode As Interop.msxml4.IXMLDOMNode = doc.createNode(Interop.msxml4.DOMNodeType.NODE_ELEMENT, "DATETIME", "")
         tmpNode.dataType = "dateTime"
         tmpNode.nodeTypedValue = value
         Return tmpNode.text
