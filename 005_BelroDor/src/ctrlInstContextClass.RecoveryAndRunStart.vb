@@ -142,13 +142,13 @@ Partial Public NotInheritable Class ctrlInstContextClass
         ' rescanned at the end in every case except the early return on an empty registry value.
         Dim strDefaultRecoverEntries As String
         Dim strRcvryFileName As String
-        Dim m_clsAssay As AgtAssayManagement.Assay
-        Dim m_clsChipSet As AgtDataContainer.IChipset
-        Dim m_VespucciDC As AgtDataContainer.IAgtVespucciDC
-        Dim m_strRunCompleteStatus As String
-        Dim m_strCombinedRunStatus As String
-        Dim m_arrOpenInfo As System.Array
-        Dim m_strTerminatedMessage As String
+        Dim clsAssay As AgtAssayManagement.Assay
+        Dim clsChipSet As AgtDataContainer.IChipset
+        Dim ifcVespucciDC As AgtDataContainer.IAgtVespucciDC
+        Dim strRunCompleteStatus As String
+        Dim strCombinedRunStatus As String
+        Dim arrOpenInfo As System.Array
+        Dim strTerminatedMessage As String
 
         Dim arrOpens As System.Array
         Dim blnDefaultRecoveryEntryExist As Boolean
@@ -180,31 +180,31 @@ Partial Public NotInheritable Class ctrlInstContextClass
                     If m_blnDAQcrashed = False Then
                         For Each clsInfo As RecoveryFileInfo In .RecoveryInfo.Values
 
-                            m_clsAssay = New AgtAssayManagement.Assay()
-                            m_VespucciDC = CType(m_clsAssay, AgtDataContainer.IAgtVespucciDC)
+                            clsAssay = New AgtAssayManagement.Assay()
+                            ifcVespucciDC = CType(clsAssay, AgtDataContainer.IAgtVespucciDC)
 
 
                             ' A record whose data file no longer exists is skipped without a
                             ' protocol log entry.
                             If IO.File.Exists(clsInfo.DataFileName) Then
-                                m_VespucciDC.Open(clsInfo.DataFileName)
-                                m_clsChipSet = m_VespucciDC.Chipset
+                                ifcVespucciDC.Open(clsInfo.DataFileName)
+                                clsChipSet = ifcVespucciDC.Chipset
 
                                 ' update assay after run completed
-                                m_strRunCompleteStatus = CType(IIf(clsInfo.RunState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED, "Run Aborted after ", "Run Completed after "), String)
-                                m_strTerminatedMessage = CType(IIf(m_blnDAQcrashed = True, "DAQ crashed on port ", "UI crashed on port "), String)
+                                strRunCompleteStatus = CType(IIf(clsInfo.RunState = DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED, "Run Aborted after ", "Run Completed after "), String)
+                                strTerminatedMessage = CType(IIf(m_blnDAQcrashed = True, "DAQ crashed on port ", "UI crashed on port "), String)
                                 ' Inside this branch m_blnDAQcrashed is always False, so the text
                                 ' always reads "UI crashed on port". A run left in
                                 ' DAQS_ABORTED on port 3 gives "Run Aborted after UI
                                 ' crashed on port 3".
-                                m_strCombinedRunStatus = String.Format("{0}{1}{2}", m_strRunCompleteStatus, m_strTerminatedMessage, clsInfo.Port)
-                                AddLogItem(AgtLogObject.LogBook.LOGBOOK_Both, enumRunLogItemType.enum_CRASH_RECOVERY_RUN_OVER, clsInfo.ConnectionHandle, m_clsChipSet, m_strCombinedRunStatus, 0, Nothing, 0)
-                                m_clsAssay.AgtVespucciDC.Save()
-                                m_arrOpenInfo = Array.CreateInstance(GetType(Object), 2)
-                                m_arrOpenInfo(0) = clsInfo.DataFileName
-                                m_arrOpenInfo(1) = m_clsAssay
-                                m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_ADD_FILE_IN_DATACONTEXT, m_arrOpenInfo)
-                                m_clsAssay.ReleaseDC()
+                                strCombinedRunStatus = String.Format("{0}{1}{2}", strRunCompleteStatus, strTerminatedMessage, clsInfo.Port)
+                                AddLogItem(AgtLogObject.LogBook.LOGBOOK_Both, enumRunLogItemType.enum_CRASH_RECOVERY_RUN_OVER, clsInfo.ConnectionHandle, clsChipSet, strCombinedRunStatus, 0, Nothing, 0)
+                                clsAssay.AgtVespucciDC.Save()
+                                arrOpenInfo = Array.CreateInstance(GetType(Object), 2)
+                                arrOpenInfo(0) = clsInfo.DataFileName
+                                arrOpenInfo(1) = clsAssay
+                                m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_ADD_FILE_IN_DATACONTEXT, arrOpenInfo)
+                                clsAssay.ReleaseDC()
 
                             End If
                         Next
@@ -609,36 +609,36 @@ ErrorHandler:
     End Sub
 
     Private Sub AddLogEntriesForRun(ByVal clsInstInfo As CInstPaneInfoClass)
-        Dim m_strFWRevision As String = ""
-        Dim m_strType As String = ""
-        Dim m_strSerialNumber As String = ""
-        Dim m_strModelName As String = ""
-        Dim m_strProductNumber As String = ""
+        Dim strFWRevision As String = ""
+        Dim strType As String = ""
+        Dim strSerialNumber As String = ""
+        Dim strModelName As String = ""
+        Dim strProductNumber As String = ""
 
-        Dim m_lngConnectionHandle As Integer = clsInstInfo.ConnectionHandle
+        Dim lngConnectionHandle As Integer = clsInstInfo.ConnectionHandle
 
         ' Instrument details go to the diagnostic logbook only for a real port. The separator
         ' below is written for every run.
         If clsInstInfo.Port > 0 Then
 
-            m_ifcInstrumentState.GetDetails(m_lngConnectionHandle, _
-                            String.Empty, m_strFWRevision, m_strType, _
-                            m_strSerialNumber, m_strModelName, m_strProductNumber)
+            m_ifcInstrumentState.GetDetails(lngConnectionHandle, _
+                            String.Empty, strFWRevision, strType, _
+                            strSerialNumber, strModelName, strProductNumber)
             'update logbook 
-            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                        String.Format("Cartridge : {0}", m_clsInstUtils.GetCartridgeName(m_strType)), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                       String.Format("Firmware  : {0}", m_strFWRevision), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                      String.Format("Serial# : {0}", m_strSerialNumber), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, lngConnectionHandle, Nothing, _
+                        String.Format("Cartridge : {0}", m_clsInstUtils.GetCartridgeName(strType)), Nothing, Nothing, Nothing)
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, lngConnectionHandle, Nothing, _
+                       String.Format("Firmware  : {0}", strFWRevision), Nothing, Nothing, Nothing)
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, lngConnectionHandle, Nothing, _
+                      String.Format("Serial# : {0}", strSerialNumber), Nothing, Nothing, Nothing)
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, lngConnectionHandle, Nothing, _
                        "Vendor : Agilent Technologies", Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                      String.Format("Name : {0}", m_strModelName), Nothing, Nothing, Nothing)
-            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, _
-                      String.Format("Product Number : {0}", m_strProductNumber), Nothing, Nothing, Nothing)
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, lngConnectionHandle, Nothing, _
+                      String.Format("Name : {0}", strModelName), Nothing, Nothing, Nothing)
+            AddLogItem(AgtLogObject.LogBook.LOGBOOK_Instrument_Log, enumRunLogItemType.enum_INSTRUMNET_INFO, lngConnectionHandle, Nothing, _
+                      String.Format("Product Number : {0}", strProductNumber), Nothing, Nothing, Nothing)
         End If
-        AddLogItem(AgtLogObject.LogBook.LOGBOOK_Both, enumRunLogItemType.enum_INSTRUMNET_INFO, m_lngConnectionHandle, Nothing, " ", Nothing, Nothing, Nothing)
+        AddLogItem(AgtLogObject.LogBook.LOGBOOK_Both, enumRunLogItemType.enum_INSTRUMNET_INFO, lngConnectionHandle, Nothing, " ", Nothing, Nothing, Nothing)
 
     End Sub
     Private Function OnAfterRunStart(ByVal clsInstInfo As CInstPaneInfoClass, ByVal ifcSignatureDOMNode As Interop.msxml4.IXMLDOMNode) As Boolean

@@ -327,9 +327,9 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
                 ' Sets the DefaultUIComp to empty here in order to release the previous UIComp
                 '   when this context is loaded in next time.
-                Dim m_aryInt As System.Array = System.Array.CreateInstance(GetType(Integer), 0)
-                Dim m_aryObj As System.Array = System.Array.CreateInstance(GetType(Object), 0)
-                m_ifcAgtUIContainer.InvokeUIComp("", m_aryInt, m_aryObj)
+                Dim aryInt As System.Array = System.Array.CreateInstance(GetType(Integer), 0)
+                Dim aryObj As System.Array = System.Array.CreateInstance(GetType(Object), 0)
+                m_ifcAgtUIContainer.InvokeUIComp("", aryInt, aryObj)
 
             End If
 
