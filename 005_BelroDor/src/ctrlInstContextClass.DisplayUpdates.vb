@@ -113,23 +113,23 @@ StartRunErr:
     ''' selected instrument, the status bar, context bar and diagnostics tab follow.
     ''' </summary>
     Private Sub TerminateConnection(ByVal clsInstInfo As CInstPaneInfoClass)
-        Dim lngMode(0) As Object
-        Dim lngMode2() As Object
+        Dim vntParam(0) As Object
+        Dim vntFreePorts() As Object
 
-        Dim blnFlag As Boolean
+        Dim blnIsCurrentInstPane As Boolean
 
         With clsInstInfo
             ' Worked out before the connection is torn down, so the steps further down still
             ' know whether the selected instrument was the one closed. A handle of 0 never
             ' counts, and the current pane info must not be Nothing.
-            blnFlag = (.ConnectionHandle = m_clsCurrentInstPaneInfo.ConnectionHandle) And (.ConnectionHandle <> 0)
+            blnIsCurrentInstPane = (.ConnectionHandle = m_clsCurrentInstPaneInfo.ConnectionHandle) And (.ConnectionHandle <> 0)
             'if we're terminating a current connection and we're in single instrument view, then tell the single instrument
             'UI comp to release the display of the data.
-            If blnFlag Then
+            If blnIsCurrentInstPane Then
                 ' Notification 3027 is sent only when this context is visible, in single
                 ' display mode, with the single-instrument component as default.
                 If (m_blnIsCurrentContext) And (m_lngDisplayMode = TALLALOR_SINGLE_MODE) And (StrComp(m_strDefaultUIComp, "agtuicompsingleinstrument.agtsingleinst", vbTextCompare) = 0) Then
-                    Call m_ifcAgtUIContainer.NotifyUIComp(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_IC_TERMINATING_CONNECTION, lngMode)
+                    Call m_ifcAgtUIContainer.NotifyUIComp(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_IC_TERMINATING_CONNECTION, vntParam)
                 End If
             End If
 
@@ -152,7 +152,7 @@ StartRunErr:
                 ' disconnected node always reads "Demo".
                 .TreeNode(VisibleTextColumn.AbsoluteIndex) = "Demo"
             End If
-            If blnFlag Then
+            If blnIsCurrentInstPane Then
                 Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
                 Call UpdateContextBarText()
                 Call UpdateContextBarEvent(DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
@@ -166,14 +166,14 @@ StartRunErr:
                         'set focus back to the instrument node
                         Call ProcessTreeNodeClick(Me.instrumentsTree.FocusedNode)
                     Else
-                        Dim lngPorts2() As Integer
+                        Dim lngFreePorts() As Integer
                         'must notify the current UI component connection about the free ports
-                        Call GetFreePorts(lngPorts2)
-                        lngMode2 = New Object(0) {}
+                        Call GetFreePorts(lngFreePorts)
+                        vntFreePorts = New Object(0) {}
                         ' The port list is wrapped as the single element of an Object array,
                         ' the argument shape SendEventToUIComp takes here.
-                        lngMode2(0) = Microsoft.VisualBasic.Compatibility.VB6.Support.CopyArray(lngPorts2)
-                        Call m_ifcAgtUIContainer.SendEventToUIComp("agtuicompsingleinstrument.agtsingleinst", m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_RESET_UI_CONNECTION_TERMINATED, lngMode2)
+                        vntFreePorts(0) = Microsoft.VisualBasic.Compatibility.VB6.Support.CopyArray(lngFreePorts)
+                        Call m_ifcAgtUIContainer.SendEventToUIComp("agtuicompsingleinstrument.agtsingleinst", m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_RESET_UI_CONNECTION_TERMINATED, vntFreePorts)
                     End If
                 End If
             End If
@@ -582,7 +582,7 @@ StartRunErr:
         Dim booRetVal As Boolean
         Dim ifcESigDiag As AgtESigDialog.CAgtESigDialog
         Dim lngResult As System.Windows.Forms.DialogResult
-        Dim laPort() As Object
+        Dim vntParam() As Object
         'get the ESig from user.
         If m_ifcAppContext.IsSecureMode Then
             ifcVersionInfo = New Interop.ObvaLin.DCVersionInfoClass
@@ -613,9 +613,9 @@ StartRunErr:
 
         'if not running then raise setting change to notify the single inst view to show the appropriate UI.
         If m_clsCurrentInstPaneInfo.ConnectionHandle <> 0 AndAlso Not m_clsCurrentInstPaneInfo.IsOnGoingInstRun Then
-            ReDim laPort(0)
-            laPort(0) = True
-            Call m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_START_BUTTON, laPort)
+            ReDim vntParam(0)
+            vntParam(0) = True
+            Call m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_START_BUTTON, vntParam)
         Else
             'freezes and unfreezes (FreezeUI uses IDisposable)
             Using clsFreezeUI As New FreezeUI(m_ifcAgtUIFramework, m_ifcAgtUIContainer, m_lngContextCookie)

@@ -267,12 +267,12 @@ Partial Public NotInheritable Class ctrlInstContextClass
         availableCOMPorts.Clear()
         ' Entry 0 is always present, matching the port 0 that AddLogItem logs as a demo run.
         availableCOMPorts.Add(0)
-        For Each strInst As String In strPorts
+        For Each strPortName As String In strPorts
             Try
                 ' "COM3" becomes 3. Names that are not "COM" plus a number are traced and skipped.
-                availableCOMPorts.Add(Convert.ToInt32(strInst.Replace("COM", "")))
+                availableCOMPorts.Add(Convert.ToInt32(strPortName.Replace("COM", "")))
             Catch exc As Exception
-                Codesite.TraceError(String.Format("Unusable COM port name detected: {0} [{1}]", strInst, exc.Message))
+                Codesite.TraceError(String.Format("Unusable COM port name detected: {0} [{1}]", strPortName, exc.Message))
             End Try
         Next
         ' Example: COM3 and COM1 give [0, 1, 3].
@@ -483,15 +483,15 @@ Partial Public NotInheritable Class ctrlInstContextClass
             ' pass until the folder fits. Only files directly in the folder are candidates.
             While modAppConstants.FolderSize(path) / 1024 > (maxSize)
 
-                Dim oldestFile As DateTime = DateTime.MaxValue
+                Dim oldestCreationTime As DateTime = DateTime.MaxValue
                 Dim strOldestFile As String = ""
 
                 Dim arrFiles() As String = System.IO.Directory.GetFiles(path)
                 For Each strFile As String In arrFiles
                     Dim fi As New System.IO.FileInfo(strFile)
                     ' Read-only files are skipped so nothing important is deleted by accident.
-                    If Not fi.IsReadOnly And fi.CreationTime < oldestFile Then
-                        oldestFile = fi.CreationTime
+                    If Not fi.IsReadOnly And fi.CreationTime < oldestCreationTime Then
+                        oldestCreationTime = fi.CreationTime
                         strOldestFile = strFile
                     End If
                 Next

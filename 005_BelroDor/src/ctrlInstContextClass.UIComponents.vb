@@ -502,9 +502,9 @@ Partial Public NotInheritable Class ctrlInstContextClass
     Private Sub StartAutoRun(ByVal hconn As Integer)
 
         Dim instPaneInfo As CInstPaneInfoClass = GetInstPaneInfo(hconn)
-        Dim isRunReady As modInstrumentUtility.enumInstConfigError = m_clsInstUtils.CanStartRun(instPaneInfo)
+        Dim enumConfigStatus As modInstrumentUtility.enumInstConfigError = m_clsInstUtils.CanStartRun(instPaneInfo)
         'Also ckecks if instrument is in sum interlock mode
-        If (isRunReady = modInstrumentUtility.enumInstConfigError.INST_CONFIG_ERROR_NO) Then
+        If (enumConfigStatus = modInstrumentUtility.enumInstConfigError.INST_CONFIG_ERROR_NO) Then
             If IsCurrentConnectionUIAndContext(instPaneInfo.ConnectionHandle) Then
                 HandleStartRun()
             Else
@@ -519,7 +519,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 End If
             End If
         Else
-            HandleInstConfigError(isRunReady, instPaneInfo)
+            HandleInstConfigError(enumConfigStatus, instPaneInfo)
             Codesite.TraceError("Cannot start the auto run. Invalid Configration")
         End If
     End Sub
