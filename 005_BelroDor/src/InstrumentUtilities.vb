@@ -453,7 +453,7 @@ Friend Class InstrumentUtilities
         End If
 
         ' allow up to 1,000 files to be written to disk
-        For counter = 1 To 1000
+        For counter = 1 To COUNTER_UPPER_LIMIT
             Dim filename As String = String.Format("{0}{1}.{2}", strOriginalFilename, VB6.Format(counter, "000"), "xad")
             If Not System.IO.File.Exists(System.IO.Path.Combine(strDirPath, filename)) Then
                 Exit For
