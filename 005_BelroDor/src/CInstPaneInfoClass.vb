@@ -44,7 +44,7 @@ Public Class CInstPaneInfoClass
     ''' Clears the connection and its run state; the tree node, the port and the assay stay.
     ''' </summary>
     Public Sub Reset() Implements Interfaces.CInstPaneInfo.Reset
-        ConnectionHandle = 0
+        ConnectionHandle = NO_CONNECTION
         DataFile = ""
         DownloadedFW = ""
         IsOnGoingInstRun = False
@@ -56,7 +56,7 @@ Public Class CInstPaneInfoClass
     End Sub
 
     Public Sub StartReaderUI(ByRef hWnd As Integer, ByRef blnShow As Boolean) Implements Interfaces.CInstPaneInfo.StartReaderUI
-        If DAQ Is Nothing Or ConnectionHandle = 0 Then Exit Sub
+        If DAQ Is Nothing Or ConnectionHandle = NO_CONNECTION Then Exit Sub
         DAQ.ShowReaderStatus(ConnectionHandle, hWnd, blnShow)
         m_blnReaderUIVisible = blnShow
     End Sub

@@ -234,7 +234,7 @@ Friend Class InstrumentUtilities
         ' CreateDataFileName then uses its placeholder.
         If blnDemoMode Then
             strSerialNum = "00000"
-        ElseIf clsInstPaneInfo.ConnectionHandle <> 0 Then
+        ElseIf clsInstPaneInfo.ConnectionHandle <> NO_CONNECTION Then
             m_ifcInstState.GetDetails(clsInstPaneInfo.ConnectionHandle, "", "", "", strClamShellSerialNo, "", "")
             strSerialNum = strClamShellSerialNo
         End If

@@ -122,7 +122,7 @@ StartRunErr:
             ' Worked out before the connection is torn down, so the steps further down still
             ' know whether the selected instrument was the one closed. A handle of 0 never
             ' counts, and the current pane info must not be Nothing.
-            blnIsCurrentInstPane = (.ConnectionHandle = m_clsCurrentInstPaneInfo.ConnectionHandle) And (.ConnectionHandle <> 0)
+            blnIsCurrentInstPane = (.ConnectionHandle = m_clsCurrentInstPaneInfo.ConnectionHandle) And (.ConnectionHandle <> NO_CONNECTION)
             'if we're terminating a current connection and we're in single instrument view, then tell the single instrument
             'UI comp to release the display of the data.
             If blnIsCurrentInstPane Then
@@ -206,7 +206,7 @@ StartRunErr:
         End If
 
         ' With no connection the event state is cleared, with help ID -1.
-        If m_clsCurrentInstPaneInfo.ConnectionHandle = 0 Then
+        If m_clsCurrentInstPaneInfo.ConnectionHandle = NO_CONNECTION Then
             m_ifcAgtUIFWInteraction.ContextBar.SetEventState(AgtUIFramework.AgtEventLevel.AGTEV_NOLEVEL, "", "", -1)
             Exit Sub
         End If
@@ -549,7 +549,7 @@ StartRunErr:
             m_ifcAgtUIFWInteraction.StatusBar.InstrumentState = "Offline (Demo Mode)"
         End If
 
-        If m_clsCurrentInstPaneInfo.ConnectionHandle <> 0 Then
+        If m_clsCurrentInstPaneInfo.ConnectionHandle <> NO_CONNECTION Then
             lngRunState = m_ifcInstrumentState.GetRunState(m_clsCurrentInstPaneInfo.ConnectionHandle)
 
             'in this context we don't care about the terminating states...which are handled in another function
@@ -612,7 +612,7 @@ StartRunErr:
         End If
 
         'if not running then raise setting change to notify the single inst view to show the appropriate UI.
-        If m_clsCurrentInstPaneInfo.ConnectionHandle <> 0 AndAlso Not m_clsCurrentInstPaneInfo.IsOnGoingInstRun Then
+        If m_clsCurrentInstPaneInfo.ConnectionHandle <> NO_CONNECTION AndAlso Not m_clsCurrentInstPaneInfo.IsOnGoingInstRun Then
             ReDim vntParam(0)
             vntParam(0) = True
             Call m_ifcAppContext.Update(m_lngContextCookie, AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_START_BUTTON, vntParam)

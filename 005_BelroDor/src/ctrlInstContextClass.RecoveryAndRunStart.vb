@@ -63,7 +63,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
             If String.IsNullOrEmpty(strActiveProgressText) Then
                 ' With no connection handle the model name stays empty, giving "Connected to  at
                 ' COM 5".
-                If Not m_clsCurrentInstPaneInfo.ConnectionHandle = 0 Then
+                If Not m_clsCurrentInstPaneInfo.ConnectionHandle = NO_CONNECTION Then
                     m_ifcInstrumentState.GetDetails(m_clsCurrentInstPaneInfo.ConnectionHandle, String.Empty, String.Empty, String.Empty, String.Empty, strModelName, String.Empty)
                 End If
 
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
 
         ' Taken before Reset so Reset cannot change the comparison. A handle of 0 never counts as
         ' the current pane.
-        blnIsCurrentInstPane = (clsInstPane.ConnectionHandle = m_clsCurrentInstPaneInfo.ConnectionHandle) And (clsInstPane.ConnectionHandle <> 0)
+        blnIsCurrentInstPane = (clsInstPane.ConnectionHandle = m_clsCurrentInstPaneInfo.ConnectionHandle) And (clsInstPane.ConnectionHandle <> NO_CONNECTION)
 
 
         'Can't pass clsInstPaneInfo to reset, because this will clear the ConnectionHandle
@@ -407,7 +407,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
         For Each clsInst In m_collInstrumentInfo.Values
             ' Only handle 0 is skipped here. Unlike IsAnyOnGoingDiagRun, a negative handle is
             ' still checked.
-            If Not (clsInst.ConnectionHandle = 0) Then
+            If Not (clsInst.ConnectionHandle = NO_CONNECTION) Then
                 If clsInst.IsOnGoingInstRun Then
                     Return True
                 End If
@@ -520,7 +520,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
             'Assume, "demo" mode is still supposed to -connect- via the DAQ object
             '(network), but not actually connect to the controller.
 
-            If (clsInstInfo.Port = 0 And blnInDemoMode And clsInstInfo.ConnectionHandle = 0) Then
+            If (clsInstInfo.Port = 0 And blnInDemoMode And clsInstInfo.ConnectionHandle = NO_CONNECTION) Then
                 ' A demo assay on port 0 without a connection opens a DAQ connection before the
                 ' data file is prepared.
                 HandleInitConnectionEvent(False)

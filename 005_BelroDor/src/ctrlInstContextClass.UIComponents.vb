@@ -233,7 +233,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
         Dim objInstPaneInfoClass As CInstPaneInfoClass
 
         For Each objInstPaneInfoClass In m_collInstrumentInfo.Values
-            If (objInstPaneInfoClass.ConnectionHandle <> 0) Then
+            If (objInstPaneInfoClass.ConnectionHandle <> NO_CONNECTION) Then
                 If objInstPaneInfoClass.Port = lngPort Then
                     IsPortInUse = True
                     Return IsPortInUse
