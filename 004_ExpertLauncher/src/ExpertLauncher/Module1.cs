@@ -5,8 +5,8 @@ using System.Runtime.InteropServices;
 /// </summary>
 internal static class Module1
 {
-    internal static uint cor;
-    internal static int coq;
+    internal static uint initFlags;
+    internal static int cursorId;
 
     [DllImport("user32.dll")]
     internal static extern unsafe int SetSystemCursor(HICON__* hcur, uint id);

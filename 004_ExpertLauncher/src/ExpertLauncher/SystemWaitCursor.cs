@@ -15,33 +15,33 @@ namespace ExpertLauncher
         public unsafe SystemWaitCursor()
         {
             
-            if ((Module1.cor & INIT_FLAG) == 0u)
+            if ((Module1.initFlags & INIT_FLAG) == 0u)
             {
-                Module1.cor |= INIT_FLAG;
+                Module1.initFlags |= INIT_FLAG;
                 bool initialized = false;
                     
                 try
                 {
-                    Module1.coq = OCR_NORMAL;
+                    Module1.cursorId = OCR_NORMAL;
                     initialized = true;
                 }
                 finally
                 {
                     if (!initialized)
                     {
-                        Module1.cor &= ~INIT_FLAG;
+                        Module1.initFlags &= ~INIT_FLAG;
                     }
                 }
             }
 
             // SetSystemCursor destroys the handle it receives, so a copy is passed instead of the
             // shared WaitCursor handle.
-            IntPtr HIDfromCursor = Cursors.WaitCursor.CopyHandle();
+            IntPtr cursorCopy = Cursors.WaitCursor.CopyHandle();
 
-            Module1.SetSystemCursor((HICON__*)HIDfromCursor.ToPointer(), (uint)OCR_NORMAL);
+            Module1.SetSystemCursor((HICON__*)cursorCopy.ToPointer(), (uint)OCR_NORMAL);
         }
 
-        private void hzt() 
+        private void ResetCursor() 
         {
             Reset();
         }
@@ -58,7 +58,7 @@ namespace ExpertLauncher
         protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing) {
-                hzt();
+                ResetCursor();
             }
         }
 
