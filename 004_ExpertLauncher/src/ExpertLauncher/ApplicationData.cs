@@ -81,14 +81,12 @@ namespace ExpertLauncher
 				startInfo.Verb = "runas";
 			}
 			// Always blocks until the child exits and passes on its exit code.
-			int code = StartApplication(startInfo, true);
-			return code;
+			return StartApplication(startInfo, true);
 		}
 
         public int StartApplication(string executablePath, string commandLine)
         {
-            int returnCode = StartApplication(executablePath, commandLine, false); 
-            return returnCode;
+            return StartApplication(executablePath, commandLine, false); 
         }
 
         public int StartExpertApplication()
