@@ -147,20 +147,20 @@ namespace ExpertLauncher
 			}
 			
             // Set up a Security Pack administrator if no user has the administrator role yet.
-            bool AdminUserhasAdmin = false;
+            bool anyUserHasAdminRole = false;
             using (BASecurityService service = new BASecurityService())
             {
                 // One user with the admin role is enough. The loop does not stop at the first
                 // match.
-                foreach (SecuredAreaUser securedArea in service.Users)
+                foreach (SecuredAreaUser securedAreaUser in service.Users)
                 {
-                    if (securedArea.HasRole2100Admin)
+                    if (securedAreaUser.HasRole2100Admin)
                     {
-                        AdminUserhasAdmin = true;
+                        anyUserHasAdminRole = true;
                     }
                 }
                 // A nonzero exit code from the setup child aborts the whole launch.
-                if (!(AdminUserhasAdmin) && 0 != StartApplication(CurrentProcess, "\\securedareasetupadmin", true))
+                if (!(anyUserHasAdminRole) && 0 != StartApplication(CurrentProcess, "\\securedareasetupadmin", true))
                 {
                     throw new Exception("Security Pack Administrator setup was not completed successfully.");
                 }
