@@ -479,7 +479,7 @@ namespace ExpertLauncher
                     {
                         try
                         {
-                            ((IDisposable)systemCursor_).Dispose();
+                            systemCursor_.Dispose();
                         }
                         finally
                         {
