@@ -536,7 +536,6 @@ Partial Public NotInheritable Class ctrlValidation
     '   11-22-00    Set miTreeAction to 0 to avoid any flags setting for FILE_CLOSE
     '               that have already taken place inside clsFileIOHandler
     '               OnCloseFile method only need to update the grid rows
-    '   02-15-01    Changes for ECR373
     ''' <summary>
     ''' ProcessFileClose
     ''' </summary>
@@ -924,7 +923,7 @@ Partial Public NotInheritable Class ctrlValidation
             ' hide this option in CAB context until it gets implemented
             menuParent.Visible(401) = OpenCAB
 
-            'Disabling or Enabling Run Validations Menu depending on Licenses - Proclass 16020
+            'Disabling or Enabling Run Validations Menu depending on Licenses
             If Not m_clsFSProvider Is Nothing Then
                 ' blnExistTestResultsAvailableForPrinting decides whether 401 is enabled. It is
                 ' true only when a test has Apply set and, if the FS provider exists,
