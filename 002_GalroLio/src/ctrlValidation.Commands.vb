@@ -514,7 +514,7 @@ Partial Public NotInheritable Class ctrlValidation
 
         ' The index reads -1 throughout the rebuild and takes the new value only once all nodes
         ' are in place.
-        miSelInstruCartCombiIndex = CType(intSelectedCombiIndex, Short)
+        miSelInstruCartCombiIndex = intSelectedCombiIndex
 
     End Sub
 
@@ -784,7 +784,7 @@ Partial Public NotInheritable Class ctrlValidation
         ' validations. An empty suffix shows no file.
         If mlngCurrentFileID <> 0 Then
 
-            fileSelected = CType(mcollOpenFiles(mlngCurrentFileID), CValidFileInfo)
+            fileSelected = mcollOpenFiles(mlngCurrentFileID)
 
             ' Set by Validation File information.
 
@@ -839,7 +839,7 @@ Partial Public NotInheritable Class ctrlValidation
         ' Only IDs above 0 count as a selected file. With none, fileSelected stays Nothing and no
         ' run is taken as active.
         If mlngCurrentFileID > 0 Then 'Checking any of the currently open validation files
-            fileSelected = CType(mcollOpenFiles(mlngCurrentFileID), CValidFileInfo)
+            fileSelected = mcollOpenFiles(mlngCurrentFileID)
             blnIsValidationRunning = fileSelected.IsRunning
 
         End If

@@ -392,7 +392,7 @@ Partial Public NotInheritable Class ctrlValidation
         ' renamed.
         ssarraySelection(2) = True
         mifcAppContext.Update(mlngCookie, 1008, ssarraySelection)
-        mcollOpenFiles.Remove(CStr(lngFileID))
+        mcollOpenFiles.Remove(lngFileID)
 
     End Sub
 
@@ -623,8 +623,8 @@ Partial Public NotInheritable Class ctrlValidation
                     If blnQualChanged Then
                         ReDim objParam(0)
                         enaVistaResButton = False
-                        If mcollOpenFiles(CInt(mlngCurrentFileID)).IsNewValidation Then
-                            If Not mcollOpenFiles(CInt(mlngCurrentFileID)).IsRunning Then
+                        If mcollOpenFiles(mlngCurrentFileID).IsNewValidation Then
+                            If Not mcollOpenFiles(mlngCurrentFileID).IsRunning Then
                                 If Not treValidationContext.FocusedNode Is Nothing Then
                                     If treValidationContext.FocusedNode.ImageIndex <> 6 Then
                                         enaVistaResButton = True

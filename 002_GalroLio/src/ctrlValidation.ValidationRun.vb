@@ -92,7 +92,7 @@ Partial Public NotInheritable Class ctrlValidation
                 ' the run sends True.
                 mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidConfig.AgtConfiguration", mlngCookie, 4001, objIDs)
 
-                Dim objRootNode As DevExpress.XtraTreeList.Nodes.TreeListNode = FindNode(CType(treValidationContext, DevExpress.XtraTreeList.TreeList), "Root/" & CStr(mlngCurrentFileID) & "/0")
+                Dim objRootNode As DevExpress.XtraTreeList.Nodes.TreeListNode = FindNode(treValidationContext, "Root/" & CStr(mlngCurrentFileID) & "/0")
                 UpdateTestNodesWRTRun(objRootNode, True)
                 mclsDiagnose.DiagDC = objValidFileInfo.DiagDC
                 ' A connection entry of -1 means no instrument connection, so only the software
@@ -180,7 +180,7 @@ Partial Public NotInheritable Class ctrlValidation
 
             AddLogItem(enumLogItemType.enum_VALIDATION_RUN_COMPLETED)
 
-            Dim objRootNode As DevExpress.XtraTreeList.Nodes.TreeListNode = FindNode(CType(treValidationContext, DevExpress.XtraTreeList.TreeList), "Root/" & CStr(mlngCurrentFileID) & "/0")
+            Dim objRootNode As DevExpress.XtraTreeList.Nodes.TreeListNode = FindNode(treValidationContext, "Root/" & CStr(mlngCurrentFileID) & "/0")
             UpdateTestNodesWRTRun(objRootNode, False)
 
             ' as we are not running the selected tests, we have to set back
@@ -191,12 +191,12 @@ Partial Public NotInheritable Class ctrlValidation
             ' Apply is cleared on every test before the save, so the file is written without the
             ' run's test selection.
             For Each ifcTest In CType(objConfigDCValid, Interop.AgtDiagDCCont.IAgtVespucciDiagDC).TestSet.Tests
-                If CType(ifcTest, Interop.AgtDiagDCCont.ITest).Apply Then CType(ifcTest, Interop.AgtDiagDCCont.ITest).Apply = False
+                If ifcTest.Apply Then ifcTest.Apply = False
             Next ifcTest
 
             If Not SaveFile(objValFileInfo.FileName, True) Then
-                Codesite.TraceError("Unable to save test results into file: " & CStr(mcollOpenFiles.Item(mlngCurrentFileID).FileName))
-                MessageBox.Show("Unable to save test results into file: " & CStr(mcollOpenFiles.Item(mlngCurrentFileID).FileName), "2100 Expert", Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Codesite.TraceError("Unable to save test results into file: " & mcollOpenFiles.Item(mlngCurrentFileID).FileName)
+                MessageBox.Show("Unable to save test results into file: " & mcollOpenFiles.Item(mlngCurrentFileID).FileName, "2100 Expert", Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
 
             mifcAgtUIFWInteraction.ProgressBar.Value = 0
@@ -386,14 +386,14 @@ Partial Public NotInheritable Class ctrlValidation
             ' run at least once, is not the AIO loopback test, and ends in a status other than
             ' NotRun, Warning, Passed or Skipped. If no test matches, the instrument counts as
             ' passed.
-            If CType(ifcTest, Interop.AgtDiagDCCont.ITest).Qualification() = Interop.AgtDiagDCCont.QualificationType_Constants.ctQualOQHW _
+            If ifcTest.Qualification() = Interop.AgtDiagDCCont.QualificationType_Constants.ctQualOQHW _
                     And FilterSatisfied(ifcTest) Then
-                If CType(ifcTest, Interop.AgtDiagDCCont.ITest).NumberOfExecutions > 0 Then
-                    If CType(ifcTest, Interop.AgtDiagDCCont.ITest).ID <> Interop.AgtDiagDCCont.DiagnoseLibID.AIO_LOOPBACK_TEST_ID Then
-                        If CType(ifcTest, Interop.AgtDiagDCCont.ITest).Status <> Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusNotRun _
-                            And CType(ifcTest, Interop.AgtDiagDCCont.ITest).Status <> Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusWarning _
-                            And CType(ifcTest, Interop.AgtDiagDCCont.ITest).Status <> Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusPassed _
-                            And CType(ifcTest, Interop.AgtDiagDCCont.ITest).Status <> Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusSkipped Then
+                If ifcTest.NumberOfExecutions > 0 Then
+                    If ifcTest.ID <> Interop.AgtDiagDCCont.DiagnoseLibID.AIO_LOOPBACK_TEST_ID Then
+                        If ifcTest.Status <> Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusNotRun _
+                            And ifcTest.Status <> Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusWarning _
+                            And ifcTest.Status <> Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusPassed _
+                            And ifcTest.Status <> Interop.AgtDiagDCCont.TestStatus_Constants.agtTestStatusSkipped Then
                             blnHasInstrumentPassed = False
                             Exit For
                         End If
@@ -498,7 +498,7 @@ Partial Public NotInheritable Class ctrlValidation
             clsValFileInfo = mcollOpenFiles.Item(mlngCurrentFileID)
             'Save the result events.
             If Not SaveFile(clsValFileInfo.FileName) Then
-                Codesite.TraceWarning("Unable to save test results into file: " & CStr(clsValFileInfo.FileName))
+                Codesite.TraceWarning("Unable to save test results into file: " & clsValFileInfo.FileName)
                 Exit Sub
             End If
             mifcAgtUIFWInteraction.ContextBar.SetEventState(Interop.AgtUIFramework.AgtEventLevel.AGTEVENT_INFO, "Finished - " & ifcTest.NiceName)
