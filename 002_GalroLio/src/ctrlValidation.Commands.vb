@@ -58,28 +58,28 @@ Partial Public NotInheritable Class ctrlValidation
         ' the file to reopen.
         Select Case CInt(args(0)) 'extract the IDM
 
-            Case 61
+            Case TALLALOR_UI_FW_MENU_ITEM_NEW
                 ProcessFileNew()
 
-            Case 8
+            Case TALLALOR_UI_FW_MENU_ITEM_OPEN
                 ProcessFileOpen("")
 
-            Case 15
+            Case TALLALOR_UI_FW_MENU_ITEM_CLOSE
                 ProcessFileClose(mlngCurrentFileID)
 
-            Case 50
+            Case TALLALOR_UI_FW_MENU_ITEM_CLOSEALL
                 ProcessFileCloseAll()
 
             Case 13001   'recently opened files
                 ProcessFileOpen(CStr(args(1)))
 
-            Case 12
+            Case TALLALOR_UI_FW_MENU_ITEM_PAGESETUP
                 LaunchPageSetupDialog()
 
-            Case 29
+            Case TALLALOR_UI_FW_MENU_ITEM_PRINT
                 LaunchPrintDialog()
 
-            Case 401
+            Case GALROLIO_START
                 ' In secure mode the run starts only if eSigDlg.Show returns True. If no signature
                 ' is given, nothing starts and only the menu states are refreshed.
                 If (mifcAppContext.IsSecureMode) Then 'need to record changes in Audit Trail DB
@@ -104,7 +104,7 @@ Partial Public NotInheritable Class ctrlValidation
                     OnStartValidationRun()
                 End If
 
-            Case 402
+            Case GALROLIO_STOP
                 ' Same pattern as for ID 401: the run is stopped only after a successful signature
                 ' with the AbortValidation meaning.
                 If (mifcAppContext.IsSecureMode) Then 'need to record changes in Audit Trail DB
@@ -145,15 +145,15 @@ Partial Public NotInheritable Class ctrlValidation
         Dim strRecentValFile As String = ""
         Dim ifcAgtMenu As Interop.AgtUIFramework.IAgtMenu = mifcAgtUIFWInteraction.Menu
 
-        ifcAgtMenu.Visible(61) = True
-        ifcAgtMenu.Visible(8) = True
-        ifcAgtMenu.Enable(8) = True
+        ifcAgtMenu.Visible(TALLALOR_UI_FW_MENU_ITEM_NEW) = True
+        ifcAgtMenu.Visible(TALLALOR_UI_FW_MENU_ITEM_OPEN) = True
+        ifcAgtMenu.Enable(TALLALOR_UI_FW_MENU_ITEM_OPEN) = True
 
-        ifcAgtMenu.Visible(15) = True
-        ifcAgtMenu.Visible(50) = True
+        ifcAgtMenu.Visible(TALLALOR_UI_FW_MENU_ITEM_CLOSE) = True
+        ifcAgtMenu.Visible(TALLALOR_UI_FW_MENU_ITEM_CLOSEALL) = True
 
-        ifcAgtMenu.Visible(12) = True
-        ifcAgtMenu.Visible(29) = True
+        ifcAgtMenu.Visible(TALLALOR_UI_FW_MENU_ITEM_PAGESETUP) = True
+        ifcAgtMenu.Visible(TALLALOR_UI_FW_MENU_ITEM_PRINT) = True
 
         'Initialize each menue entry.
         For lngItem = 0 To 9
@@ -161,7 +161,7 @@ Partial Public NotInheritable Class ctrlValidation
             ' Menu IDs 37 to 46 pair with registry values RecentVldFile1 to RecentVldFile10;
             ' lngItem 0 gives ID 37 and RecentVldFile1. Every entry is enabled, but only those
             ' with a stored path are made visible. An empty value leaves visibility as it was.
-            ifcAgtMenu.Enable(37 + lngItem) = True
+            ifcAgtMenu.Enable(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + lngItem) = True
 
             'Obtain recent file info from the registry
             mclsAppRegistry.GetValue("RecentVldFile" & CStr(lngItem + 1), strRecentValFile)
@@ -169,12 +169,12 @@ Partial Public NotInheritable Class ctrlValidation
             'Catch the empty string case
             If strRecentValFile <> "" Then
                 'Set caption name
-                ifcAgtMenu.Visible(37 + lngItem) = True
+                ifcAgtMenu.Visible(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + lngItem) = True
 
                 ' The caption is shortened with TruncatePath to 40, while the tooltip keeps the
                 ' full path.
-                ifcAgtMenu.Caption(37 + lngItem) = TruncatePath(strRecentValFile, 40)
-                ifcAgtMenu.ToolTipText(37 + lngItem) = strRecentValFile
+                ifcAgtMenu.Caption(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + lngItem) = TruncatePath(strRecentValFile, 40)
+                ifcAgtMenu.ToolTipText(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + lngItem) = strRecentValFile
             End If
 
         Next lngItem
@@ -847,46 +847,46 @@ Partial Public NotInheritable Class ctrlValidation
         'set up a reference to the PARENT menu object
         menuParent = Me.mifcAgtUIFWInteraction.Menu
 
-        menuParent.Enable(61) = Me.IsNewEnable()
+        menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_NEW) = Me.IsNewEnable()
 
         ' While a run is active, open, close all, page setup, print, the recent-file entries 37 to
         ' 46 and item 22 are disabled. Close stays enabled only for files that are not new
         ' validations, and 402 is shown in place of 401.
         If blnIsValidationRunning Then
 
-            menuParent.Enable(15) = Not fileSelected.IsNewValidation
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_CLOSE) = Not fileSelected.IsNewValidation
 
-            menuParent.Enable(8) = False
-            menuParent.Enable(50) = False
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_OPEN) = False
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_CLOSEALL) = False
 
             'activate Stop Run... / Run ... menuitem states
-            menuParent.Visible(401) = False
-            menuParent.Visible(402) = True
+            menuParent.Visible(GALROLIO_START) = False
+            menuParent.Visible(GALROLIO_STOP) = True
 
-            menuParent.Enable(12) = False
-            menuParent.Enable(29) = False
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_PAGESETUP) = False
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_PRINT) = False
 
             'disable validation context specific toolbar entry
             cntlActiveBar.Bands.Item("GALROLIO_MENU").Tools.Item("AGT_CONTEXT_MENU_ITEM_PRINT").Enabled = False
 
             ' initialize reopen last opened file entries
             For lngItem = 0 To 9
-                menuParent.Enable(37 + lngItem) = False
+                menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + lngItem) = False
             Next lngItem
 
             ' disallow any user selection in explorer window
-            menuParent.Enable(22) = False
+            menuParent.Enable(TALLALOR_UI_FW_MENU_WINDOWS) = False
 
         Else
 
             ''disable these menu items when no file is open in memory
 
-            menuParent.Enable(15) = (mcollOpenFiles.Count > 0)
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_CLOSE) = (mcollOpenFiles.Count > 0)
 
-            menuParent.Enable(8) = True
-            menuParent.Enable(50) = (mcollOpenFiles.Count > 0)
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_OPEN) = True
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_CLOSEALL) = (mcollOpenFiles.Count > 0)
 
-            menuParent.Enable(12) = True
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_PAGESETUP) = True
 
             If Not fileSelected Is Nothing Then
 
@@ -903,7 +903,7 @@ Partial Public NotInheritable Class ctrlValidation
 
             End If
 
-            menuParent.Enable(29) = blnExistTestResultsAvailable
+            menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_PRINT) = blnExistTestResultsAvailable
             'disable validation context specific toolbar entry
             cntlActiveBar.Bands.Item("GALROLIO_MENU").Tools.Item("AGT_CONTEXT_MENU_ITEM_PRINT").Enabled = blnExistTestResultsAvailable
 
@@ -921,7 +921,7 @@ Partial Public NotInheritable Class ctrlValidation
             End If
 
             ' hide this option in CAB context until it gets implemented
-            menuParent.Visible(401) = OpenCAB
+            menuParent.Visible(GALROLIO_START) = OpenCAB
 
             'Disabling or Enabling Run Validations Menu depending on Licenses
             If Not m_clsFSProvider Is Nothing Then
@@ -930,17 +930,17 @@ Partial Public NotInheritable Class ctrlValidation
                 ' CanStartValidationRun is also true.
                 blnExistTestResultsAvailableForPrinting = m_clsFSProvider.CanStartValidationRun And blnExistTestResultsAvailableForPrinting
             End If
-            menuParent.Enable(401) = blnExistTestResultsAvailableForPrinting
+            menuParent.Enable(GALROLIO_START) = blnExistTestResultsAvailableForPrinting
 
-            menuParent.Visible(402) = False
+            menuParent.Visible(GALROLIO_STOP) = False
 
             ' initialize reopen last opened file entries
             For lngItem = 0 To 9
-                menuParent.Enable(37 + lngItem) = True
+                menuParent.Enable(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + lngItem) = True
             Next lngItem
 
             ' allow any user selection in explorer window
-            menuParent.Enable(22) = (mcollOpenFiles.Count > 0)
+            menuParent.Enable(TALLALOR_UI_FW_MENU_WINDOWS) = (mcollOpenFiles.Count > 0)
         End If
 
         menuParent = Nothing

@@ -480,11 +480,11 @@ Partial Public NotInheritable Class ctrlValidation
                 If Len(strRecent) Then
 
                     'If entries exist...
-                    .Caption(37 + (intL1 - 1)) = TruncatePath(strRecent, 40)
-                    .ToolTipText(37 + (intL1 - 1)) = strRecent
-                    .Visible(37 + (intL1 - 1)) = True
+                    .Caption(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + (intL1 - 1)) = TruncatePath(strRecent, 40)
+                    .ToolTipText(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + (intL1 - 1)) = strRecent
+                    .Visible(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + (intL1 - 1)) = True
                 Else
-                    .Visible(37 + (intL1 - 1)) = False
+                    .Visible(TALLALOR_UI_FW_MENU_ITEM_RECENTFILE1 + (intL1 - 1)) = False
                 End If
             Next intL1
         End With

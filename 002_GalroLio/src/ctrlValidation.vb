@@ -361,7 +361,7 @@ Partial Public NotInheritable Class ctrlValidation
             strHelpFile = ""
             mclsAppRegistry.GetValue("Help", strHelpFile)
             HtmlHelpControl1.HelpFile = strHelpFile
-            HtmlHelpControl1.HelpTopic = CStr(800000000)
+            HtmlHelpControl1.HelpTopic = CStr(IDH_VALIDATION_CONTEXT_GENERAL)
 
             AddHandler treValidationContext.FocusedNodeChanged, AddressOf treValidationContext_FocusedNodeChanged
         Catch ex As Exception
