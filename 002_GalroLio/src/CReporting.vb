@@ -273,7 +273,7 @@ Friend Class CReporting
 
         Try
             ' If Update throws, mbReportStarted stays False and the later ReportEnd does nothing.
-            mifcTallalorAppContext.Update(0, 1009, Array.CreateInstance(GetType(Object), 0))
+            mifcTallalorAppContext.Update(0, AgtVespucciEventTypes.eUIFW_EVENT_LOCKUI_FOR_EXPORT_PRINT, Array.CreateInstance(GetType(Object), 0))
 
             mbReportStarted = True
 
@@ -292,7 +292,7 @@ Friend Class CReporting
             ' has no effect.
             If Not mbReportStarted Then Exit Sub
 
-            mifcTallalorAppContext.Update(0, 1010, Array.CreateInstance(GetType(Object), 0))
+            mifcTallalorAppContext.Update(0, AgtVespucciEventTypes.eUIFW_EVENT_UNLOCKUI_FOR_EXPORT_PRINT, Array.CreateInstance(GetType(Object), 0))
 
             ' The flag is cleared before logging, so a failing log write still closes the
             ' start/end pair. If Update above throws instead, the flag stays True and no print

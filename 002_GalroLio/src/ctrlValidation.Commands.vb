@@ -255,7 +255,7 @@ Partial Public NotInheritable Class ctrlValidation
 
             varParamsToSendForEvent = New System.Object() {GetCurrentTest()}
 
-            mifcAgtUIContainer.SendEventToUIComp(strProgID, mlngCookie, 4003, varParamsToSendForEvent)
+            mifcAgtUIContainer.SendEventToUIComp(strProgID, mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED, varParamsToSendForEvent)
 
             mifcAppContext.UnlockApp()
         Else
@@ -358,7 +358,7 @@ Partial Public NotInheritable Class ctrlValidation
             ' provider. Keep the positions unchanged.
             varOtherControls = New Object() {Nothing, m_clsDAQ, mcollOpenFiles(mlngCurrentFileID).DiagDC, marrInstruConn(mintSelectedInstruNo), m_clsFSProvider}
 
-            mifcAgtUIContainer.NotifyUIComp(mlngCookie, 2001, varOtherControls)
+            mifcAgtUIContainer.NotifyUIComp(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED, varOtherControls)
 
         End If
 
@@ -742,11 +742,11 @@ Partial Public NotInheritable Class ctrlValidation
 
         Select Case lngTabId
 
-            Case 0
+            Case TAB_CONFIGURATION
                 strProgId = "AgtUICompValidConfig.AgtConfiguration"
-            Case 1
+            Case TAB_RESULTS
                 strProgId = "AgtUICompValidResults.AgtUICompValidRes"
-            Case 2
+            Case TAB_LOGBOOK
                 strProgId = "AgtUICompValidResults.AgtUICompValidLog"
 
         End Select
@@ -800,7 +800,7 @@ Partial Public NotInheritable Class ctrlValidation
 
         varUpdateInfo = Array.CreateInstance(GetType(Object), 1)
         varUpdateInfo(0) = strReadOnly
-        mifcAgtUIFramework.Update(7, varUpdateInfo)
+        mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SET_APP_CAPTION, varUpdateInfo)
 
     End Sub
 

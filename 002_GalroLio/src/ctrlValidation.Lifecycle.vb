@@ -326,7 +326,7 @@ Partial Public NotInheritable Class ctrlValidation
                     m_bIgnoreModuleLicence = m_clsFSProvider.IgnoreModuleLicenses
                     Call GetOnlineInstrumentInformation()
                     Call SetEventArgumentUICompBasicConfig(znet_ArgumentsNode_SelectionChange, True)
-                    mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidBasicCon.AgtBasicConfig", mlngCookie, 4001, znet_ArgumentsNode_SelectionChange)
+                    mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidBasicCon.AgtBasicConfig", mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED, znet_ArgumentsNode_SelectionChange)
                 End If
 
                 ' When licences are ignored, both modules count as licensed without asking the

@@ -87,8 +87,8 @@ Partial Public NotInheritable Class ctrlValidation
 
             objChildNode = FindNode(treValidationContext, strAssayKey).FirstNode
             ReDim ssarraySelection(0)
-            ssarraySelection(0) = CShort(1)
-            mifcAgtUIFramework.Update(9, ssarraySelection)
+            ssarraySelection(0) = TAB_RESULTS
+            mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_TAB, ssarraySelection)
             ' Only the first child whose Tag equals the test ID is handled. If no child matches,
             ' the tree is left unchanged.
             Do Until objChildNode Is Nothing
@@ -190,9 +190,9 @@ Partial Public NotInheritable Class ctrlValidation
 
 
             ReDim saUpdate(0)
-            saUpdate(0) = CShort(2)
+            saUpdate(0) = TAB_LOGBOOK
 
-            mifcAgtUIFramework.Update(9, saUpdate)
+            mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_TAB, saUpdate)
 
         Catch e As Exception
             ShowError(e)
@@ -520,9 +520,9 @@ Partial Public NotInheritable Class ctrlValidation
 
                 ' m_lngCurrTab selects the view: 0 is configuration, 1 is results, and any other
                 ' value is the log.
-                If m_lngCurrTab = 0 Then
+                If m_lngCurrTab = TAB_CONFIGURATION Then
                     strProgID = "AgtUICompValidConfig.AgtConfiguration"
-                ElseIf m_lngCurrTab = 1 Then
+                ElseIf m_lngCurrTab = TAB_RESULTS Then
                     strProgID = "AgtUICompValidResults.AgtUICompValidRes"
                 Else
                     strProgID = "AgtUICompValidResults.AgtUICompValidLog"
@@ -534,12 +534,12 @@ Partial Public NotInheritable Class ctrlValidation
             If lngQualificationIdx >= 1 And lngQualificationIdx < 4 Then
                
                 'disable measurement and test selection is the node clicked is instrument
-                objArrActiveProp(0) = CShort(1) 'make the saCurrentTestType valid
-                mifcAgtUIFramework.Update(4, objArrActiveProp)
-                objArrActiveProp(0) = CShort(2) 'make the saCurrentMesurementName valid
-                mifcAgtUIFramework.Update(4, objArrActiveProp)
-                objArrActiveProp(0) = CShort(0) 'make the saCurrentRunName valid
-                mifcAgtUIFramework.Update(3, objArrActiveProp)
+                objArrActiveProp(0) = TAB_RESULTS 'make the saCurrentTestType valid
+                mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_HIDE_TAB, objArrActiveProp)
+                objArrActiveProp(0) = TAB_LOGBOOK 'make the saCurrentMesurementName valid
+                mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_HIDE_TAB, objArrActiveProp)
+                objArrActiveProp(0) = TAB_CONFIGURATION 'make the saCurrentRunName valid
+                mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, objArrActiveProp)
 
             ElseIf lngQualificationIdx >= 4 Then
                 ' A depth-4 node with no children is shown in the explorer view, with the same
@@ -547,59 +547,59 @@ Partial Public NotInheritable Class ctrlValidation
                 If nod.Nodes.Count = 0 And lngQualificationIdx = 4 Then
                     strProgID = "AgtUICompValidBasicCon.AgtBasicExplore"
 
-                    objArrActiveProp(0) = CShort(1) 'make the saCurrentTestType valid
-                    mifcAgtUIFramework.Update(4, objArrActiveProp)
-                    objArrActiveProp(0) = CShort(2) 'make the saCurrentMesurementName valid
-                    mifcAgtUIFramework.Update(4, objArrActiveProp)
-                    objArrActiveProp(0) = CShort(0) 'make the saCurrentRunName valid
-                    mifcAgtUIFramework.Update(3, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_RESULTS 'make the saCurrentTestType valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_HIDE_TAB, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_LOGBOOK 'make the saCurrentMesurementName valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_HIDE_TAB, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_CONFIGURATION 'make the saCurrentRunName valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, objArrActiveProp)
                 Else
                     'enable measurement and test selection because user selected either test or inst/meas node
-                    objArrActiveProp(0) = CShort(1) 'make the saCurrentTestType valid
-                    mifcAgtUIFramework.Update(6, objArrActiveProp)
-                    objArrActiveProp(0) = CShort(2) 'make the saCurrentMesurementName valid
-                    mifcAgtUIFramework.Update(6, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_RESULTS 'make the saCurrentTestType valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SHOW_TAB, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_LOGBOOK 'make the saCurrentMesurementName valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SHOW_TAB, objArrActiveProp)
 
                 Dim cvOpenFile As CValidFileInfo = mcollOpenFiles(mlngCurrentFileID)
                 cvOpenFile.CurrentTestID = CInt(nod.Tag)
                 ' After a file has run once, or when its data container is read-only, update 9 is
                 ' sent with 2 instead of update 10.
                 If cvOpenFile.AtleastRanOnce Or (CType(cvOpenFile.DiagDC, Interop.AgtDiagDCCont.IAgtVespucciDiagDC)).IsReadOnly Then
-                    objArrActiveProp(0) = CShort(2)
-                    mifcAgtUIFramework.Update(9, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_LOGBOOK
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_TAB, objArrActiveProp)
                 Else
-                    objArrActiveProp(0) = CShort(2) 'make the saCurrentMesurementName valid
-                    mifcAgtUIFramework.Update(10, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_LOGBOOK 'make the saCurrentMesurementName valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_DISABLE_TAB, objArrActiveProp)
                 End If
                 cvOpenFile = Nothing
 
                 If IsEnableResultTab() Then
                     'disable result tab
-                    objArrActiveProp(0) = CShort(1)
-                    mifcAgtUIFramework.Update(9, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_RESULTS
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_TAB, objArrActiveProp)
                 Else
                     ' A test without results cannot stay on the results or log view. The view
                     ' falls back to configuration, and m_lngCurrTab is reset to 0.
                     If Not StrComp(mstrCurrentProgId, "AgtUICompValidConfig.AgtConfiguration", CompareMethod.Text) = 0 Then
                         strProgID = "AgtUICompValidConfig.AgtConfiguration"
-                        objArrActiveProp(0) = CShort(0) 'make the saCurrentRunName valid
-                        mifcAgtUIFramework.Update(3, objArrActiveProp)
-                        m_lngCurrTab = 0
+                        objArrActiveProp(0) = TAB_CONFIGURATION 'make the saCurrentRunName valid
+                        mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, objArrActiveProp)
+                        m_lngCurrTab = TAB_CONFIGURATION
                     End If
-                    objArrActiveProp(0) = CShort(1)
-                    mifcAgtUIFramework.Update(10, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_RESULTS
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_DISABLE_TAB, objArrActiveProp)
                 End If
 
 
                 If StrComp(strProgID, "AgtUICompValidConfig.AgtConfiguration", CompareMethod.Text) = 0 Then
-                    objArrActiveProp(0) = CShort(0) 'make the saCurrentRunName valid
-                    mifcAgtUIFramework.Update(3, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_CONFIGURATION 'make the saCurrentRunName valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, objArrActiveProp)
                 ElseIf StrComp(strProgID, "AgtUICompValidResults.AgtUICompValidRes", CompareMethod.Text) = 0 Then
-                    objArrActiveProp(0) = CShort(1) 'make the saCurrentTestType valid
-                    mifcAgtUIFramework.Update(3, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_RESULTS 'make the saCurrentTestType valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, objArrActiveProp)
                 ElseIf StrComp(strProgID, "AgtUICompValidResults.AgtUICompValidLog", CompareMethod.Text) = 0 Then
-                    objArrActiveProp(0) = CShort(2) 'make the saCurrentAssaySet valid
-                    mifcAgtUIFramework.Update(3, objArrActiveProp)
+                    objArrActiveProp(0) = TAB_LOGBOOK 'make the saCurrentAssaySet valid
+                    mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_SET_CURRENT_TAB, objArrActiveProp)
                 End If
 
                 End If
@@ -617,7 +617,7 @@ Partial Public NotInheritable Class ctrlValidation
                         ReDim objParam(1)
                         objParam(0) = m_typCurrentQualification
                         objParam(1) = m_typCurrentAssayClass
-                        mifcAgtUIContainer.NotifyUIComp(mlngCookie, 3022, objParam)
+                        mifcAgtUIContainer.NotifyUIComp(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED, objParam)
                     End If
 
                     If blnQualChanged Then
@@ -634,12 +634,12 @@ Partial Public NotInheritable Class ctrlValidation
                         End If
                         ReDim objParam(0)
                         objParam(0) = enaVistaResButton
-                        mifcAgtUIContainer.NotifyUIComp(mlngCookie, 4001, objParam)
+                        mifcAgtUIContainer.NotifyUIComp(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED, objParam)
                     End If
 
                     ReDim objParam(0)
                     objParam(0) = GetCurrentTest()
-                    mifcAgtUIContainer.NotifyUIComp(mlngCookie, 4003, objParam)
+                    mifcAgtUIContainer.NotifyUIComp(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED, objParam)
                 Else
                     InvokeUIComp(strProgID)
                 End If
@@ -714,12 +714,12 @@ Partial Public NotInheritable Class ctrlValidation
 
 
         ReDim objCurrentRes(0)
-        objCurrentRes(0) = CShort(1)
+        objCurrentRes(0) = TAB_RESULTS
 
         If ifcTest.Results.Count > 0 Then
-            mifcAgtUIFramework.Update(9, objCurrentRes)
+            mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_TAB, objCurrentRes)
         Else
-            mifcAgtUIFramework.Update(10, objCurrentRes)
+            mifcAgtUIFramework.Update(AgtVespucciEventTypes.eUIFW_EVENT_DISABLE_TAB, objCurrentRes)
         End If
 
     End Sub

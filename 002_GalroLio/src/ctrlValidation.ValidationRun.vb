@@ -90,7 +90,7 @@ Partial Public NotInheritable Class ctrlValidation
                 objIDs(0) = False
                 ' Event 4001 with False disables the configuration tree for the run; the end of
                 ' the run sends True.
-                mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidConfig.AgtConfiguration", mlngCookie, 4001, objIDs)
+                mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidConfig.AgtConfiguration", mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED, objIDs)
 
                 Dim objRootNode As DevExpress.XtraTreeList.Nodes.TreeListNode = FindNode(treValidationContext, "Root/" & CStr(mlngCurrentFileID) & "/0")
                 UpdateTestNodesWRTRun(objRootNode, True)
@@ -102,7 +102,7 @@ Partial Public NotInheritable Class ctrlValidation
                 Else
                     ReDim arrIDs(0)
                     arrIDs(0) = marrInstruConn(mintSelectedInstruNo)
-                    mifcAppContext.Update(mlngCookie, 2020, arrIDs)
+                    mifcAppContext.Update(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_DIAGNOSTICS_RUN_STARTED, arrIDs)
                     mclsDiagnose.StartDiagnosis(m_clsDAQ, marrInstruConn(mintSelectedInstruNo))
                 End If
             End Using
@@ -209,7 +209,7 @@ Partial Public NotInheritable Class ctrlValidation
             'Enable the configuration tree.
             ReDim objArgs(0)
             objArgs(0) = True
-            mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidConfig.AgtConfiguration", mlngCookie, 4001, objArgs)
+            mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidConfig.AgtConfiguration", mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED, objArgs)
 
             ' Set only after the results are saved and the configuration tree is re-enabled.
             m_blnRunAborted = True
@@ -222,7 +222,7 @@ Partial Public NotInheritable Class ctrlValidation
                 arrIDs(0) = marrInstruConn(mintSelectedInstruNo)
                 ' Event 2021 is sent with the same connection ID that event 2020 carried when the
                 ' run started.
-                mifcAppContext.Update(mlngCookie, 2021, arrIDs)
+                mifcAppContext.Update(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_DIAGNOSTICS_RUN_STOPPED, arrIDs)
                 ' If an instrument was disconnected during the run then it must end up in the
                 ' event scenario 7 in the test plan. That is , an messagebox appears saying
                 ' that the run was aborted and all previous results until the last run, and

@@ -119,7 +119,7 @@ Partial Public NotInheritable Class ctrlValidation
 
             varEventArgs = Nothing
             SetEventArgumentUICompBasicConfig(varEventArgs, True)
-            mifcAgtUIContainer.NotifyUIComp(mlngCookie, 4001, varEventArgs)
+            mifcAgtUIContainer.NotifyUIComp(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED, varEventArgs)
 
         Catch ex As Exception
 
@@ -150,7 +150,7 @@ Partial Public NotInheritable Class ctrlValidation
 
             varEventArgs = Nothing
             SetEventArgumentUICompBasicConfig(varEventArgs, True)
-            mifcAgtUIContainer.NotifyUIComp(mlngCookie, 4001, varEventArgs)
+            mifcAgtUIContainer.NotifyUIComp(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED, varEventArgs)
 
         Catch ex As Exception
 

@@ -638,7 +638,7 @@ Partial Public Class ctrlValidation
         End If
 
         ' Sent on every call, whether or not an instrument is connected.
-        mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidBasicCon.AgtBasicConfig", mlngCookie, 3025, Nothing)
+        mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidBasicCon.AgtBasicConfig", mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_LICENSEINFO_CHANGED, Nothing)
 
     End Sub
 

@@ -253,7 +253,7 @@ Partial Public NotInheritable Class ctrlValidation
 
         'From the framework, receive the list with pointers for the different features  
         'to get DAQ, DialogManager, LTAccessor.. 
-        mifcAppContext.Update(mlngCookie, 1007, varItems)
+        mifcAppContext.Update(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_GET_ONLINE_INSTRUMENTS, varItems)
 
 
         m_clsDAQ = varItems(0)(0) '(0) = DAQ
