@@ -296,7 +296,7 @@ Partial Public NotInheritable Class ctrlValidation
                     Return blnResult
                 Else
                     ' An entry of -1 in marrInstruConn skips the IQ-OQ-PV update.
-                    If marrInstruConn(mintSelectedInstruNo) <> -1 Then
+                    If marrInstruConn(mintSelectedInstruNo) <> INVALID_CONNECTION Then
                         'update iq-oq-pv nodes
                         UpdateInstrumentsInSDAL(CurrValidFile)
                     End If

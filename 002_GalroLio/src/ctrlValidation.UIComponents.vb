@@ -222,7 +222,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
                 'Arg 2 changes according to the new validation flag
                 args(1) = IIf(.IsNewValidation,
                               marrInstruConn,
-                              CShort(-1))   'InstruConnection (Array sizes can vary)
+                              INVALID_CONNECTION)   'InstruConnection (Array sizes can vary)
                 Dim blnIsNewValid As Boolean
                 ' A new validation is reported as not new while a test runs or after one has run,
                 ' so changes are tracked without a false message.

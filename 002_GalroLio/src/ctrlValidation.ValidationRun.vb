@@ -97,7 +97,7 @@ Partial Public NotInheritable Class ctrlValidation
                 mclsDiagnose.DiagDC = objValidFileInfo.DiagDC
                 ' A connection entry of -1 means no instrument connection, so only the software
                 ' diagnosis runs and no connection events are sent.
-                If marrInstruConn(mintSelectedInstruNo) = -1 Then
+                If marrInstruConn(mintSelectedInstruNo) = INVALID_CONNECTION Then
                     mclsDiagnose.StartSWDiagnosis()
                 Else
                     ReDim arrIDs(0)
@@ -213,7 +213,7 @@ Partial Public NotInheritable Class ctrlValidation
 
             ' Set only after the results are saved and the configuration tree is re-enabled.
             m_blnRunAborted = True
-            If marrInstruConn(mintSelectedInstruNo) <> -1 Then
+            If marrInstruConn(mintSelectedInstruNo) <> INVALID_CONNECTION Then
                 ifcDAQInstrument = m_clsDAQ
                 ifcDAQInstrument.ResetRunState(marrInstruConn(mintSelectedInstruNo))
                 ifcDAQInstrument = Nothing

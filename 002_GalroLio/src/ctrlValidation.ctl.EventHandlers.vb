@@ -166,7 +166,7 @@ Partial Public NotInheritable Class ctrlValidation
     Private Sub OnStatusChanged(ByVal hConn As Integer, ByVal pStatus As Interop.BioReader.IDAQReaderStatus)
         Try
             ' A handle of -1 is ignored before any array or dictionary access.
-            If hConn = -1 Then
+            If hConn = INVALID_CONNECTION Then
                 Return
             End If
 
