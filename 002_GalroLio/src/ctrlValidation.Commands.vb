@@ -423,9 +423,9 @@ Partial Public NotInheritable Class ctrlValidation
                     .Expanded = False
                     'Set the selected image if combination of instrument and cartridge is selected
                     If nNoOfInstrCartCombi = intSelectedCombiIndex Then
-                        .SetImageIndices(2)
+                        .SetImageIndices(NodeImageType.imgNoTestSelected)
                     Else
-                        .SetImageIndices(6)
+                        .SetImageIndices(NodeImageType.imgTestSelectionNotAllowed)
                     End If
                 End With
                 treInstrCartChild = Nothing
@@ -439,9 +439,9 @@ Partial Public NotInheritable Class ctrlValidation
                     .Expanded = False
                     'Set the selected image if combination of instrument and cartridge is selected
                     If nNoOfInstrCartCombi = intSelectedCombiIndex Then
-                        .SetImageIndices(2)
+                        .SetImageIndices(NodeImageType.imgNoTestSelected)
                     Else
-                        .SetImageIndices(6)
+                        .SetImageIndices(NodeImageType.imgTestSelectionNotAllowed)
                     End If
                 End With
                 treInstrCartChild3 = Nothing
@@ -492,9 +492,9 @@ Partial Public NotInheritable Class ctrlValidation
                             ' Applied tests get image 8 and the others get 2. The key is the
                             ' parent key plus the test ID, e.g. "Root/3/0/1/2/17" for test 17
                             ' under combination 2 of file 3. Tag keeps the test ID.
-                            nodeTestSubLevelRes = treValidationContext.AppendNode(New Object() {strNiceName, strKey}, FindNode(treValidationContext, (GetKey(nodeToAdd))).Id, 8, 8, -1)
+                            nodeTestSubLevelRes = treValidationContext.AppendNode(New Object() {strNiceName, strKey}, FindNode(treValidationContext, (GetKey(nodeToAdd))).Id, NodeImageType.imgAllTestsSelected, NodeImageType.imgAllTestsSelected, -1)
                         Else
-                            nodeTestSubLevelRes = treValidationContext.AppendNode(New Object() {strNiceName, strKey}, FindNode(treValidationContext, (GetKey(nodeToAdd))).Id, 2, 2, -1)
+                            nodeTestSubLevelRes = treValidationContext.AppendNode(New Object() {strNiceName, strKey}, FindNode(treValidationContext, (GetKey(nodeToAdd))).Id, NodeImageType.imgNoTestSelected, NodeImageType.imgNoTestSelected, -1)
                         End If
 
                         ' Set parameter 'strTestID' of 'nodeTestSubLevelRes'
@@ -1011,7 +1011,7 @@ Partial Public NotInheritable Class ctrlValidation
         While Not (nodeSubNodes Is Nothing)
             ' Only image index 8 counts as selected. 8 is the index OnUpdateInstruCartridges gives
             ' to tests whose Apply() is true, so the two must stay in step.
-            If nodeSubNodes.ImageIndex = 8 Then
+            If nodeSubNodes.ImageIndex = NodeImageType.imgAllTestsSelected Then
                 nNoOfSelectedTests = nNoOfSelectedTests + 1
             End If
             nodeSubNodes = nodeSubNodes.NextNode
@@ -1022,10 +1022,10 @@ Partial Public NotInheritable Class ctrlValidation
             ' during selecting the test from the tree.
         ElseIf nodeLevel4or5.Nodes.Count = nNoOfSelectedTests Then
             ' If the node number is identical with the selection count then all tests are selected.
-            nodeLevel4or5.SetImageIndices(8)
+            nodeLevel4or5.SetImageIndices(NodeImageType.imgAllTestsSelected)
         Else
             ' If the selection count is >0 and < node count then at least one test of the selected instrument is not selected.
-            nodeLevel4or5.SetImageIndices(7)
+            nodeLevel4or5.SetImageIndices(NodeImageType.imgSomeTestsSelected)
         End If
 
         ' Walk up the tree (parent) and set for every node either:

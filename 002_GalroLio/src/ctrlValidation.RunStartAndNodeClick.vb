@@ -365,7 +365,7 @@ Partial Public NotInheritable Class ctrlValidation
 
                 ifcTest.Apply = False
                 If Not objCurrentTestNode Is Nothing Then
-                    objCurrentTestNode.SetImageIndices(2)
+                    objCurrentTestNode.SetImageIndices(NodeImageType.imgNoTestSelected)
                     UpdateTestResultInTree(objCurrentTestNode, ifcTest.Status, _
                                          NodeImageType.imgNoTestSelected, False)
                 End If
@@ -506,7 +506,7 @@ Partial Public NotInheritable Class ctrlValidation
                 End If
 
                 ' A node showing image 6 forces a reload even within the same file.
-                If nod.ImageIndex = 6 Then
+                If nod.ImageIndex = NodeImageType.imgTestSelectionNotAllowed Then
                     blnRefreshUI = True
                 End If
             End If
@@ -626,7 +626,7 @@ Partial Public NotInheritable Class ctrlValidation
                         If mcollOpenFiles(mlngCurrentFileID).IsNewValidation Then
                             If Not mcollOpenFiles(mlngCurrentFileID).IsRunning Then
                                 If Not treValidationContext.FocusedNode Is Nothing Then
-                                    If treValidationContext.FocusedNode.ImageIndex <> 6 Then
+                                    If treValidationContext.FocusedNode.ImageIndex <> NodeImageType.imgTestSelectionNotAllowed Then
                                         enaVistaResButton = True
                                     End If
                                 End If

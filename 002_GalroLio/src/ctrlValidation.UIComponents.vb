@@ -306,7 +306,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
                 Else 'Not Running
                     'continue
                     If Not treValidationContext.FocusedNode Is Nothing Then
-                        If Not treValidationContext.FocusedNode.ImageIndex = 6 Then
+                        If Not treValidationContext.FocusedNode.ImageIndex = NodeImageType.imgTestSelectionNotAllowed Then
                             blnValidFlag = True
                         End If
                     End If
@@ -340,7 +340,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
                 Else 'Not Running
                     'continue
                     If Not treValidationContext.FocusedNode Is Nothing Then
-                        If Not treValidationContext.FocusedNode.ImageIndex = 6 Then
+                        If Not treValidationContext.FocusedNode.ImageIndex = NodeImageType.imgTestSelectionNotAllowed Then
                             blnValidFlag = True
                         End If
                     End If
@@ -399,7 +399,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
                 Else 'Not Running
                     'continue
                     If Not treValidationContext.FocusedNode Is Nothing Then
-                        If Not treValidationContext.FocusedNode.ImageIndex = 6 Then
+                        If Not treValidationContext.FocusedNode.ImageIndex = NodeImageType.imgTestSelectionNotAllowed Then
                             blnValidFlag = True
                         End If
                     End If
@@ -431,7 +431,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
                     'and avoid false message.
                 Else 'Not Running
                     If treValidationContext.FocusedNode IsNot Nothing Then
-                        If Not treValidationContext.FocusedNode.ImageIndex = 6 Then
+                        If Not treValidationContext.FocusedNode.ImageIndex = NodeImageType.imgTestSelectionNotAllowed Then
                             blnValidFlag = True
                         End If
                     End If

@@ -135,14 +135,14 @@ Partial Public Class ctrlValidation
             Dim nodBaseLine As TreeListNode = FindNode(treValidationContext, strprefix & "/" & CType(0, String) & "/" & CType(1, String) & "/0")
             ' The parent is marked and rolled up before the node is removed, because afterwards
             ' nodBaseLine no longer leads to its parent.
-            TreeListNodeExtensions.SetImageIndices(nodBaseLine.ParentNode, 2)
+            TreeListNodeExtensions.SetImageIndices(nodBaseLine.ParentNode, NodeImageType.imgNoTestSelected)
             UpdateTestResultWRTTestStatus(nodBaseLine.ParentNode)
             nodes.Remove(nodBaseLine)
         End If
 
         If NodeExists(treValidationContext, strprefix & "/" & CType(1, String) & "/" & CType(1, String) & "/0") Then
             Dim nodBaseLine As TreeListNode = FindNode(treValidationContext, strprefix & "/" & CType(1, String) & "/" & CType(1, String) & "/0")
-            TreeListNodeExtensions.SetImageIndices(nodBaseLine.ParentNode, 2)
+            TreeListNodeExtensions.SetImageIndices(nodBaseLine.ParentNode, NodeImageType.imgNoTestSelected)
             UpdateTestResultWRTTestStatus(nodBaseLine.ParentNode)
             nodes.Remove(nodBaseLine)
         End If
