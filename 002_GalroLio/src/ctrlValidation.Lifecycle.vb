@@ -311,11 +311,11 @@ Partial Public NotInheritable Class ctrlValidation
 
     Private Sub m_clsFSProvider_SetFeatures(ByVal pFSAccess As RSManager.IFSAccess) Handles m_clsFSProvider.SetFeatures
 
-        Dim znet_ArgumentsNode_SelectionChange() As Object
+        Dim varEventArgs() As Object
 
         Try
 
-            znet_ArgumentsNode_SelectionChange = Nothing
+            varEventArgs = Nothing
 
             ' Without a feature provider, the licence flags always come from the licence service.
             If m_clsFSProvider IsNot Nothing Then
@@ -325,8 +325,8 @@ Partial Public NotInheritable Class ctrlValidation
                 If m_bIgnoreModuleLicence <> m_clsFSProvider.IgnoreModuleLicenses Then
                     m_bIgnoreModuleLicence = m_clsFSProvider.IgnoreModuleLicenses
                     Call GetOnlineInstrumentInformation()
-                    Call SetEventArgumentUICompBasicConfig(znet_ArgumentsNode_SelectionChange, True)
-                    mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidBasicCon.AgtBasicConfig", mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED, znet_ArgumentsNode_SelectionChange)
+                    Call SetEventArgumentUICompBasicConfig(varEventArgs, True)
+                    mifcAgtUIContainer.SendEventToUIComp("AgtUICompValidBasicCon.AgtBasicConfig", mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED, varEventArgs)
                 End If
 
                 ' When licences are ignored, both modules count as licensed without asking the

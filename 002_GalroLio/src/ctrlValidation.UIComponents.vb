@@ -184,15 +184,15 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
     ''' Order matters here. The caller's arrays are first forwarded to the HTML container, and only
     ''' then replaced by a single help-page event for the user explorer.
     ''' </summary>
-    Private Sub InvokeUICompHTMLDisplay(ByRef events_Renamed As System.Array,
+    Private Sub InvokeUICompHTMLDisplay(ByRef events As System.Array,
                                         ByRef eventparams As System.Array,
                                         ByRef lngContainer As AgtUIFramework.AgtUIContainerTypes)
         Dim strHelpFileLocation As String
 
         'Wkt the UICOmp is in the container 2
-        mifcAgtUIContainer.InvokeUIComp("", events_Renamed, eventparams, AgtUIFramework.AgtUIContainerTypes.eHTML_CONTAINER)
+        mifcAgtUIContainer.InvokeUIComp("", events, eventparams, AgtUIFramework.AgtUIContainerTypes.eHTML_CONTAINER)
 
-        events_Renamed = CreateOneBasedArray(GetType(Integer), 1)
+        events = CreateOneBasedArray(GetType(Integer), 1)
         eventparams = CreateOneBasedArray(GetType(Object), 1)
         Dim arrEventParams(0) As Object
         'Get File Name
@@ -201,7 +201,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
         ' file name appended.
         mclsAppRegistry.GetValue("InstallDirectory", strHelpFileLocation)
         strHelpFileLocation = strHelpFileLocation & "\Configuration\Validation_Context_Help_Page.htm"
-        events_Renamed(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAY_HTML_PAGE
+        events(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAY_HTML_PAGE
         arrEventParams(0) = strHelpFileLocation
         eventparams(1) = CopyArray(arrEventParams)
         lngContainer = AgtUIFramework.AgtUIContainerTypes.eUSER_EXPLORER
@@ -249,16 +249,16 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
     ''' Sends one SAMPLE_INFO_CHANGED event. If no file is open, the parameter copies whatever args
     ''' still holds, here Nothing.
     ''' </summary>
-    Private Sub InvokeUICompBasicConfig(ByRef events_Renamed As System.Array,
+    Private Sub InvokeUICompBasicConfig(ByRef events As System.Array,
                                         ByRef eventparams As System.Array,
                                         ByRef lngContainer As AgtUIFramework.AgtUIContainerTypes)
 
         Dim args() As Object = Nothing
         SetEventArgumentUICompBasicConfig(args)
         'Send the event
-        events_Renamed = CreateOneBasedArray(GetType(Integer), 1)
+        events = CreateOneBasedArray(GetType(Integer), 1)
         eventparams = CreateOneBasedArray(GetType(Object), 1)
-        events_Renamed(1) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
+        events(1) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
         eventparams(1) = CopyArray(args)
 
         lngContainer = AgtUIFramework.AgtUIContainerTypes.eUSER_EXPLORER
@@ -269,12 +269,12 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
     ''' than the current one. Otherwise it gets just the three qualification, test and flag events.
     ''' Event slot n always pairs with eventparams(n).
     ''' </summary>
-    Private Sub InvokeUICompConfig(ByRef events_Renamed As System.Array,
+    Private Sub InvokeUICompConfig(ByRef events As System.Array,
                                    ByRef eventparams As System.Array,
                                    ByRef lngContainer As AgtUIFramework.AgtUIContainerTypes)
         Dim args(4) As Object
         If mlngCurrentFileIDConfig <> mlngCurrentFileID Then
-            events_Renamed = CreateOneBasedArray(GetType(Integer), 4)
+            events = CreateOneBasedArray(GetType(Integer), 4)
             eventparams = CreateOneBasedArray(GetType(Object), 4)
             args(0) = m_ifcDlgMgr 'ClassReference
             args(1) = m_clsDAQ 'ClassReference
@@ -282,18 +282,18 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
             ' mintSelectedInstruNo must be a valid index into marrInstruConn, or this line throws.
             args(3) = marrInstruConn(mintSelectedInstruNo)
             args(4) = m_clsFSProvider
-            events_Renamed(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
+            events(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
             eventparams(1) = CopyArray(args)
             ReDim args(2 - 1)
             args(0) = m_typCurrentQualification
             args(1) = m_typCurrentAssayClass
-            events_Renamed(2) = AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED
+            events(2) = AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED
             eventparams(2) = CopyArray(args)
 
             'Send the current Test
             ReDim args(1 - 1)
             args(0) = GetCurrentTest()
-            events_Renamed(3) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
+            events(3) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
             eventparams(3) = CopyArray(args)
 
             'Send the NewValidation Flag
@@ -314,22 +314,22 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
             End If
             ReDim args(1 - 1)
             args(0) = blnValidFlag
-            events_Renamed(4) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
+            events(4) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
             eventparams(4) = CopyArray(args)
         Else
 
-            events_Renamed = CreateOneBasedArray(GetType(Integer), 3)
+            events = CreateOneBasedArray(GetType(Integer), 3)
             eventparams = CreateOneBasedArray(GetType(Object), 3)
             ReDim args(2 - 1)
             args(0) = m_typCurrentQualification
             args(1) = m_typCurrentAssayClass
-            events_Renamed(1) = AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED
+            events(1) = AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED
             eventparams(1) = CopyArray(args)
 
             'Send the current Test
             ReDim args(1 - 1)
             args(0) = GetCurrentTest()
-            events_Renamed(2) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
+            events(2) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
             eventparams(2) = CopyArray(args)
 
             'Send the NewValidation Flag
@@ -348,7 +348,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
             End If
             ReDim args(1 - 1)
             args(0) = blnValidFlag
-            events_Renamed(3) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
+            events(3) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
             eventparams(3) = CopyArray(args)
         End If
         lngContainer = AgtUIFramework.AgtUIContainerTypes.eUSER_EXPLORER
@@ -358,7 +358,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
     ''' Mirrors InvokeUICompConfig but with no dialog manager, DAQ reference or connection. The
     ''' five-slot DISPLAYMODE layout is kept, with Nothing and 0 in those positions.
     ''' </summary>
-    Private Sub InvokeUICompResult(ByRef events_Renamed As System.Array,
+    Private Sub InvokeUICompResult(ByRef events As System.Array,
                                    ByRef eventparams As System.Array,
                                    ByRef lngContainer As AgtUIFramework.AgtUIContainerTypes)
         Dim args() As Object
@@ -367,9 +367,9 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
         ' Sends four events when the results panel shows another file, and three when it already
         ' shows the current one.
         If mlngCurrentFileIDResults <> mlngCurrentFileID Then
-            events_Renamed = CreateOneBasedArray(GetType(Integer), 4)
+            events = CreateOneBasedArray(GetType(Integer), 4)
             eventparams = CreateOneBasedArray(GetType(Object), 4)
-            events_Renamed(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
+            events(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
 
             ReDim args(4)
             args(0) = Nothing
@@ -379,14 +379,14 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
             args(4) = m_clsFSProvider
             eventparams(1) = CopyArray(args)
 
-            events_Renamed(2) = AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED
+            events(2) = AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED
             ReDim args(2 - 1)
 
             args(0) = m_typCurrentQualification
             args(1) = m_typCurrentAssayClass
             eventparams(2) = CopyArray(args)
 
-            events_Renamed(3) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
+            events(3) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
             ReDim args(1 - 1)
             args(0) = GetCurrentTest()
             eventparams(3) = CopyArray(args)
@@ -407,19 +407,19 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
             End If
             ReDim args(1 - 1)
             args(0) = blnValidFlag
-            events_Renamed(4) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
+            events(4) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
             eventparams(4) = CopyArray(args)
         Else
-            events_Renamed = CreateOneBasedArray(GetType(Integer), 3)
+            events = CreateOneBasedArray(GetType(Integer), 3)
             eventparams = CreateOneBasedArray(GetType(Object), 3)
-            events_Renamed(1) = AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED
+            events(1) = AgtVespucciEventTypes.eUIFW_EVENT_QUALIFICATION_CHANGED
             ReDim args(2 - 1)
             args(0) = m_typCurrentQualification
             args(1) = m_typCurrentAssayClass
             eventparams(1) = CopyArray(args)
 
             'Send the current Test
-            events_Renamed(2) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
+            events(2) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
             ReDim args(1 - 1)
             args(0) = GetCurrentTest()
             eventparams(2) = CopyArray(args)
@@ -439,7 +439,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
             End If
             ReDim args(1 - 1)
             args(0) = blnValidFlag
-            events_Renamed(3) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
+            events(3) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_INFO_CHANGED
             eventparams(3) = CopyArray(args)
         End If
         lngContainer = AgtUIFramework.AgtUIContainerTypes.eUSER_EXPLORER
@@ -447,17 +447,17 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
     End Sub
 
     ''' <summary>
-    ''' When the log panel already shows the current file, events_Renamed and eventparams are
+    ''' When the log panel already shows the current file, events and eventparams are
     ''' returned unchanged from the caller. Only the container is set.
     ''' </summary>
-    Private Sub InvokeUICompValidLog(ByRef events_Renamed As System.Array,
+    Private Sub InvokeUICompValidLog(ByRef events As System.Array,
                                      ByRef eventparams As System.Array,
                                      ByRef lngContainer As AgtUIFramework.AgtUIContainerTypes)
         Dim args() As Object
         If mlngCurrentFileIDLogBook <> mlngCurrentFileID Then
-            events_Renamed = CreateOneBasedArray(GetType(Integer), 1)
+            events = CreateOneBasedArray(GetType(Integer), 1)
             eventparams = CreateOneBasedArray(GetType(Object), 1)
-            events_Renamed(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
+            events(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
             'Access the log
             ReDim args(1 - 1)
             args(0) = mcollOpenFiles.Item(mlngCurrentFileID).DiagDC
@@ -470,7 +470,7 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
     ''' Lists the focused node's children as "display;key" strings for the user explorer. Without
     ''' children a single placeholder entry is sent instead.
     ''' </summary>
-    Private Sub InvokeUICompBasicExplorer(ByRef events_Renamed As System.Array,
+    Private Sub InvokeUICompBasicExplorer(ByRef events As System.Array,
                                           ByRef eventparams As System.Array,
                                           ByRef lngContainer As AgtUIFramework.AgtUIContainerTypes)
 
@@ -510,9 +510,9 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
 
         args(0) = vntArgsUserExplorer
 
-        events_Renamed = CreateOneBasedArray(GetType(Integer), 1)
+        events = CreateOneBasedArray(GetType(Integer), 1)
         eventparams = CreateOneBasedArray(GetType(Object), 1)
-        events_Renamed(1) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
+        events(1) = AgtVespucciEventTypes.eUIFW_EVENT_SAMPLE_CHANGED
         'Navigate to
         eventparams(1) = CopyArray(args)
         lngContainer = AgtUIFramework.AgtUIContainerTypes.eUSER_EXPLORER

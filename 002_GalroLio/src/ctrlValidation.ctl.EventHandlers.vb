@@ -290,7 +290,7 @@ Partial Public NotInheritable Class ctrlValidation
     End Function
 
 
-    Private Sub treValidationContext_AfterCollapse1(ByVal sender As Object, ByVal e As NodeEventArgs) Handles treValidationContext.AfterCollapse
+    Private Sub treValidationContext_AfterCollapse(ByVal sender As Object, ByVal e As NodeEventArgs) Handles treValidationContext.AfterCollapse
         Dim pNode As TreeListNode
         pNode = e.Node
         If pNode Is Nothing Then
@@ -333,7 +333,7 @@ Partial Public NotInheritable Class ctrlValidation
 
     End Sub
 
-    Private Sub treValidationContext_MouseUp1(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles treValidationContext.MouseUp
+    Private Sub treValidationContext_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles treValidationContext.MouseUp
 
 
         ' Maps WinForms button flags to VB6 values, for example Right (&H200000) \ &H100000 = 2,
@@ -478,10 +478,10 @@ Partial Public NotInheritable Class ctrlValidation
         ' HKCR\Component Categories\{32DD1BEB-1B37-101A-953F-08002B2B6B49}
 
         subRegKey = regkey.CreateSubKey("TypeLib")
-        Dim strGuid As Guid
+        Dim typeLibGuid As Guid
         ' Points the control at the type library generated for its assembly.
-        strGuid = System.Runtime.InteropServices.Marshal.GetTypeLibGuidForAssembly(t.Assembly)
-        subRegKey.SetValue("", strGuid.ToString("B"))
+        typeLibGuid = System.Runtime.InteropServices.Marshal.GetTypeLibGuidForAssembly(t.Assembly)
+        subRegKey.SetValue("", typeLibGuid.ToString("B"))
 
         'Optional - but a good idea anyway: create the Version entry
         subRegKey = regkey.CreateSubKey("Version")

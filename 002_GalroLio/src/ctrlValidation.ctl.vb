@@ -390,18 +390,18 @@ Partial Public Class ctrlValidation
         Dim reporter As CReporting
         Dim olerep As Interop.AgtReportManager.CAgtReportManager
 
-        Dim l_hostIntervalInfo As CValidFileInfo = Nothing
+        Dim objFileInfo As CValidFileInfo = Nothing
         ' File IDs start at 1, so 0 or less means no file is selected.
         If mlngCurrentFileID > 0 Then
-            l_hostIntervalInfo = mcollOpenFiles(mlngCurrentFileID)
+            objFileInfo = mcollOpenFiles(mlngCurrentFileID)
         End If
-        If l_hostIntervalInfo Is Nothing Then
+        If objFileInfo Is Nothing Then
             MessageBox.Show("File not selected for printing.", "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Exit Sub
         End If
 
         reporter = New CReporting
-        reporter.Init(l_hostIntervalInfo, treValidationContext, mifcAgtUIContainer, mifcAppContext, mifcAgtUIFWInteraction)
+        reporter.Init(objFileInfo, treValidationContext, mifcAgtUIContainer, mifcAppContext, mifcAgtUIFWInteraction)
 
         olerep = New Interop.AgtReportManager.CAgtReportManagerClass()
 
@@ -419,14 +419,14 @@ Partial Public Class ctrlValidation
 
     Private Sub SavePreviewInformation()
 
-        Dim l_hostIntervalInfo As CValidFileInfo = Nothing
+        Dim objFileInfo As CValidFileInfo = Nothing
 
 
         If mlngCurrentFileID > 0 Then
-            l_hostIntervalInfo = mcollOpenFiles(mlngCurrentFileID)
+            objFileInfo = mcollOpenFiles(mlngCurrentFileID)
         End If
 
-        If l_hostIntervalInfo Is Nothing Then
+        If objFileInfo Is Nothing Then
             Codesite.TraceError("No current file selected for save")
             Exit Sub
         End If
@@ -434,7 +434,7 @@ Partial Public Class ctrlValidation
 
         ' The preview is rebuilt from the current tree and stored on the file's DiagDC. It is not
         ' saved to disk here.
-        l_hostIntervalInfo.DiagDC.Preview = GetValidationPreview(l_hostIntervalInfo, m_strXMLValidationPreview, treValidationContext, _
+        objFileInfo.DiagDC.Preview = GetValidationPreview(objFileInfo, m_strXMLValidationPreview, treValidationContext, _
                                                                  mifcAppContext.IsSecureMode, m_strDefaultInstrumentName)
 
     End Sub
