@@ -482,7 +482,7 @@ Partial Public NotInheritable Class CtrlDataContext
     End Sub
 
     'Close the file related to the node, remove node from the datacontext, update UI
-    Private Sub ProcessCloseFile(ByRef fileNode As DevExpress.XtraTreeList.Nodes.TreeListNode, Optional ByVal removeNodeFromTree As Boolean = True) 'TFS#3040
+    Private Sub ProcessCloseFile(ByRef fileNode As DevExpress.XtraTreeList.Nodes.TreeListNode, Optional ByVal removeNodeFromTree As Boolean = True)
 
         Using waitCursor As New Hourglass(Me)
 
@@ -534,7 +534,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 fileAssay.AgtVespucciDC.Close()
 
                 If (removeNodeFromTree = True) Then
-                    Me.RemoveTreeNode(fileNode) 'TFS#3040
+                    Me.RemoveTreeNode(fileNode)
                 End If
 
             End Using 'ltLock
@@ -672,7 +672,6 @@ Partial Public NotInheritable Class CtrlDataContext
                 If (Not info.Node Is Nothing) AndAlso (info.Node IsNot dataContextTreeRootNode) Then
                     DataContextTree.FocusedNode = info.Node
 
-                    'TFS#2910 & TFS#3040
                     If (info.Node Is DataContextTree.FocusedNode) Then
                         ' This passes the node to the BandOpen and ToolClick handlers.
                         contextMenuBar.Tag = info.Node

@@ -302,7 +302,7 @@ Partial Public NotInheritable Class CtrlDataContext
             Return True
         End If
 
-        'JIRA DX-21: Do not log user action if not performed by the user
+        'Do not log user action if not performed by the user
         Dim outArgs() As Object = Nothing
         Dim bOK As Boolean = True
         Dim bSaveDC As Boolean
@@ -520,7 +520,7 @@ Partial Public NotInheritable Class CtrlDataContext
                             Exit Function
                         End If
 
-                        'JIRA DX-799: Admin cannot save changes in readonly file
+                        'Admin cannot save changes in readonly file
                         ' In super secure mode, nothing can go in the existing file
                         If (appContext.IsSecureMode = False) Then
                             ' Temporary patch to fix a lab problem
