@@ -124,7 +124,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
                     CreateTreeView(clsAssay, strFileName, Not blnSilentMode)
 
-                    appContext.UIFWInteraction.Menu.Enable(22) = dataContextTreeRootNode.Nodes.Count > 0
+                    appContext.UIFWInteraction.Menu.Enable(TALLALOR_UI_FW_MENU_WINDOWS) = dataContextTreeRootNode.Nodes.Count > 0
 
                     'Add this file to the "Recent Files" list
                     AddToRecentFileList(37, "RecentFile", 10, strFileName, Not blnSilentMode)
@@ -418,35 +418,35 @@ Partial Public NotInheritable Class CtrlDataContext
 
                 End If
 
-                .Enable(11) = blnEnable
-                .Enable(54) = blnEnable
-                .Enable(72) = blnEnable
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_EXPORT) = blnEnable
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_EXPORTTODB) = blnEnable
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVESELECTEDSAMPLE) = blnEnable
 
-                .Enable(15) = blnEnable
-                .Enable(10) = blnEnable
-                .Enable(29) = blnEnable
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_CLOSE) = blnEnable
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVEAS) = blnEnable
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_PRINT) = blnEnable
 
                 ' Items 9 and 78 also need unsaved changes. With an experiment file that has
                 ' no edits they stay disabled.
-                .Enable(9) = blnEnable And strResult
-                .Enable(78) = blnEnable And strResult
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVE) = blnEnable And strResult
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE) = blnEnable And strResult
             Else
-                .Enable(11) = False
-                .Enable(54) = False
-                .Enable(72) = False
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_EXPORT) = False
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_EXPORTTODB) = False
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVESELECTEDSAMPLE) = False
 
-                .Enable(15) = False
-                .Enable(10) = False
-                .Enable(29) = False
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_CLOSE) = False
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVEAS) = False
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_PRINT) = False
 
-                .Enable(9) = False
-                .Enable(78) = False
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVE) = False
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE) = False
 
             End If
 
             ' Item 50 needs at least one open file and no run in progress at all, whichever
             ' file is selected.
-            .Enable(50) = dataContextTreeRootNode.Nodes.Count > 0 And mcollRunningFiles.Count = 0
+            .Enable(TALLALOR_UI_FW_MENU_ITEM_CLOSEALL) = dataContextTreeRootNode.Nodes.Count > 0 And mcollRunningFiles.Count = 0
 
         End With
 
@@ -674,7 +674,7 @@ Partial Public NotInheritable Class CtrlDataContext
     Private Sub UpdateMenuItemsWRTUserRole()
 
         ' Visibility only. Enabling item 54 is handled in UpdateFileBand.
-        appContext.UIFWInteraction.Menu.Visible(54) = dataFeature.CanExportToDB
+        appContext.UIFWInteraction.Menu.Visible(TALLALOR_UI_FW_MENU_ITEM_EXPORTTODB) = dataFeature.CanExportToDB
 
     End Sub
 

@@ -72,13 +72,13 @@ Partial Public NotInheritable Class CtrlDataContext
         ' args(0) is the menu item id. For 13001, args(1) holds the file name passed to OpenFile.
         menuItemId = CInt(args(0))
         Select Case menuItemId
-            Case 8
+            Case TALLALOR_UI_FW_MENU_ITEM_OPEN
                 Me.ProcessOpenFile()
-            Case 9
+            Case TALLALOR_UI_FW_MENU_ITEM_SAVE
                 Me.PromptForSaveOfCurrentUIComp("", False, False, False)
-            Case 10
+            Case TALLALOR_UI_FW_MENU_ITEM_SAVEAS
                 Me.PromptForSaveOfCurrentUIComp("", False, True, False)
-            Case 72
+            Case TALLALOR_UI_FW_MENU_ITEM_SAVESELECTEDSAMPLE
                 ' The save prompt is needed only in secure mode. Outside it, saving the selected
                 ' sample goes ahead with pending changes untouched.
                 If appContext.IsSecureMode AndAlso Not Me.PromptForSaveOfCurrentUIComp("", False, False, False) Then
@@ -86,7 +86,7 @@ Partial Public NotInheritable Class CtrlDataContext
                     Return
                 End If
                 Me.ProcessSaveSelectedSample(Me.CurrentFileName)
-            Case 15
+            Case TALLALOR_UI_FW_MENU_ITEM_CLOSE
                 ' A file that is still acquiring is not closed, and no message is shown.
                 If Not mcollRunningFiles.ContainsKey(Me.CurrentFileName) Then
                     If Not Me.PromptForSaveOfCurrentUIComp("", True, False, True) Then
@@ -95,11 +95,11 @@ Partial Public NotInheritable Class CtrlDataContext
                     End If
                     Me.ProcessCloseFile(Me.CurrentFileNode, True)
                 End If
-            Case 13001
+            Case TALLALOR_UI_FW_MENU_ITEM_ASSAYFILE
                 Me.OpenFile(CStr(args(1)), False, -1, Nothing, False)
-            Case 50
+            Case TALLALOR_UI_FW_MENU_ITEM_CLOSEALL
                 Me.ProcessCloseAllFiles()
-            Case 49
+            Case TALLALOR_UI_FW_MENU_ITEM_IMPORT
                 ' Import, like the database export below, asks for pending changes only in secure
                 ' mode.
                 If appContext.IsSecureMode AndAlso Not Me.PromptForSaveOfCurrentUIComp("", False, False, False) Then
@@ -107,9 +107,9 @@ Partial Public NotInheritable Class CtrlDataContext
                     Return
                 End If
                 Me.ProcessImport(FileTypeConstants.FILE_TYPE_MINIGEL)
-            Case 12
+            Case TALLALOR_UI_FW_MENU_ITEM_PAGESETUP
                 Me.LaunchPageSetupDialog()
-            Case 29
+            Case TALLALOR_UI_FW_MENU_ITEM_PRINT
                 If Not Me.PromptForSaveOfCurrentUIComp("", True, False, False) Then
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
@@ -121,7 +121,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 printTransaction.Rollback(Nothing)
                 Me.LaunchPrintDialog(Me.CurrentFileNode)
                 Me.BeginTransaction(CType(Me.CurrentAssay, IAgtVespucciDC), printTransaction)
-            Case 11
+            Case TALLALOR_UI_FW_MENU_ITEM_EXPORT
                 If Not Me.PromptForSaveOfCurrentUIComp("", True, False, False) Then
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
@@ -132,7 +132,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 exportTransaction.Rollback(Nothing)
                 Me.LaunchExportDialog()
                 Me.BeginTransaction(CType(Me.CurrentAssay, IAgtVespucciDC), exportTransaction)
-            Case 54
+            Case TALLALOR_UI_FW_MENU_ITEM_EXPORTTODB
                 If appContext.IsSecureMode AndAlso Not Me.PromptForSaveOfCurrentUIComp("", False, False, False) Then
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
@@ -142,34 +142,34 @@ Partial Public NotInheritable Class CtrlDataContext
             ' Short. The framework update is sent even when OnTabSwitch returns early because the
             ' tab is already current. 451 and 455 both lead to tab 3, and 452 and 454 both lead to
             ' tab 4.
-            Case 451
+            Case TALLALOR_CONTEXT_MENU_ITEM_HISTOGRAM
                 Me.OnTabSwitch(3)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(3)
                 uiFramework.Update(3, updateArgs)
-            Case 452
+            Case TALLALOR_CONTEXT_MENU_ITEM_DOTPLOT
                 Me.OnTabSwitch(4)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(4)
                 uiFramework.Update(3, updateArgs)
-            Case 453
+            Case TALLALOR_CONTEXT_MENU_ITEM_RAWDATA
                 Me.OnTabSwitch(7)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(7)
                 uiFramework.Update(3, updateArgs)
-            Case 454
+            Case TALLALOR_CONTEXT_MENU_ITEM_ELECTROPHEROGRAM
                 Me.OnTabSwitch(4)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(4)
                 uiFramework.Update(3, updateArgs)
-            Case 455
+            Case TALLALOR_CONTEXT_MENU_ITEM_GEL
                 Me.OnTabSwitch(3)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(3)
                 uiFramework.Update(3, updateArgs)
-            Case 78
+            Case TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE
                 Me.ProcessUndoSave()
-            Case 79
+            Case TALLALOR_UI_FW_MENU_ITEM_APPROVE_WF
                 ' Signing always requires pending changes to be saved or reverted first.
                 ' Cancelling aborts with the standard message.
                 If Not Me.PromptForSaveOfCurrentUIComp("", False, False, False) Then
@@ -177,19 +177,19 @@ Partial Public NotInheritable Class CtrlDataContext
                     Return
                 End If
                 Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.WF_ESIG_APPROVE)
-            Case 80
+            Case TALLALOR_UI_FW_MENU_ITEM_REJECT_WF
                 If Not Me.PromptForSaveOfCurrentUIComp("", False, False, False) Then
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
                 End If
                 Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.WF_ESIG_REJECT)
-            Case 81
+            Case TALLALOR_UI_FW_MENU_ITEM_REVOKE_WF
                 If Not Me.PromptForSaveOfCurrentUIComp("", False, False, False) Then
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                     Return
                 End If
                 Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.WF_ESIG_REVOKE)
-            Case 459
+            Case TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES
                 Me.OnTabSwitch(0)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(0)
@@ -200,19 +200,19 @@ Partial Public NotInheritable Class CtrlDataContext
         ' Save and undo-save are shown but start disabled. Item 10 is hidden in secure mode, and
         ' import is shown only when the feature allows biosizing imports.
         With appContext.UIFWInteraction.Menu
-            .Visible(8) = True
-            .Visible(15) = True
-            .Visible(50) = True
-            .Visible(9) = True
-            .Visible(78) = True
-            .Enable(9) = False
-            .Enable(78) = False
-            .Visible(10) = Not appContext.IsSecureMode
-            .Visible(72) = True
-            .Visible(49) = Me.dataFeature.CanSeeImportBiosizingFiles()
-            .Visible(11) = True
-            .Visible(12) = True
-            .Visible(29) = True
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_OPEN) = True
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_CLOSE) = True
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_CLOSEALL) = True
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_SAVE) = True
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE) = True
+            .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVE) = False
+            .Enable(TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE) = False
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_SAVEAS) = Not appContext.IsSecureMode
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_SAVESELECTEDSAMPLE) = True
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_IMPORT) = Me.dataFeature.CanSeeImportBiosizingFiles()
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_EXPORT) = True
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_PAGESETUP) = True
+            .Visible(TALLALOR_UI_FW_MENU_ITEM_PRINT) = True
         End With
     End Sub
 

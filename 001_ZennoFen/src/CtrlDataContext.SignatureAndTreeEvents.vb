@@ -142,7 +142,7 @@ Partial Public NotInheritable Class CtrlDataContext
         If Not appContext.IsSecureMode Then Return
         Dim selectedAssay As Assay = CurrentAssay
         If selectedAssay Is Nothing Then Return
-        If intBandID = 82 Then
+        If intBandID = TALLALOR_UI_FW_MENU_WORKFLOW Then
             Dim bCanApprove As Boolean = True
             Dim bNotRunning As Boolean
             ' Approval needs every sample that finished acquisition, other than ones named Ladder,
@@ -158,9 +158,9 @@ Partial Public NotInheritable Class CtrlDataContext
             ' While the current file is running, approve, reject and revoke are all disabled.
             bNotRunning = Not mcollRunningFiles.ContainsKey(CurrentFileName)
             With appContext.UIFWInteraction.Menu
-                .Enable(79) = m_clsUIFWFeature.CanApproveWFL() And bCanApprove And bNotRunning
-                .Enable(80) = m_clsUIFWFeature.CanRejectWFL() And bNotRunning
-                .Enable(81) = m_clsUIFWFeature.CanRevokeWFL() And bNotRunning
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_APPROVE_WF) = m_clsUIFWFeature.CanApproveWFL() And bCanApprove And bNotRunning
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_REJECT_WF) = m_clsUIFWFeature.CanRejectWFL() And bNotRunning
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_REVOKE_WF) = m_clsUIFWFeature.CanRevokeWFL() And bNotRunning
             End With
         End If
     End Sub

@@ -132,7 +132,7 @@ Partial Public Class CtrlDataContext
             Call DataContextTree_SelectionChanged(DataContextTree, New System.EventArgs)
             ' dataContextTreeRootNode must be set before Enter runs; the menu item is enabled only
             ' when at least one file is listed under it.
-            appContext.UIFWInteraction.Menu.Enable(22) = dataContextTreeRootNode.Nodes.Count > 0
+            appContext.UIFWInteraction.Menu.Enable(TALLALOR_UI_FW_MENU_WINDOWS) = dataContextTreeRootNode.Nodes.Count > 0
 
 
         Catch ex As Exception
