@@ -334,17 +334,17 @@ Partial Public NotInheritable Class CtrlDataContext
 
     Private Sub UpdateContextToolBarInUIFramework()
 
-        Const MAIN_MENU_ID_EXPORT_RAW_TO_TEXT As Integer = 459
+        Const MAIN_MENU_ID_VIEW_METHOD_PROPERTIES As Integer = 459
 
-        Const MAIN_MENU_ID_EXPORT_RESULTS_TO_TEXT As Integer = 454
+        Const MAIN_MENU_ID_VIEW_ELECTROPHEROGRAM As Integer = 454
 
-        Const MAIN_MENU_ID_EXPORT_RESULTS_TO_DB As Integer = 455
+        Const MAIN_MENU_ID_VIEW_GEL As Integer = 455
 
-        Const MAIN_MENU_ID_EXPORT_GEL_TO_TIFF As Integer = 453
+        Const MAIN_MENU_ID_VIEW_RAW_DATA As Integer = 453
 
-        Const MAIN_MENU_ID_EXPORT_HISTO_NTI As Integer = 452
+        Const MAIN_MENU_ID_VIEW_DOTPLOT As Integer = 452
 
-        Const MAIN_MENU_ID_EXPORT_HISTO_TO_TEXT As Integer = 451
+        Const MAIN_MENU_ID_VIEW_HISTOGRAM As Integer = 451
 
         Dim assayControlType As Boolean
 
@@ -352,33 +352,33 @@ Partial Public NotInheritable Class CtrlDataContext
 
         With appContext.UIFWInteraction.Menu
 
-            ' With the root focused, all six export items are hidden. Otherwise gel-to-TIFF
+            ' With the root focused, all six view items are hidden. Otherwise raw data
             ' visibility is left to UpdateFeaturesWRTUserRole.
             If DataContextTree.FocusedNode Is dataContextTreeRootNode Then
-                .Visible(MAIN_MENU_ID_EXPORT_RESULTS_TO_TEXT) = False
-                .Visible(MAIN_MENU_ID_EXPORT_RESULTS_TO_DB) = False
-                .Visible(MAIN_MENU_ID_EXPORT_HISTO_TO_TEXT) = False
-                .Visible(MAIN_MENU_ID_EXPORT_HISTO_NTI) = False
-                .Visible(MAIN_MENU_ID_EXPORT_GEL_TO_TIFF) = False
-                .Visible(MAIN_MENU_ID_EXPORT_RAW_TO_TEXT) = False
+                .Visible(MAIN_MENU_ID_VIEW_ELECTROPHEROGRAM) = False
+                .Visible(MAIN_MENU_ID_VIEW_GEL) = False
+                .Visible(MAIN_MENU_ID_VIEW_HISTOGRAM) = False
+                .Visible(MAIN_MENU_ID_VIEW_DOTPLOT) = False
+                .Visible(MAIN_MENU_ID_VIEW_RAW_DATA) = False
+                .Visible(MAIN_MENU_ID_VIEW_METHOD_PROPERTIES) = False
 
             Else
                 assayControlType = (CurrentType = Interop.AgtDataContainer.TypeConstants.TYPE_CA)
-                .Visible(MAIN_MENU_ID_EXPORT_RESULTS_TO_TEXT) = Not assayControlType
-                .Visible(MAIN_MENU_ID_EXPORT_RESULTS_TO_DB) = Not assayControlType
-                .Visible(MAIN_MENU_ID_EXPORT_HISTO_TO_TEXT) = assayControlType
-                .Visible(MAIN_MENU_ID_EXPORT_HISTO_NTI) = assayControlType
-                ' Raw-to-text export is shown only in secure mode.
-                .Visible(MAIN_MENU_ID_EXPORT_RAW_TO_TEXT) = appContext.IsSecureMode
+                .Visible(MAIN_MENU_ID_VIEW_ELECTROPHEROGRAM) = Not assayControlType
+                .Visible(MAIN_MENU_ID_VIEW_GEL) = Not assayControlType
+                .Visible(MAIN_MENU_ID_VIEW_HISTOGRAM) = assayControlType
+                .Visible(MAIN_MENU_ID_VIEW_DOTPLOT) = assayControlType
+                ' Method properties is shown only in secure mode.
+                .Visible(MAIN_MENU_ID_VIEW_METHOD_PROPERTIES) = appContext.IsSecureMode
 
                 ' All six items are unchecked first so that at most one stays checked.
                 ' ProgIdToMenuId returning 0 means no item matches the current tab.
-                .Checked(MAIN_MENU_ID_EXPORT_RAW_TO_TEXT) = False
-                .Checked(MAIN_MENU_ID_EXPORT_RESULTS_TO_TEXT) = False
-                .Checked(MAIN_MENU_ID_EXPORT_RESULTS_TO_DB) = False
-                .Checked(MAIN_MENU_ID_EXPORT_HISTO_TO_TEXT) = False
-                .Checked(MAIN_MENU_ID_EXPORT_HISTO_NTI) = False
-                .Checked(MAIN_MENU_ID_EXPORT_GEL_TO_TIFF) = False
+                .Checked(MAIN_MENU_ID_VIEW_METHOD_PROPERTIES) = False
+                .Checked(MAIN_MENU_ID_VIEW_ELECTROPHEROGRAM) = False
+                .Checked(MAIN_MENU_ID_VIEW_GEL) = False
+                .Checked(MAIN_MENU_ID_VIEW_HISTOGRAM) = False
+                .Checked(MAIN_MENU_ID_VIEW_DOTPLOT) = False
+                .Checked(MAIN_MENU_ID_VIEW_RAW_DATA) = False
 
                 tempMenuItemId = ProgIdToMenuId(currentProgId)
 
@@ -732,12 +732,12 @@ Partial Public NotInheritable Class CtrlDataContext
         If dataFeature.CanSeeAssayPropertiesTab Then
             vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(1)
             uiFramework.Update(6, vntEnable)
-            appContext.UIFWInteraction.Menu.Visible(459) = appContext.IsSecureMode
+            appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = appContext.IsSecureMode
 
         Else
             vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(1)
             uiFramework.Update(4, vntEnable)
-            appContext.UIFWInteraction.Menu.Visible(459) = False
+            appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = False
 
             ' When the assay properties tab is hidden while it is showing, the view moves to
             ' tab 2, the chip summary.
@@ -752,7 +752,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
             Case Interop.AgtDataContainer.TypeConstants.TYPE_CA
 
-                appContext.UIFWInteraction.Menu.Visible(453) = rawDataToggle
+                appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_RAWDATA) = rawDataToggle
 
                 'Results Flagging tab
                 vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(5)
@@ -778,7 +778,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(8)
                 uiFramework.Update(recorderTabGroup, vntEnable)
 
-                appContext.UIFWInteraction.Menu.Visible(453) = False
+                appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_RAWDATA) = False
 
         End Select
 
