@@ -696,47 +696,47 @@ Partial Public NotInheritable Class CtrlDataContext
         ' allows the tab and the current file is an experiment file, and 4 otherwise.
         If dataFeature.CanSeeRawDataTab Then
             rawDataToggle = tempFileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA
-            rawDataTabGroup = 4
+            rawDataTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB
             If rawDataToggle Then
-                rawDataTabGroup = 6
+                rawDataTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_SHOW_TAB
             End If
         Else
             rawDataToggle = False
-            rawDataTabGroup = 4
+            rawDataTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB
         End If
 
         Dim recorderTabGroup As Integer
         If dataFeature.CanSeeRecorderTab Then
             recorderToggle = tempFileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA
-            recorderTabGroup = 4
+            recorderTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB
             If recorderToggle Then
-                recorderTabGroup = 6
+                recorderTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_SHOW_TAB
             End If
         Else
             recorderToggle = False
-            recorderTabGroup = 4
+            recorderTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB
         End If
 
         Dim resultFlaggingTabGroup As Integer
         If dataFeature.CanSeeResultFlaggingTab Then
             resultFlaggingToggle = tempFileType = Interop.AgtDataContainer.FileTypeConstants.FILE_TYPE_DATA
-            resultFlaggingTabGroup = 4
+            resultFlaggingTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB
             If resultFlaggingToggle Then
-                resultFlaggingTabGroup = 6
+                resultFlaggingTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_SHOW_TAB
             End If
         Else
             resultFlaggingToggle = False
-            resultFlaggingTabGroup = 4
+            resultFlaggingTabGroup = ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB
         End If
 
         If dataFeature.CanSeeAssayPropertiesTab Then
             vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(1)
-            uiFramework.Update(6, vntEnable)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SHOW_TAB, vntEnable)
             appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = appContext.IsSecureMode
 
         Else
             vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(1)
-            uiFramework.Update(4, vntEnable)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, vntEnable)
             appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = False
 
             ' When the assay properties tab is hidden while it is showing, the view moves to
@@ -758,7 +758,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(5)
                 ' For comparisons the Results Flagging tab always goes to group 4, whatever
                 ' the role allows.
-                uiFramework.Update(4, vntEnable)
+                uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, vntEnable)
 
                 'Raw Data tab
                 vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(7)

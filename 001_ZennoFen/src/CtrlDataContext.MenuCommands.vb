@@ -146,27 +146,27 @@ Partial Public NotInheritable Class CtrlDataContext
                 Me.OnTabSwitch(3)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(3)
-                uiFramework.Update(3, updateArgs)
+                uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_CONTEXT_MENU_ITEM_DOTPLOT
                 Me.OnTabSwitch(4)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(4)
-                uiFramework.Update(3, updateArgs)
+                uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_CONTEXT_MENU_ITEM_RAWDATA
                 Me.OnTabSwitch(7)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(7)
-                uiFramework.Update(3, updateArgs)
+                uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_CONTEXT_MENU_ITEM_ELECTROPHEROGRAM
                 Me.OnTabSwitch(4)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(4)
-                uiFramework.Update(3, updateArgs)
+                uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_CONTEXT_MENU_ITEM_GEL
                 Me.OnTabSwitch(3)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(3)
-                uiFramework.Update(3, updateArgs)
+                uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE
                 Me.ProcessUndoSave()
             Case TALLALOR_UI_FW_MENU_ITEM_APPROVE_WF
@@ -193,7 +193,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 Me.OnTabSwitch(0)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
                 updateArgs(0) = CShort(0)
-                uiFramework.Update(3, updateArgs)
+                uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
         End Select
     End Sub
     Private Sub InitializeMenuForContext()

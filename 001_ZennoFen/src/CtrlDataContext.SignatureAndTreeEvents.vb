@@ -407,25 +407,25 @@ Partial Public NotInheritable Class CtrlDataContext
         Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
         If CurrentType = TypeConstants.TYPE_CA Then
             updateArgs(0) = DATA_CONTEXT_TAB_CAPTION_CELL
-            uiFramework.Update(2, updateArgs)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_TAB_CAPTION, updateArgs)
             updateArgs(0) = CShort(5)
-            uiFramework.Update(4, updateArgs)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, updateArgs)
         Else
             updateArgs(0) = DATA_CONTEXT_TAB_CAPTION_MOLECULAR
-            uiFramework.Update(2, updateArgs)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_TAB_CAPTION, updateArgs)
             updateArgs(0) = CShort(7)
-            uiFramework.Update(4, updateArgs)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, updateArgs)
         End If
         If Not appContext.IsSecureMode Then
             updateArgs(0) = CShort(0)
-            uiFramework.Update(4, updateArgs)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, updateArgs)
         End If
         If CurrentFileType = FileTypeConstants.FILE_TYPE_DATA Then
             updateArgs(0) = CShort(6)
-            uiFramework.Update(6, updateArgs)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SHOW_TAB, updateArgs)
         Else
             updateArgs(0) = CShort(6)
-            uiFramework.Update(4, updateArgs)
+            uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, updateArgs)
         End If
         UpdateFeaturesWRTUserRole()
     End Sub

@@ -415,7 +415,7 @@ Partial Public Class CtrlDataContext
                         ' The tab id goes to the framework as a Short in a one-element Object
                         ' array.
                         modeArgs(0) = CShort(DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM)
-                        uiFramework.Update(3, modeArgs)
+                        uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, modeArgs)
 
                     End Using
 
