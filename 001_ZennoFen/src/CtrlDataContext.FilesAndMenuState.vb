@@ -283,44 +283,44 @@ Partial Public NotInheritable Class CtrlDataContext
         ' type, 5 exists only for acquisition folders and 7 only for comparisons. An unmatched
         ' id returns "".
         Select Case lngTabId
-            Case 1
+            Case DATA_CONTEXT_TAB_ASSAY_PROPERTIES
                 strProgId = "agtuicompassayprop.agtassayproperties"
 
-            Case 2
+            Case DATA_CONTEXT_TAB_CHIP_SUMMARY
                 strProgId = "agtuicompchipsummary.agtchipsummary"
 
-            Case 0
+            Case DATA_CONTEXT_TAB_METHOD_PROPERTIES
                 strProgId = "AgtUICompMethodProps.MethodPropsCtr"
 
-            Case 6
+            Case DATA_CONTEXT_TAB_LOGBOOK
                 strProgId = "agtuicomplogbook.agtlogbook"
 
-            Case 8
+            Case DATA_CONTEXT_TAB_RECORDER
                 strProgId = "AgtUICompRecorder.AgtRecorder"
 
             Case Else
                 If CurrentType = Interop.AgtDataContainer.TypeConstants.TYPE_MO Then
                     Select Case lngTabId
-                        Case 3
+                        Case DATA_CONTEXT_TAB_MOL_GEL
                             strProgId = "agtuicompgelcontrol.agtuicompgel"
 
-                        Case 4
+                        Case DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM
                             strProgId = "agtuicompelectropherogram.agtuicompepg"
 
-                        Case 5
+                        Case DATA_CONTEXT_TAB_MOL_RFUI
                             strProgId = "agtuicomprfui.agtrfui"
 
                     End Select
 
                 ElseIf CurrentType = Interop.AgtDataContainer.TypeConstants.TYPE_CA Then
                     Select Case lngTabId
-                        Case 3
+                        Case DATA_CONTEXT_TAB_CEL_HISTOGRAM
                             strProgId = "agtuicomphistogram.agthistogram"
 
-                        Case 4
+                        Case DATA_CONTEXT_TAB_CEL_DOTPLOT
                             strProgId = "agtuicompdotplot.agtdotplot"
 
-                        Case 7
+                        Case DATA_CONTEXT_TAB_RAW_DATA
                             strProgId = "agtuicomprawdata.agtrawdata"
 
                     End Select
@@ -730,12 +730,12 @@ Partial Public NotInheritable Class CtrlDataContext
         End If
 
         If dataFeature.CanSeeAssayPropertiesTab Then
-            vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(1)
+            vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = DATA_CONTEXT_TAB_ASSAY_PROPERTIES
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SHOW_TAB, vntEnable)
             appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = appContext.IsSecureMode
 
         Else
-            vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(1)
+            vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = DATA_CONTEXT_TAB_ASSAY_PROPERTIES
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, vntEnable)
             appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES) = False
 
@@ -743,7 +743,7 @@ Partial Public NotInheritable Class CtrlDataContext
             ' tab 2, the chip summary.
             If (currentProgId = "agtuicompassayprop.agtassayproperties") Then
 
-                OnTabSwitch(2)
+                OnTabSwitch(DATA_CONTEXT_TAB_CHIP_SUMMARY)
 
             End If
         End If
@@ -761,21 +761,21 @@ Partial Public NotInheritable Class CtrlDataContext
                 uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, vntEnable)
 
                 'Raw Data tab
-                vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(7)
+                vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = DATA_CONTEXT_TAB_RAW_DATA
                 uiFramework.Update(rawDataTabGroup, vntEnable)
 
                 'Recorder tab
-                vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(8)
+                vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = DATA_CONTEXT_TAB_RECORDER
                 uiFramework.Update(recorderTabGroup, vntEnable)
 
             Case Interop.AgtDataContainer.TypeConstants.TYPE_MO
 
                 'Results Flagging tab
-                vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(5)
+                vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = DATA_CONTEXT_TAB_MOL_RFUI
                 uiFramework.Update(resultFlaggingTabGroup, vntEnable)
 
                 'Recorder tab
-                vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = CShort(8)
+                vntEnable(UIFW_UPDATE_GROUP_STATE_INDEX) = DATA_CONTEXT_TAB_RECORDER
                 uiFramework.Update(recorderTabGroup, vntEnable)
 
                 appContext.UIFWInteraction.Menu.Visible(TALLALOR_CONTEXT_MENU_ITEM_RAWDATA) = False

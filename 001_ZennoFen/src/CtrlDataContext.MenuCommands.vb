@@ -143,29 +143,29 @@ Partial Public NotInheritable Class CtrlDataContext
             ' tab is already current. 451 and 455 both lead to tab 3, and 452 and 454 both lead to
             ' tab 4.
             Case TALLALOR_CONTEXT_MENU_ITEM_HISTOGRAM
-                Me.OnTabSwitch(3)
+                Me.OnTabSwitch(DATA_CONTEXT_TAB_CEL_HISTOGRAM)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
-                updateArgs(0) = CShort(3)
+                updateArgs(0) = DATA_CONTEXT_TAB_CEL_HISTOGRAM
                 uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_CONTEXT_MENU_ITEM_DOTPLOT
-                Me.OnTabSwitch(4)
+                Me.OnTabSwitch(DATA_CONTEXT_TAB_CEL_DOTPLOT)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
-                updateArgs(0) = CShort(4)
+                updateArgs(0) = DATA_CONTEXT_TAB_CEL_DOTPLOT
                 uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_CONTEXT_MENU_ITEM_RAWDATA
-                Me.OnTabSwitch(7)
+                Me.OnTabSwitch(DATA_CONTEXT_TAB_RAW_DATA)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
-                updateArgs(0) = CShort(7)
+                updateArgs(0) = DATA_CONTEXT_TAB_RAW_DATA
                 uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_CONTEXT_MENU_ITEM_ELECTROPHEROGRAM
-                Me.OnTabSwitch(4)
+                Me.OnTabSwitch(DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
-                updateArgs(0) = CShort(4)
+                updateArgs(0) = DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM
                 uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_CONTEXT_MENU_ITEM_GEL
-                Me.OnTabSwitch(3)
+                Me.OnTabSwitch(DATA_CONTEXT_TAB_MOL_GEL)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
-                updateArgs(0) = CShort(3)
+                updateArgs(0) = DATA_CONTEXT_TAB_MOL_GEL
                 uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
             Case TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE
                 Me.ProcessUndoSave()
@@ -190,9 +190,9 @@ Partial Public NotInheritable Class CtrlDataContext
                 End If
                 Me.LaunchWFSignatureDialog(Interop.AgtESigDialog.WF_ESIG_MEANING.WF_ESIG_REVOKE)
             Case TALLALOR_CONTEXT_MENU_ITEM_METHOD_PROPERTIES
-                Me.OnTabSwitch(0)
+                Me.OnTabSwitch(DATA_CONTEXT_TAB_METHOD_PROPERTIES)
                 Dim updateArgs As Array = Array.CreateInstance(GetType(Object), 1)
-                updateArgs(0) = CShort(0)
+                updateArgs(0) = DATA_CONTEXT_TAB_METHOD_PROPERTIES
                 uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, updateArgs)
         End Select
     End Sub

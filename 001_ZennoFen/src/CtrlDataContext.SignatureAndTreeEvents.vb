@@ -408,23 +408,23 @@ Partial Public NotInheritable Class CtrlDataContext
         If CurrentType = TypeConstants.TYPE_CA Then
             updateArgs(0) = DATA_CONTEXT_TAB_CAPTION_CELL
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_TAB_CAPTION, updateArgs)
-            updateArgs(0) = CShort(5)
+            updateArgs(0) = DATA_CONTEXT_TAB_CELL_DUMMY
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, updateArgs)
         Else
             updateArgs(0) = DATA_CONTEXT_TAB_CAPTION_MOLECULAR
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_TAB_CAPTION, updateArgs)
-            updateArgs(0) = CShort(7)
+            updateArgs(0) = DATA_CONTEXT_TAB_RAW_DATA
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, updateArgs)
         End If
         If Not appContext.IsSecureMode Then
-            updateArgs(0) = CShort(0)
+            updateArgs(0) = DATA_CONTEXT_TAB_METHOD_PROPERTIES
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, updateArgs)
         End If
         If CurrentFileType = FileTypeConstants.FILE_TYPE_DATA Then
-            updateArgs(0) = CShort(6)
+            updateArgs(0) = DATA_CONTEXT_TAB_LOGBOOK
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SHOW_TAB, updateArgs)
         Else
-            updateArgs(0) = CShort(6)
+            updateArgs(0) = DATA_CONTEXT_TAB_LOGBOOK
             uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_HIDE_TAB, updateArgs)
         End If
         UpdateFeaturesWRTUserRole()
@@ -452,7 +452,7 @@ Partial Public NotInheritable Class CtrlDataContext
                     InvokeUIComp("gartevia.agtdisplayhtml")
                 ElseIf DataContextTree.FocusedNode.Level = 1 Then
                     SelectNode(DataContextTree.FocusedNode)
-                    ShowTabForSelectedFile(2)   'Always show Chip Summary for file nodes
+                    ShowTabForSelectedFile(DATA_CONTEXT_TAB_CHIP_SUMMARY)   'Always show Chip Summary for file nodes
                 Else
                     Dim fileNode As TreeListNode = DataContextTree.FocusedNode.ParentNode
                     ' Unselect nodes belonging to another file.

@@ -409,12 +409,12 @@ Partial Public Class CtrlDataContext
                         CurrentDisplayMode = ApplicationConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_SINGLE
                         ' The display mode is set to single before the tab switch so OnTabSwitch
                         ' already sees it.
-                        OnTabSwitch(CInt(DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM))
+                        OnTabSwitch(DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM)
 
                         Dim modeArgs As System.Array = System.Array.CreateInstance(GetType(Object), 1)
                         ' The tab id goes to the framework as a Short in a one-element Object
                         ' array.
-                        modeArgs(0) = CShort(DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM)
+                        modeArgs(0) = DATA_CONTEXT_TAB_MOL_ELECTROPHEROGRAM
                         uiFramework.Update(ApplicationConstants.EventTypes.eUIFW_EVENT_SET_CURRENT_TAB, modeArgs)
 
                     End Using
