@@ -396,7 +396,7 @@ Partial Public NotInheritable Class CtrlDataContext
                             aEventData(0) = Me.CurrentFileNode.ActiveSampleKey
                             ' cookie identifies this control to the UI container for direct
                             ' events.
-                            Me.uiContainer.SendEventToUIComp("agtuicompchipsummary.agtchipsummary", Me.cookie, 4003, aEventData)
+                            Me.uiContainer.SendEventToUIComp("agtuicompchipsummary.agtchipsummary", Me.cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_SAMPLE_CHANGED, aEventData)
 
                         Else
                             ' The corresponding data will be passed in as an array of VT_ARRAY | VT_VARIANT.

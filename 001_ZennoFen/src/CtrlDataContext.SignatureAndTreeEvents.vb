@@ -115,7 +115,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 DirectCast(appContext.RSManager, IRSM).Refresh()
                 ' Chip summary is told only for approve and reject, not for revoke.
                 If eWFSigType = WF_ESIG_MEANING.WF_ESIG_APPROVE Or eWFSigType = WF_ESIG_MEANING.WF_ESIG_REJECT Then
-                    uiContainer.SendEventToUIComp("agtuicompchipsummary.agtchipsummary", cookie, 3036, eventArgs)
+                    uiContainer.SendEventToUIComp("agtuicompchipsummary.agtchipsummary", cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_WF_FINIALIZED, eventArgs)
                 End If
                 With appContext.UIFWInteraction
                     .StatusBar.Text = ""

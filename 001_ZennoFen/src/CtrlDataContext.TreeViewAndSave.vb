@@ -230,12 +230,12 @@ Partial Public NotInheritable Class CtrlDataContext
             Dim roString As String = If(CType(CurrentAssay, IAssay).ReadOnlyMode = True, " (Read-Only)", "")
             captionData = Array.CreateInstance(GetType(Object), 1)
             captionData.SetValue(String.Format(" - {0}{1}", ApplicationConstants.TruncatePath(CurrentFileName, 100), roString), 0)
-            uiFramework.Update(7, captionData)
+            uiFramework.Update(Interop.AgtUIFramework.UIFMenuNotifyID.MainTitle, captionData)
         Else
             captionData = Array.CreateInstance(GetType(Object), 1)
             ' An empty entry removes the file part of the caption.
             captionData.SetValue("", 0)
-            uiFramework.Update(7, captionData)
+            uiFramework.Update(Interop.AgtUIFramework.UIFMenuNotifyID.MainTitle, captionData)
         End If
     End Sub
 
@@ -248,7 +248,7 @@ Partial Public NotInheritable Class CtrlDataContext
         Dim outArgs() As Object = New Object() {Nothing}
         ' Checks that the assay is in the active tab
         If assay Is CurrentAssay AndAlso isCurrentContext Then 'Checks that the data context control is in the active tab
-            uiContainer.NotifyUIComp(cookie, 3033, outArgs)
+            uiContainer.NotifyUIComp(cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_APPLY_CLICKED, outArgs)
             'prepare the UI Components so it will not interfere with the events that will be fired by
             'the vespucciDataContext events
         End If
@@ -348,7 +348,7 @@ Partial Public NotInheritable Class CtrlDataContext
                         If Not bClosing Then
                             trans.Rollback(Nothing)
                             If fileNode Is CurrentFileNode Then
-                                uiContainer.SendEventToAllUIComps(cookie, 3032, outArgs)
+                                uiContainer.SendEventToAllUIComps(cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_CHANGES_ROLLEDBACK, outArgs)
                                 ResetDirtyTabs()
                             End If
                         End If
@@ -405,10 +405,10 @@ Partial Public NotInheritable Class CtrlDataContext
                 ' dirty tabs are not reset.
                 If appContext.IsSecureMode Then
                     If (fileNode Is CurrentFileNode) Then
-                        uiContainer.SendEventToUIComp(currentProgId, cookie, 3034, outArgs)
+                        uiContainer.SendEventToUIComp(currentProgId, cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_CHANGES_COMMITTED, outArgs)
                     End If
                 ElseIf (fileNode Is CurrentFileNode) Then
-                    uiContainer.SendEventToAllUIComps(cookie, 3034, outArgs)
+                    uiContainer.SendEventToAllUIComps(cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_CHANGES_COMMITTED, outArgs)
                     ResetDirtyTabs()
                 End If
                 PromptForSignature = ProcessSaveFile(strFilePath, bSaveAs, strNewFileName)
@@ -470,7 +470,7 @@ Partial Public NotInheritable Class CtrlDataContext
                             If Not appContext.IsSecureMode Then
                                 ' Changes, commit them
                                 trans.Commit(Nothing)
-                                uiContainer.SendEventToAllUIComps(cookie, 3034, outArgs)
+                                uiContainer.SendEventToAllUIComps(cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_CHANGES_COMMITTED, outArgs)
                                 ResetDirtyTabs()
                             End If
                         End If
@@ -514,7 +514,7 @@ Partial Public NotInheritable Class CtrlDataContext
                                 BeginTransaction(agtVespucciDC, trans)
                                 Dim data As Array = Array.CreateInstance(GetType(Object), 1)
                                 data.SetValue(strNewFileName, 0)
-                                appContext.Update(cookie, 1015, data)
+                                appContext.Update(cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_ADD_ASSAY_IN_METHOD_CONTEXT, data)
                             End Using
                             appContext.UIFWInteraction.StatusBar.Text = ""
                             Exit Function
@@ -575,12 +575,12 @@ Partial Public NotInheritable Class CtrlDataContext
                         outArgs.SetValue(strNewFileName, 1) 'strNewFileName
                         outArgs.SetValue(False, 2) 'bIsProcessRFCData
 
-                        appContext.Update(cookie, 1008, outArgs)
+                        appContext.Update(cookie, Interop.AgtUIFramework.UIFMenuNotifyID.RemoveUIComp, outArgs)
 
                         Dim roString As String = If(CType(CurrentAssay, IAssay).ReadOnlyMode = True, " (Read-Only)", "")
                         outArgs = Array.CreateInstance(GetType(Object), 1)
                         outArgs.SetValue(String.Format(" - {0}{1}", ApplicationConstants.TruncatePath(Me.CurrentFileName, 100), roString), 0)
-                        uiFramework.Update(7, outArgs)
+                        uiFramework.Update(Interop.AgtUIFramework.UIFMenuNotifyID.MainTitle, outArgs)
                     End If
 
                     BeginTransaction(agtVespucciDC, trans)
@@ -611,7 +611,7 @@ Partial Public NotInheritable Class CtrlDataContext
         Using New Hourglass(Me)
             Dim outArgs() As Object = Nothing    'Don't log this event
             If (fileNode Is CurrentFileNode) Then
-                uiContainer.NotifyUIComp(cookie, 3035, outArgs)
+                uiContainer.NotifyUIComp(cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_CANCEL_CLICKED, outArgs)
             End If
 
             Dim trans As Transaction = fileNode.Transaction
@@ -642,10 +642,10 @@ Partial Public NotInheritable Class CtrlDataContext
 
             If appContext.IsSecureMode Then
                 If (fileNode Is CurrentFileNode) Then
-                    uiContainer.SendEventToUIComp(currentProgId, cookie, 3032, outArgs)
+                    uiContainer.SendEventToUIComp(currentProgId, cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_CHANGES_ROLLEDBACK, outArgs)
                 End If
             ElseIf (fileNode Is CurrentFileNode) Then
-                uiContainer.SendEventToAllUIComps(cookie, 3032, outArgs)
+                uiContainer.SendEventToAllUIComps(cookie, ApplicationConstants.EventTypes.eUIFW_EVENT_CHANGES_ROLLEDBACK, outArgs)
                 ResetDirtyTabs()
             End If
         End Using
