@@ -255,7 +255,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
         ' A file is dirty only when the transaction has been started and also holds at least one
         ' change.
-        Return assay.AgtVespucciDC.GetNumOfChangesInTransaction(3) > 0 And assay.AgtVespucciDC.TransactionStarted(3)
+        Return assay.AgtVespucciDC.GetNumOfChangesInTransaction(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT) > 0 And assay.AgtVespucciDC.TransactionStarted(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT)
     End Function
 
     Private Sub SendWindowsList(ByRef captionNames As Object, ByRef selectedItem As Object)
@@ -462,11 +462,11 @@ Partial Public NotInheritable Class CtrlDataContext
                     Dim outArgs() As Object = New Object() {Nothing}
                     ' The transaction is rolled back only when it has no changes. Unsigned commits
                     ' happen here only outside secure mode.
-                    If (assay.AgtVespucciDC.GetNumOfChangesInTransaction(3) = 0) And (assay.AgtVespucciDC.TransactionStarted(3) = True) Then
+                    If (assay.AgtVespucciDC.GetNumOfChangesInTransaction(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT) = 0) And (assay.AgtVespucciDC.TransactionStarted(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT) = True) Then
                         ' No changes, just roll it back to the beginning of the transaction
                         trans.Rollback(Nothing)
                     Else
-                        If (assay.AgtVespucciDC.GetNumOfChangesInTransaction(3) > 0) Then
+                        If (assay.AgtVespucciDC.GetNumOfChangesInTransaction(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT) > 0) Then
                             If Not appContext.IsSecureMode Then
                                 ' Changes, commit them
                                 trans.Commit(Nothing)
@@ -617,7 +617,7 @@ Partial Public NotInheritable Class CtrlDataContext
             Dim trans As Transaction = fileNode.Transaction
             Dim assay As Assay = fileNode.Assay
 
-            Dim numChanges As Integer = assay.AgtVespucciDC.GetNumOfChangesInTransaction(3)
+            Dim numChanges As Integer = assay.AgtVespucciDC.GetNumOfChangesInTransaction(DC_TRANSACTION_TYPE.DC_TRANS_PROPS_BIT)
             If (numChanges > 0) Then
                 Dim dlgSignature As Interop.AgtESigDialog.CAgtESigDialog
                 dlgSignature = New Interop.AgtESigDialog.CAgtESigDialog
