@@ -467,15 +467,15 @@ Partial Public NotInheritable Class CtrlDataContext
         logBookElement = CType(dc.Chipset.LogBook, Interop.AgtDataAccess.IDCDataElement)
         logBookNode = CType(logBookElement.XMLDOMNode, Interop.msxml4.IXMLDOMNode)
         ' The run log is shown from the first child of the chipset's logbook XML node.
-        logBookInfo.SetRunOrSystemLog("Run Log", 500010010, logBookNode.firstChild)
+        logBookInfo.SetRunOrSystemLog("Run Log", IDH_LOGBOOK_RUN_LOGBOOK, logBookNode.firstChild)
         If appContext.IsSecureMode Then
             Dim dcInfoObj As DCVersionInfo = New DCVersionInfoClass
             Dim auditTrailNode As Interop.msxml4.IXMLDOMNode
             Dim signatureLogNode As Interop.msxml4.IXMLDOMNode
             auditTrailNode = dcInfoObj.GetAuditTrail(dc, DC_TYPE.DC_TYPE_VESPUCCI_DC)
-            logBookInfo.SetAuditTrail("Audit Trail", 500000000, auditTrailNode)
+            logBookInfo.SetAuditTrail("Audit Trail", IDH_LOGBOOK_GENERAL, auditTrailNode)
             signatureLogNode = dcInfoObj.GetSignatureLog(dc, DC_TYPE.DC_TYPE_VESPUCCI_DC)
-            logBookInfo.SetSignatureLog("Signature Log", 500000000, signatureLogNode)
+            logBookInfo.SetSignatureLog("Signature Log", IDH_LOGBOOK_GENERAL, signatureLogNode)
         End If
         aEventData(0) = logBookInfo
         aValue(1) = CopyArray(aEventData)

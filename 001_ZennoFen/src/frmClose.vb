@@ -132,6 +132,6 @@ Friend Class frmClose
 	End Sub
 
     Private Sub frmClose_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
-        HtmlHelpControl1.HelpTopic = Convert.ToString(100090020)
+        HtmlHelpControl1.HelpTopic = Convert.ToString(ApplicationConstants.IDH_UI_FRAMEWORK_2100_EXPERT_CLOSE_DIALOG)
     End Sub
 End Class
