@@ -97,7 +97,7 @@ Friend Class Reporting
     ''' and ReportEnd does nothing.
     ''' </summary>
     Private Sub IAgtReporterCallBack_ReportStart() Implements AgtReportManager._IAgtReporterCallBack.ReportStart
-        mifcAgtAppContext.Update(0, 1009, System.Array.CreateInstance(GetType(Object), 0))
+        mifcAgtAppContext.Update(ApplicationConstants.NULL_IFW_PTR, ApplicationConstants.eUIFW_SaveCancelCursor, System.Array.CreateInstance(GetType(Object), 0))
         mbReportStarted = True
     End Sub
 
@@ -105,7 +105,7 @@ Friend Class Reporting
         ' Skips the end update when no start was recorded, so unmatched or repeated end calls
         ' are ignored.
         If Not mbReportStarted Then Exit Sub
-        mifcAgtAppContext.Update(0, 1010, System.Array.CreateInstance(GetType(Object), 0))
+        mifcAgtAppContext.Update(ApplicationConstants.NULL_IFW_PTR, ApplicationConstants.eUIFW_RestoreCursor, System.Array.CreateInstance(GetType(Object), 0))
         mbReportStarted = False
     End Sub
 
