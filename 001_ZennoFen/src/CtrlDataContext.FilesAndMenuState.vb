@@ -127,7 +127,7 @@ Partial Public NotInheritable Class CtrlDataContext
                     appContext.UIFWInteraction.Menu.Enable(TALLALOR_UI_FW_MENU_WINDOWS) = dataContextTreeRootNode.Nodes.Count > 0
 
                     'Add this file to the "Recent Files" list
-                    AddToRecentFileList(37, "RecentFile", 10, strFileName, Not blnSilentMode)
+                    AddToRecentFileList(Interop.AgtUIFramework.UIFMenuID.RecentFile, "RecentFile", 10, strFileName, Not blnSilentMode)
 
                 End Using
 

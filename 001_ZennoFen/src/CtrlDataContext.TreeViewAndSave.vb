@@ -562,9 +562,9 @@ Partial Public NotInheritable Class CtrlDataContext
                     ' Data files go into a list of 10 and assays into a list of 5. Other file
                     ' types are not recorded.
                     If (agtVespucciDC.Chipset.FileType = FileTypeConstants.FILE_TYPE_DATA) Then
-                        AddToRecentFileList(37, "RecentFile", 10, strNewFileName)
+                        AddToRecentFileList(Interop.AgtUIFramework.UIFMenuID.RecentFile, "RecentFile", 10, strNewFileName)
                     ElseIf (agtVespucciDC.Chipset.FileType = FileTypeConstants.FILE_TYPE_ASSAY) Then
-                        AddToRecentFileList(37, "RecentAssay", 5, strNewFileName)
+                        AddToRecentFileList(Interop.AgtUIFramework.UIFMenuID.RecentFile, "RecentAssay", 5, strNewFileName)
                     End If
 
 

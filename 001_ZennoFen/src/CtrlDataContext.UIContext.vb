@@ -118,7 +118,7 @@ Partial Public Class CtrlDataContext
 
             Call InitializeMenuForContext()
 
-            UpdateRecentFileMenu(37, "RecentFile", 10)
+            UpdateRecentFileMenu(Interop.AgtUIFramework.UIFMenuID.RecentFile, "RecentFile", 10)
             UpdateMenuItemsWRTUserRole()
 
             ' The acquisition blink timer restarts only while running files are tracked; Leave
