@@ -145,7 +145,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
         Dim dataFileCount As Integer
 
-        Dim comparisonFileCount As Integer
+        Dim notRunningFileCount As Integer
 
         Dim retFlag As Boolean = True
 
@@ -157,10 +157,10 @@ Partial Public NotInheritable Class CtrlDataContext
         ' below. It holds only while every key in mcollRunningFiles is also a child of the
         ' root node. A running path missing from the tree would leave the array too long, and
         ' one not counted would overflow it.
-        comparisonFileCount = (dataFileCount - mcollRunningFiles.Count)
+        notRunningFileCount = (dataFileCount - mcollRunningFiles.Count)
 
         'If there is something open then save it
-        If comparisonFileCount > 0 Then
+        If notRunningFileCount > 0 Then
 
             ' Outside secure mode every dirty file goes through the save-all prompt. In secure
             ' mode only the current UI component is prompted, and a decline shows
@@ -183,8 +183,8 @@ Partial Public NotInheritable Class CtrlDataContext
             Try
                 Using New Hourglass(Me)
 
-                    Dim allFiles(0 To comparisonFileCount - 1) As String
-                    Dim asfCtr As Integer = -1
+                    Dim allFiles(0 To notRunningFileCount - 1) As String
+                    Dim allFilesIndex As Integer = -1
 
                     ' The paths are copied out first and each node is looked up again by path.
                     ' That way no file is closed while the Nodes collection is being
@@ -192,8 +192,8 @@ Partial Public NotInheritable Class CtrlDataContext
                     For Each fileNode As DevExpress.XtraTreeList.Nodes.TreeListNode In dataContextTreeRootNode.Nodes
 
                         If Not mcollRunningFiles.ContainsKey(fileNode.FilePath) Then
-                            asfCtr = asfCtr + 1
-                            allFiles(asfCtr) = fileNode.FilePath
+                            allFilesIndex = allFilesIndex + 1
+                            allFiles(allFilesIndex) = fileNode.FilePath
 
                         End If
 
@@ -241,7 +241,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
         Dim dcAcqClass As Interop.AgtDataContainer.IAgtVespucciDC = fileNode.DataContainer()
         Dim docState As System.Windows.Forms.DialogResult
-        Dim strComment3 As String = ""
+        Dim strNewFileName As String = ""
 
         ' In secure mode the prompt and save are skipped, and SaveSelectSample2 works on the
         ' container as it stands.
@@ -261,7 +261,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
             End If
 
-            Me.ProcessSaveFile(strFileName, False, strComment3)
+            Me.ProcessSaveFile(strFileName, False, strNewFileName)
         End If
 
         'With 2.1, from 2.0 converted files user can select an experiment file and again
@@ -397,13 +397,13 @@ Partial Public NotInheritable Class CtrlDataContext
 
         ' The flag is True when the current file is NOT in the running set. Only then are the
         ' file items below enabled.
-        Dim tempFileRunning As Boolean = Not mcollRunningFiles.ContainsKey(CurrentFileName)
+        Dim fileNotRunning As Boolean = Not mcollRunningFiles.ContainsKey(CurrentFileName)
 
-        Dim strResult As Boolean = IsFileDirty(CurrentAssay)
+        Dim isDirty As Boolean = IsFileDirty(CurrentAssay)
 
         With appContext.UIFWInteraction.Menu
 
-            If tempFileRunning Then
+            If fileNotRunning Then
 
                 Dim agtDC As Interop.AgtDataContainer.IAgtVespucciDC
                 agtDC = CurrentAssay
@@ -428,8 +428,8 @@ Partial Public NotInheritable Class CtrlDataContext
 
                 ' Items 9 and 78 also need unsaved changes. With an experiment file that has
                 ' no edits they stay disabled.
-                .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVE) = blnEnable And strResult
-                .Enable(TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE) = blnEnable And strResult
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_SAVE) = blnEnable And isDirty
+                .Enable(TALLALOR_UI_FW_MENU_ITEM_UNDO_SAVE) = blnEnable And isDirty
             Else
                 .Enable(TALLALOR_UI_FW_MENU_ITEM_EXPORT) = False
                 .Enable(TALLALOR_UI_FW_MENU_ITEM_EXPORTTODB) = False
