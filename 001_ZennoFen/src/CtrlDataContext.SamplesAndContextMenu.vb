@@ -456,10 +456,10 @@ Partial Public NotInheritable Class CtrlDataContext
                             ' The print dialog runs between the rollback and the start of a new
                             ' transaction on the same Transaction object. Keep LaunchPrintDialog
                             ' between these two calls.
-                            Dim ltx As Transaction = objFileNode.Transaction()
-                            ltx.Rollback(Nothing)
+                            Dim printTransaction As Transaction = objFileNode.Transaction()
+                            printTransaction.Rollback(Nothing)
                             Me.LaunchPrintDialog(objFileNode)
-                            Me.BeginTransaction(Me.CurrentAssay, ltx)
+                            Me.BeginTransaction(Me.CurrentAssay, printTransaction)
 
                         Case menuItemOverlay
                             objTreeNode.Selected = Not objTreeNode.Selected
@@ -520,8 +520,8 @@ Partial Public NotInheritable Class CtrlDataContext
                 ' Therefore removal of callbacks should be carried out prior to release of Class Assay by GC.
                 'Release all container callbacks so the Close call doesn't attempt to close all the reporting windows
                 appContext.Update(cookie, Interop.AgtUIFramework.UIFMenuNotifyID.RemoveUIComp, objValues)
-                Dim lx As Transaction = fileNode.Transaction()
-                lx.Rollback(Nothing)
+                Dim fileTransaction As Transaction = fileNode.Transaction()
+                fileTransaction.Rollback(Nothing)
                 ' Only the file currently shown is bound to the RSManager; releasing it for
                 ' another file would unbind the visible one.
                 If (fileNode Is Me.CurrentFileNode) Then

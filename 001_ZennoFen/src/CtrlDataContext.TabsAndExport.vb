@@ -129,28 +129,28 @@ Partial Public NotInheritable Class CtrlDataContext
        Private Sub LaunchExportDialog()
            ' Export() can have different assay/dc objects if the TabId changes from one type to another
            ' Therefore, cache the assay during Export
-           Dim mdc As IAgtVespucciDC = CType(CurrentAssay, IAgtVespucciDC)
-           If mdc Is Nothing Then
+           Dim vespucciDC As IAgtVespucciDC = CType(CurrentAssay, IAgtVespucciDC)
+           If vespucciDC Is Nothing Then
                CodeSite.TraceError("This situation can never arise", TraceFlags.VespucciObjects)
                Exit Sub
            End If
 
            Try
-               Dim ex As New Export
+               Dim exportCallback As New Export
                Dim exporter As AgtCellularExport.IAgtExport
                Dim exporterCallback As AgtCellularExport.IAgtExportCallback
                Dim lRetVal As Boolean
 
                'following line added to init exporter callback class
-               ex.Init(mdc, uiContainer, appContext, appContext.UIFWInteraction)
+               exportCallback.Init(vespucciDC, uiContainer, appContext, appContext.UIFWInteraction)
 
 
                exporter = Nothing
                Try
                    ' Only cellular and molecular chipsets get an exporter.
-                   If mdc.Chipset.Type = TypeConstants.TYPE_CA Then
+                   If vespucciDC.Chipset.Type = TypeConstants.TYPE_CA Then
                        exporter = New AgtCellularExport.CAgtCellularExport
-                   ElseIf mdc.Chipset.Type = TypeConstants.TYPE_MO Then
+                   ElseIf vespucciDC.Chipset.Type = TypeConstants.TYPE_MO Then
                        exporter = New AgtMolecularExport.CAgtMolecularExport
                    End If
 
@@ -161,11 +161,11 @@ Partial Public NotInheritable Class CtrlDataContext
                    End If
 
                    If Not exporter Is Nothing Then
-                       exporterCallback = ex
+                       exporterCallback = exportCallback
                        ' The control's window handle is passed as a 32-bit value. The dialog is
                        ' shown only when Initialize returns True.
-                       lRetVal = exporter.Initialize(exporterCallback, appContext, mdc, Me.Handle.ToInt32)
-                       ex = exporterCallback
+                       lRetVal = exporter.Initialize(exporterCallback, appContext, vespucciDC, Me.Handle.ToInt32)
+                       exportCallback = exporterCallback
 
                        If lRetVal Then
                            ' DoExport runs only when the dialog returns True.

@@ -24,33 +24,33 @@ Partial Public NotInheritable Class CtrlDataContext
 
     Friend Sub CreateTreeView(ByVal assay As Assay, ByVal filePath As String, Optional ByVal blnSelectNode As Boolean = True)
 
-        Dim assayType As Int16
+        Dim assayImageIndex As Int16
 
         Dim agtVespucciDC As Interop.AgtDataContainer.IAgtVespucciDC = assay
 
         Dim chipset As IChipset = agtVespucciDC.Chipset
         With chipset
             If .Type() = TypeConstants.CHIPSET_TYPE_PLATE Then
-                assayType = 6
+                assayImageIndex = 6
             Else
                 'Select TimeAnalysis AssayManagement Icons based on the analysis class and sub class.
                 Select Case chipset.Chips.First().AssayHeader.Class
                     Case ClassConstants.CLASS_DNA
-                        assayType = 3
+                        assayImageIndex = 3
                     Case ClassConstants.CLASS_RNA, ClassConstants.CLASS_GX
-                        assayType = 5
+                        assayImageIndex = 5
                     Case ClassConstants.CLASS_PROTEIN
-                        assayType = 4
+                        assayImageIndex = 4
                     Case ClassConstants.CLASS_ADULTERATION_ASSAY
-                        assayType = 8
+                        assayImageIndex = 8
                 End Select
 
                 ' This runs after the class Select Case, so this subclass overrides the
-                ' class-based icon. If no case matches, assayType stays 0. Only the first chip's
+                ' class-based icon. If no case matches, assayImageIndex stays 0. Only the first chip's
                 ' header is checked.
                 If chipset.Chips.First().AssayHeader.SubClass = _
                     SubClassConstants.SUBCLASS_LIPID_NSC Then
-                    assayType = 7
+                    assayImageIndex = 7
                 End If
             End If
         End With
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class CtrlDataContext
         BeginTransaction(agtVespucciDC, trans)
 
         'Create the filename root node
-        Dim fileNode As TreeListNode = Me.DataContextTree.AppendNode(New Object() {Path.GetFileName(filePath), filePath, Path.GetFileName(filePath), filePath, assay, trans}, dataContextTreeRootNode.Id, assayType, assayType, assayType)
+        Dim fileNode As TreeListNode = Me.DataContextTree.AppendNode(New Object() {Path.GetFileName(filePath), filePath, Path.GetFileName(filePath), filePath, assay, trans}, dataContextTreeRootNode.Id, assayImageIndex, assayImageIndex, assayImageIndex)
 
         'Create a node for the first sample
         Dim firstSampleNode As TreeListNode = Me.DataContextTree.AppendNode(New Object() {"All Samples", -1}, fileNode.Id, 0, 0, 0)
@@ -504,12 +504,12 @@ Partial Public NotInheritable Class CtrlDataContext
                             Using New Hourglass(Me)
                                 agtVespucciDC.Save("")
 
-                                Dim assay1 As Assay = New Assay
-                                Dim dc As Interop.AgtDataContainer.IAgtVespucciDC = assay1
+                                Dim assayCopy As Assay = New Assay
+                                Dim dc As Interop.AgtDataContainer.IAgtVespucciDC = assayCopy
                                 dc.Open(strFileName)
                                 dc.PurgeTransactions()
                                 dc.Save(strNewFileName)
-                                assay1.ReleaseDC()
+                                assayCopy.ReleaseDC()
 
                                 BeginTransaction(agtVespucciDC, trans)
                                 Dim data As Array = Array.CreateInstance(GetType(Object), 1)

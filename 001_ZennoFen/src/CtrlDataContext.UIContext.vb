@@ -446,7 +446,7 @@ Partial Public Class CtrlDataContext
     End Sub
 
     Private Sub HandleOverlayEvents(ByVal lngEventType As Integer, ByRef args As System.Array)
-        Dim file As TreeListNode = Nothing
+        Dim sampleNode As TreeListNode = Nothing
         Dim node As TreeListNode
         Dim subnode As TreeListNode
 
@@ -460,10 +460,10 @@ Partial Public Class CtrlDataContext
            lngEventType = ApplicationConstants.AgtVespucciUIFrameworkEventTypes.UIFW_NODE_SELECTION_END Then
 
             ' args(0) must be the key of a direct child of the current file node; if no child
-            ' matches, file stays Nothing before Selected is set.
+            ' matches, sampleNode stays Nothing before Selected is set.
             For Each node In CurrentFileNode.Nodes
                 If node.Key = System.Convert.ToInt32(args.GetValue(0)) Then
-                    file = node
+                    sampleNode = node
                     Exit For
                 End If
             Next
@@ -475,11 +475,11 @@ Partial Public Class CtrlDataContext
                 ' The selection comes from the overlay side, so it is applied while
                 ' TemporaryEventDisabler holds events off for the tree and this control.
                 Using New TemporaryEventDisabler(DataContextTree, Me)
-                    file.Selected = True
+                    sampleNode.Selected = True
                 End Using
             Case ApplicationConstants.AgtVespucciUIFrameworkEventTypes.UIFW_NODE_SELECTION_END
                 Using New TemporaryEventDisabler(DataContextTree, Me)
-                    file.Selected = True
+                    sampleNode.Selected = True
                 End Using
             Case ApplicationConstants.AgtVespucciUIFrameworkEventTypes.UIFW_SELECTION_OVERLAY_RESET
                 For Each subnode In CurrentFileNode.Nodes
