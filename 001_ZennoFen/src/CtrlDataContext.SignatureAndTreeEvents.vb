@@ -278,15 +278,15 @@ Partial Public NotInheritable Class CtrlDataContext
     ''' containers. OpenSubKey returns Nothing if the CLSID key does not exist yet.
     ''' </summary>
     <ComRegisterFunction()> Private Shared Sub ComRegister(ByVal t As Type)
-        Dim s As String
+        Dim clsidKeyPath As String
         Dim key As Microsoft.Win32.RegistryKey
         Dim subKey As Microsoft.Win32.RegistryKey
         Dim typeLibGuid As Guid
         Dim asm As System.Reflection.Assembly
-        Dim name As System.Version
+        Dim assemblyVersion As System.Version
         Dim versionText As String
-        s = "CLSID\\" & t.GUID.ToString("B")
-        key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(s, True)
+        clsidKeyPath = "CLSID\\" & t.GUID.ToString("B")
+        key = Microsoft.Win32.Registry.ClassesRoot.OpenSubKey(clsidKeyPath, True)
 
         key.CreateSubKey("Control").Close()
 
@@ -298,21 +298,21 @@ Partial Public NotInheritable Class CtrlDataContext
         subKey.SetValue("", typeLibGuid.ToString("B"))
         subKey = key.CreateSubKey("Version")
         asm = t.Assembly
-        name = asm.GetName.Version
-        versionText = String.Format("{0}.{1}", name.Major, name.Minor)
+        assemblyVersion = asm.GetName.Version
+        versionText = String.Format("{0}.{1}", assemblyVersion.Major, assemblyVersion.Minor)
         If versionText = "0.0" Then versionText = "1.0"
         subKey.SetValue("", versionText)
     End Sub
 
     <ComUnregisterFunction()> Private Shared Sub ComUnregister(ByVal t As Type)
-        Dim s As String
-        s = "CLSID\\" & t.GUID.ToString("B")
+        Dim clsidKeyPath As String
+        clsidKeyPath = "CLSID\\" & t.GUID.ToString("B")
         ' Deletes the whole CLSID key, including the subkeys added at registration.
-        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(s)
+        Microsoft.Win32.Registry.ClassesRoot.DeleteSubKeyTree(clsidKeyPath)
     End Sub
 
     Private Sub ToolTipController1_GetActiveObjectInfo(sender As Object, e As DevExpress.Utils.ToolTipControllerGetActiveObjectInfoEventArgs) Handles ToolTipController1.GetActiveObjectInfo
-        Dim tree As TreeList, info As TreeListHitInfo, ti As TreeListCellToolTipInfo, s As String
+        Dim tree As TreeList, info As TreeListHitInfo, cellToolTipInfo As TreeListCellToolTipInfo, tooltipText As String
         If Not TypeOf e.SelectedControl Is TreeList Then Return
         tree = CType(e.SelectedControl, TreeList)
         If tree IsNot DataContextTree Then Return
@@ -320,9 +320,9 @@ Partial Public NotInheritable Class CtrlDataContext
         If info.HitInfoType = HitInfoType.Cell Then
             ' The cell object identifies the tooltip, so moving to another cell shows that node's
             ' text.
-            ti = New TreeListCellToolTipInfo(info.Node, info.Column, Nothing)
-            s = info.Node.Tooltip()
-            e.Info = New DevExpress.Utils.ToolTipControlInfo(ti, s)
+            cellToolTipInfo = New TreeListCellToolTipInfo(info.Node, info.Column, Nothing)
+            tooltipText = info.Node.Tooltip()
+            e.Info = New DevExpress.Utils.ToolTipControlInfo(cellToolTipInfo, tooltipText)
         End If
     End Sub
 
