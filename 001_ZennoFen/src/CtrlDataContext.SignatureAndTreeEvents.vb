@@ -259,7 +259,6 @@ Partial Public NotInheritable Class CtrlDataContext
     ''' out of range.
     ''' </summary>
     Private Shared Function CreateOneBasedArray(ByVal elementType As Type, ByVal length As Integer) As Array
-        Dim arr As Array
         Dim indices As System.Array = System.Array.CreateInstance(GetType(System.Int32), 1)
 
         indices(0) = 1
@@ -267,10 +266,8 @@ Partial Public NotInheritable Class CtrlDataContext
         Dim Lengths As System.Array = System.Array.CreateInstance(GetType(System.Int32), 1)
         Lengths(0) = length
 
-        arr = System.Array.CreateInstance(elementType, DirectCast(Lengths, Integer()), _
+        Return System.Array.CreateInstance(elementType, DirectCast(Lengths, Integer()), _
                                           DirectCast(indices, Integer()))
-
-        Return arr
     End Function
 
     ''' <summary>
@@ -394,8 +391,7 @@ Partial Public NotInheritable Class CtrlDataContext
 
         ' If the user cancels the save prompt, focus stays where it is.
         If bPrompt Then
-            Dim b As Boolean = PromptForSaveOfCurrentUIComp("", False, False, False)
-            e.CanFocus = b
+            e.CanFocus = PromptForSaveOfCurrentUIComp("", False, False, False)
         Else
             e.CanFocus = True
         End If

@@ -243,8 +243,7 @@ Partial Public NotInheritable Class CtrlDataContext
                Else
                    ' Tree events are suspended only while the file node is selected. Using ends
                    ' the disabler even if SelectNode throws.
-                   Dim eventDisabler As New TemporaryEventDisabler(DataContextTree, Me)
-                   Using eventDisabler
+                   Using New TemporaryEventDisabler(DataContextTree, Me)
                        SelectNode(CurrentFileNode)
                    End Using
                End If
@@ -519,7 +518,6 @@ Class Export
 	Private Shared Function CreateOneBasedArray(ByVal elementType As Type, ByVal length As Integer) As System.Array
 		Dim lowerBounds As System.Array
 		Dim orderedLengths As System.Array
-		Dim oneBasedArray As System.Array
 
 		lowerBounds = Array.CreateInstance(GetType(Integer), 1)
 		lowerBounds(0) = 1
@@ -527,8 +525,7 @@ Class Export
 		orderedLengths = Array.CreateInstance(GetType(Integer), 1)
 		orderedLengths(0) = length
 
-		oneBasedArray = Array.CreateInstance(elementType, orderedLengths, lowerBounds)
-		Return oneBasedArray
+		Return Array.CreateInstance(elementType, orderedLengths, lowerBounds)
 	End Function
 
 	Private Sub InvokeUIComp(ByVal progId As String, ByRef events As System.Array, ByRef arguments As System.Array)

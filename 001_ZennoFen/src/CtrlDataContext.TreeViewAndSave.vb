@@ -382,8 +382,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 ' open. SaveFileAs has already run by this point.
                 If StrComp(ApplicationConstants.GetFileExtension(strNewFileName), "xsy", CompareMethod.Text) = 0 And Not appContext.IsSecureMode Then
                     If bDataChanged Then
-                        Dim strconfirmation$ = "In order to create an assay from a data file you need to save your changes. Do you want to proceed?"
-                        Dim Result As DialogResult = MessageBox.Show(strconfirmation, "2100 Expert", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                        Dim Result As DialogResult = MessageBox.Show("In order to create an assay from a data file you need to save your changes. Do you want to proceed?", "2100 Expert", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                         If Result = DialogResult.No Then
                             Return True
                         End If

@@ -250,7 +250,6 @@ Partial Public Class CtrlDataContext
 
     Private Sub Leave(ByRef blnCancel As Boolean) Implements IAgtUIContext.Leave
 
-        Dim retVal As Boolean
         Dim args() As Integer
         Dim objVals() As Object
         Try
@@ -260,8 +259,7 @@ Partial Public Class CtrlDataContext
             ' every open file is offered for saving. Either way, answering Cancel sets blnCancel
             ' and keeps this context active.
             If appContext.IsSecureMode And Not (CurrentAssay Is Nothing) Then
-                retVal = PromptForSaveOfCurrentUIComp("", False, False, False)
-                If Not (retVal) Then
+                If Not PromptForSaveOfCurrentUIComp("", False, False, False) Then
                     'user clicks on the CANCEL Button
                     blnCancel = True
 
