@@ -46,7 +46,7 @@ Partial Public NotInheritable Class CtrlDataContext
                     ' Tag is True only for the child whose key equals the acquiring well.
                     ' WellIDAcquiring of -1 means no well is acquiring, and then every child gets
                     ' False.
-                    childNode.Tag = CBool(activeWellKey <> -1) AndAlso (childNode.Key = activeWellKey)
+                    childNode.Tag = (activeWellKey <> -1) AndAlso (childNode.Key = activeWellKey)
                 Next
             Next
 
@@ -281,7 +281,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 ' the value of each event.
                 aEventType = CreateOneBasedArray(GetType(Integer), 1)
                 aEventType(1) = ApplicationConstants.EventTypes.eUIFW_EVENT_SHOW_SIGNALS
-                aEventData(0) = CType(If(Me.mcollRunningFiles.ContainsKey(Me.CurrentFileName), ApplicationConstants.AgtVespucciRunTypes.eRUNNING_FILE, ApplicationConstants.AgtVespucciRunTypes.eSTATIC_FILE), ApplicationConstants.AgtVespucciRunTypes)
+                aEventData(0) = If(Me.mcollRunningFiles.ContainsKey(Me.CurrentFileName), ApplicationConstants.AgtVespucciRunTypes.eRUNNING_FILE, ApplicationConstants.AgtVespucciRunTypes.eSTATIC_FILE)
                 aValue(1) = CopyArray(aEventData)
                 Me.uiContainer.InvokeUIComp(sProgID, aEventType, aValue, AgtUIContainerTypes.eCONTAINER_TOOLBAR)
             Else

@@ -128,7 +128,7 @@ Friend Class Reporting
 
             ' VB array bounds are upper bounds, so this holds Length + 1 slots: the images,
             ' plus one slot for the grid-mode flag.
-            Dim tMethodParameters(CInt(objVarImageArray.Length)) As [Object]
+            Dim tMethodParameters(objVarImageArray.Length) As [Object]
 
             ' Reads objVarImageArray from index 0, so the incoming array must be zero-based.
             ' After the loop intCount equals Length, which is the first free slot. Example: 3
@@ -224,7 +224,7 @@ Friend Class Reporting
             objVarArgsArray = CreateOneBasedArray(GetType(Object), 1)
             objVarIDs(1) = ApplicationConstants.EventTypes.eUIFW_EVENT_GET_TABLE_FOR_PRINT
 
-            Dim tMethodParameters(CInt(objVarTableArray.Length)) As [Object]
+            Dim tMethodParameters(objVarTableArray.Length) As [Object]
 
             For intCount = 0 To CShort(objVarTableArray.Length - 1)
                 tMethodParameters(intCount) = objVarTableArray(intCount)
