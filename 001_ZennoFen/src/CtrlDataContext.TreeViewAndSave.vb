@@ -64,12 +64,12 @@ Partial Public NotInheritable Class CtrlDataContext
         Dim fileNode As TreeListNode = Me.DataContextTree.AppendNode(New Object() {Path.GetFileName(filePath), filePath, Path.GetFileName(filePath), filePath, assay, trans}, dataContextTreeRootNode.Id, assayImageIndex, assayImageIndex, assayImageIndex)
 
         'Create a node for the first sample
-        Dim firstSampleNode As TreeListNode = Me.DataContextTree.AppendNode(New Object() {"All Samples", -1}, fileNode.Id, 0, 0, 0)
+        Dim firstSampleNode As TreeListNode = Me.DataContextTree.AppendNode(New Object() {"All Samples", -1}, fileNode.Id, Node_IMG_ALL_SAMPLE, Node_IMG_ALL_SAMPLE, 0)
         'Create the sample nodes
         Dim sampleData As Interop.AgtDataContainer.ISample
         ' Sample nodes come only from the first chip's first file.
         For Each sampleData In chipset.Chips.First.Files.First.Samples
-            Me.DataContextTree.AppendNode(New Object() {CreateSampleNodeName(sampleData), sampleData.Index, CreateSampleNodeName(sampleData)}, fileNode.Id, 1, 1, 0)
+            Me.DataContextTree.AppendNode(New Object() {CreateSampleNodeName(sampleData), sampleData.Index, CreateSampleNodeName(sampleData)}, fileNode.Id, Node_IMG_SINGLE_SAMPLE, Node_IMG_SINGLE_SAMPLE, 0)
         Next sampleData
 
         CurrentDisplayMode = ApplicationConstants.AgtVespucciDisplayModeTypes.UIFW_DISPLAY_MODE_GRID
