@@ -16,7 +16,7 @@ Friend Class Reporting
     Private Const ASSAY_CLASS As String = "AssayClass"
     Private Const ASSAY_TYPE As String = "AssayType"
     Private Const LADDERID As String = "LadderId"
-    Private Const SMAEAR_SPECIFIED As String = "SmearSpecified"
+    Private Const SMEAR_SPECIFIED As String = "SmearSpecified"
 
     Private Const PRODUCT_INFO As String = "ProductInfo"
     Private Const PRODUCT_VERSION As String = "ProductVersion"
