@@ -40,7 +40,7 @@ Friend Class CAssayAnalysisProgress
 			varValue = System.Array.CreateInstance(GetType(Object), 1)
 			varValue(0) = True
 			' Finishing sends True in a one-element array; starting sends False.
-			mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_OR_DISABLE_MAIN_MENU, varValue)
+			mifcAgtUIFramework.Update(Interop.AgtUIFramework.AgtUIFrameworkCommand.Command_SetAnalysisStatus, varValue)
 		Catch e As Exception
 			modAppConstants.ShowError(e)
 		End Try
@@ -52,7 +52,7 @@ Friend Class CAssayAnalysisProgress
 		Try
 			varValue = System.Array.CreateInstance(GetType(Object), 1)
 			varValue(0) = False
-			mifcAgtUIFramework.Update(modAppConstants.AgtVespucciEventTypes.eUIFW_EVENT_ENABLE_OR_DISABLE_MAIN_MENU, varValue)
+			mifcAgtUIFramework.Update(Interop.AgtUIFramework.AgtUIFrameworkCommand.Command_SetAnalysisStatus, varValue)
 		Catch e As Exception
 			modAppConstants.ShowError(e)
 		End Try
