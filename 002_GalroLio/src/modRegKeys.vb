@@ -309,7 +309,7 @@ Module modRegKeys
     Friend Const REGVAL_STR_DATAFILES As String = "DataFiles"
     Friend Const REGVAL_STR_VALIDATIONFILES As String = "ValidationFiles"
     Friend Const REGVAL_STR_DIAGNOSISFILES As String = "DiagnosisFiles"
-    'JIRA-315:User Management:Diagnosis Software:AutoLogin/Logout+LockAsk
+    'User Management:Diagnosis Software:AutoLogin/Logout+LockAsk
     Friend Const REGVAL_STR_RECENTFILE As String = "RecentFile"
     ''' <summary>
     ''' Numbered slots run from 1 to 10 and share their stem with REGVAL_STR_RECENTFILE, which is
