@@ -253,7 +253,6 @@ Partial Public Class CtrlDataContext
         Dim args() As Integer
         Dim objVals() As Object
         Try
-            isCurrentContext = False
 
             ' Secure mode with an open assay asks about the current UI component only; otherwise
             ' every open file is offered for saving. Either way, answering Cancel sets blnCancel
@@ -278,6 +277,8 @@ Partial Public Class CtrlDataContext
             uiContainer.PrepareForExitOfCurrentUIComp(blnCancel)
 
             If blnCancel Then Exit Sub
+
+            isCurrentContext = False
 
             args = Nothing
             objVals = Nothing
