@@ -229,6 +229,7 @@ Partial Public NotInheritable Class CtrlDataContext
         Dim aValue As Array
         Dim vespucciDC As IAgtVespucciDC
         Dim currentChipset As IChipset
+        Dim sampleViewInvoked As Boolean = False
 
         ' Set the initial values.
         aEventType = Nothing
@@ -363,6 +364,7 @@ Partial Public NotInheritable Class CtrlDataContext
                     ' The sample-view component gets sample key, display mode and, where set, the
                     ' comparison flag. The simple container was given its context just above.
                     Me.uiContainer.InvokeUIComp(sProgID, aEventType, aValue, AgtUIContainerTypes.eCONTAINER_TOOLBAR)
+                    sampleViewInvoked = True
 
                 Else
                     ' No other control currently needs parameters
@@ -426,8 +428,8 @@ Partial Public NotInheritable Class CtrlDataContext
                     'we need each controls name to not change in order for the links to still work.  if the call was generic this would not
                     'be possible thus we make a specialized function for the call to the ui framework to display this component.
                     Me.InvokeUICompLogbook()
-                Else
-                    ' Every component that reaches this line is invoked here without event arrays.
+                ElseIf Not sampleViewInvoked Then
+                    ' Components other than the sample views are invoked here without event arrays.
                     Me.uiContainer.InvokeUIComp(sProgID, Nothing, Nothing, AgtUIContainerTypes.eCONTAINER_TOOLBAR)
                 End If
             End If
