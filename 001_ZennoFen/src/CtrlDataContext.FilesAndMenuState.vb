@@ -168,14 +168,14 @@ Partial Public NotInheritable Class CtrlDataContext
             If Not appContext.IsSecureMode Then
                 blnUserSavesIfReq = Me.ProcessSaveAllFiles(True)
                 If Not blnUserSavesIfReq Then
-                    Return retFlag
+                    Return False
 
                 End If
             Else
                 blnUserSavesIfReq = Me.PromptForSaveOfCurrentUIComp("", False, False, False)
                 If Not blnUserSavesIfReq Then
                     MessageBox.Show(errorMessageOnCancelChanges, "2100 Expert", MessageBoxButtons.OK, MessageBoxIcon.Information)
-                    Return retFlag
+                    Return False
                 End If
 
             End If
