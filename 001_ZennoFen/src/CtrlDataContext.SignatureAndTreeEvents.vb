@@ -289,16 +289,20 @@ Partial Public NotInheritable Class CtrlDataContext
 
         subKey = key.CreateSubKey("MiscStatus")
         subKey.SetValue("", "131457")
+        subKey.Close()
 
         subKey = key.CreateSubKey("TypeLib")
         typeLibGuid = System.Runtime.InteropServices.Marshal.GetTypeLibGuidForAssembly(t.Assembly)
         subKey.SetValue("", typeLibGuid.ToString("B"))
+        subKey.Close()
         subKey = key.CreateSubKey("Version")
         asm = t.Assembly
         assemblyVersion = asm.GetName.Version
         versionText = String.Format("{0}.{1}", assemblyVersion.Major, assemblyVersion.Minor)
         If versionText = "0.0" Then versionText = "1.0"
         subKey.SetValue("", versionText)
+        subKey.Close()
+        key.Close()
     End Sub
 
     <ComUnregisterFunction()> Private Shared Sub ComUnregister(ByVal t As Type)
@@ -360,7 +364,7 @@ Partial Public NotInheritable Class CtrlDataContext
     Private Sub DataContextTree_DragEnter(ByVal sender As Object, ByVal e As DragEventArgs) Handles DataContextTree.DragEnter
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             ' Only file drops are accepted, so DragDrop always receives a file list.
-            e.Effect = DragDropEffects.Move
+            e.Effect = DragDropEffects.Copy
         Else
             e.Effect = DragDropEffects.None
         End If
