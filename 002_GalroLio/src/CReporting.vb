@@ -1277,7 +1277,9 @@ Friend Class CReporting
             ' gives 192 by 96 pixels.
             objTallalorGraph.PEcopybitmaptofile(lngWidth / VB6.TwipsPerPixelX, lngHeight / VB6.TwipsPerPixelY, strImageFilename)
 
-            retImage = System.Drawing.Image.FromFile(strImageFilename)
+            Using imgFromFile As Drawing.Image = System.Drawing.Image.FromFile(strImageFilename)
+                retImage = New Bitmap(imgFromFile)
+            End Using
 
         Catch ex As Exception
             retImage = Nothing
@@ -1288,6 +1290,7 @@ Friend Class CReporting
         Finally
             ifcGraph.Reset()
             frmSignals.Close()
+            If strImageFilename <> String.Empty Then File.Delete(strImageFilename)
         End Try
 
         Return retImage
