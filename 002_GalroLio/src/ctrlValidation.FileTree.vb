@@ -389,7 +389,9 @@ Partial Public NotInheritable Class ctrlValidation
 
         ' parentNode must not be Nothing, since its child count is read at once.
         If parentNode.Nodes.Count > 0 Then
-            Return treValidationContext.AppendNode(New Object() {strDisplayText, strNodeKey}, FindNode(treValidationContext, parentNode.FirstNode.GetKey).ParentNode.Id, 0, 0, -1)
+            Dim theAddedNode As TreeListNode = treValidationContext.AppendNode(New Object() {strDisplayText, strNodeKey}, FindNode(treValidationContext, parentNode.FirstNode.GetKey).ParentNode.Id, 0, 0, -1)
+            treValidationContext.SetNodeIndex(theAddedNode, 0)
+            Return theAddedNode
         Else
             Return treValidationContext.AppendNode(New Object() {strDisplayText, strNodeKey}, FindNode(treValidationContext, parentNode.GetKey).Id, 0, 0, -1)
         End If

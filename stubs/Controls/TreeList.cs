@@ -265,6 +265,21 @@ namespace DevExpress.XtraTreeList
             return node;
         }
 
+        // Moves a node to the given position among its siblings; the focus stays where it was.
+        public void SetNodeIndex(TreeListNode node, int index)
+        {
+            suppress_++;
+            try
+            {
+                (node.ParentNode == null ? Nodes : node.ParentNode.Nodes).Move(node, index);
+                SelectedNode = focused_?.View;
+            }
+            finally
+            {
+                suppress_--;
+            }
+        }
+
         public void BeginUnboundLoad()
         {
             BeginUpdate();
@@ -734,6 +749,14 @@ namespace DevExpress.XtraTreeList.Nodes
             node.Attached = true;
             views_.Add(node.View);
             tree_.RefreshNode(node);
+        }
+
+        internal void Move(TreeListNode node, int index)
+        {
+            List.Remove(node);
+            List.Insert(index, node);
+            views_.Remove(node.View);
+            views_.Insert(index, node.View);
         }
 
         // Removes the node (with its children) from the tree, from whichever collection holds it.
