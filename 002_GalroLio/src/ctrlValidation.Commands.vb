@@ -356,14 +356,16 @@ Partial Public NotInheritable Class ctrlValidation
             ' The array is sent with notification 2001 in this fixed order: Nothing, the DAQ
             ' object, the current file's DiagDC, the selected instrument's connection, then the FS
             ' provider. Keep the positions unchanged.
-            varOtherControls = New Object() {Nothing, m_clsDAQ, mcollOpenFiles(mlngCurrentFileID).DiagDC, marrInstruConn(mintSelectedInstruNo), m_clsFSProvider}
+            varOtherControls = New Object() {Nothing, m_clsDAQ, mcollOpenFiles(mlngCurrentFileID).DiagDC, If(mintSelectedInstruNo <> -1, marrInstruConn(mintSelectedInstruNo), INVALID_CONNECTION), m_clsFSProvider}
 
             mifcAgtUIContainer.NotifyUIComp(mlngCookie, AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED, varOtherControls)
 
         End If
 
         'retrieve cartridge type for later visibility processing
-        m_cartridgeType = GetCartridgeType(marrInstruConn(mintSelectedInstruNo), m_clsDAQ, mifcAppContext.Registry)
+        If mintSelectedInstruNo <> -1 Then
+            m_cartridgeType = GetCartridgeType(marrInstruConn(mintSelectedInstruNo), m_clsDAQ, mifcAppContext.Registry)
+        End If
 
         'keep track of newly selected instrument
         With treValidationContext.Nodes
