@@ -98,9 +98,10 @@ Partial Public Class ctrlValidation
 
         validFileInfo = Nothing
         ' Exit For leaves the first file flagged as a new verification in validFileInfo. The
-        ' Nothing check below covers an empty collection.
+        ' loop leaves Nothing when no file is, so the check below also covers an empty collection.
         For Each validFileInfo In mcollOpenFiles.Values
             If validFileInfo.IsNewValidation Then Exit For
+            validFileInfo = Nothing
         Next
 
         If validFileInfo Is Nothing Then
@@ -166,6 +167,7 @@ Partial Public Class ctrlValidation
         ' Same search for the new verification file as in RemoveHWTestNodeChildren.
         For Each validFileInfo In mcollOpenFiles.Values
             If validFileInfo.IsNewValidation Then Exit For
+            validFileInfo = Nothing
         Next
 
         If validFileInfo Is Nothing Then
