@@ -53,6 +53,7 @@ Module modMigrateDiagnoseFile
             mdocDoc.save(strTemp)
             OnDemandMigrateDiagnoseFile = strTemp
         Else
+            System.IO.File.Delete(strTemp)
             OnDemandMigrateDiagnoseFile = ""
         End If
 
