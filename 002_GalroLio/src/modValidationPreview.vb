@@ -293,7 +293,10 @@ Module modValidationPreview
         'Need to grab the version info
         Dim VersionNode As Interop.msxml4.IXMLDOMNode = ifcDC.VersionInfo
         'Remove the version numbered 0
-        Dim ChildVersionNode As Interop.msxml4.IXMLDOMNode = VersionNode.selectSingleNode("Version[Number = '0']")
+        Dim ChildVersionNode As Interop.msxml4.IXMLDOMNode = Nothing
+        If VersionNode Is Nothing = False Then
+            ChildVersionNode = VersionNode.selectSingleNode("Version[Number = '0']")
+        End If
         If ChildVersionNode Is Nothing = False Then
             VersionNode.removeChild(ChildVersionNode)
         End If
