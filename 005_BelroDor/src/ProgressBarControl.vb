@@ -88,6 +88,7 @@ Public Class ProgressBarControl
             ' This check runs for every task id, not just imaging, so any task reaching its
             ' maximum clears and disables the bar.
             If actVal = maxVal Then
+                prgRunProgress.Minimum = 0
                 prgRunProgress.Value = 0
                 EnableProgressBar = False
             End If
