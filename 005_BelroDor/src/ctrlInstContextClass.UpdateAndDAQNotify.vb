@@ -413,7 +413,7 @@ Partial Public NotInheritable Class ctrlInstContextClass
         Try
             Dim rslt As DialogResult
             ' The user's answer is passed straight back to the server for this connection.
-            rslt = MessageBox.Show(strPrompt, strTitle, MessageBoxButtons.OKCancel, MessageBoxIcon.Question)
+            rslt = MessageBox.Show(strPrompt, strTitle, CType(nButtons And &H7, MessageBoxButtons), MessageBoxIcon.Question)
             ' The Windows.Forms.DialogResult type returns same values as the VB6 constants:
             m_DAQ.UserInteractionReply(hconn, rslt)
         Catch ex As Exception
