@@ -106,11 +106,13 @@ Public Class TallalorDisplayHTML
         ' Also add the MiscStatus flags
         Dim subKey As Microsoft.Win32.RegistryKey = regKey.CreateSubKey("MiscStatus")
         subKey.SetValue("", "131457")
+        subKey.Close()
 
         ' Register the type library
         subKey = regKey.CreateSubKey("TypeLib")
         Dim tlid As Guid = System.Runtime.InteropServices.Marshal.GetTypeLibGuidForAssembly(t.Assembly)
         subKey.SetValue("", tlid.ToString("B"))
+        subKey.Close()
 
         ' Register the control version
         subKey = regKey.CreateSubKey("Version")
@@ -124,6 +126,8 @@ Public Class TallalorDisplayHTML
         End If
 
         subKey.SetValue("", verStr)
+        subKey.Close()
+        regKey.Close()
     End Sub
 
     <System.Runtime.InteropServices.ComUnregisterFunction()> _
