@@ -1311,6 +1311,7 @@ ErrorExit:
         Else
             ProcessSaveAllFiles = False
         End If
+        dlgClose.Dispose()
     End Function
 
     '******************************************************************************
@@ -1857,9 +1858,11 @@ ErrorHandler:
         ' control so let's do the same
         subKey = regKey.CreateSubKey("MiscStatus")
         subKey.SetValue("", "131457")
+        subKey.Close()
         subKey = regKey.CreateSubKey("TypeLib")
         typelibGuid = System.Runtime.InteropServices.Marshal.GetTypeLibGuidForAssembly(t.Assembly)
         subKey.SetValue("", typelibGuid.ToString("B"))
+        subKey.Close()
         subKey = regKey.CreateSubKey("Version")
         Dim v As System.Version = t.Assembly.GetName.Version
         Dim s As String = String.Format("{0}.{1}", v.Major, v.Minor)
@@ -1868,6 +1871,8 @@ ErrorHandler:
             s = "1.0"
         End If
         subKey.SetValue("", s)
+        subKey.Close()
+        regKey.Close()
     End Sub
 
     <Runtime.InteropServices.ComUnregisterFunction()> _
