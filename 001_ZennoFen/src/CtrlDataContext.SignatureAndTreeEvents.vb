@@ -249,6 +249,7 @@ Partial Public NotInheritable Class CtrlDataContext
                 Else
                     bResult = False
                 End If
+                closeForm.Dispose()
             End If
         End If
         Return bResult
