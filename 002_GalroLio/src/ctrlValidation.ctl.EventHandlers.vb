@@ -466,6 +466,7 @@ Partial Public NotInheritable Class ctrlValidation
 
         subRegKey = regkey.CreateSubKey("MiscStatus")
         subRegKey.SetValue("", STATUS)
+        subRegKey.Close()
 
         'Next create the TypeLib entry
         ' Also, to avoid being added to the 'Programmable' category.  
@@ -482,6 +483,7 @@ Partial Public NotInheritable Class ctrlValidation
         ' Points the control at the type library generated for its assembly.
         typeLibGuid = System.Runtime.InteropServices.Marshal.GetTypeLibGuidForAssembly(t.Assembly)
         subRegKey.SetValue("", typeLibGuid.ToString("B"))
+        subRegKey.Close()
 
         'Optional - but a good idea anyway: create the Version entry
         subRegKey = regkey.CreateSubKey("Version")
@@ -492,6 +494,8 @@ Partial Public NotInheritable Class ctrlValidation
         ' if major/minor are 0 then don't put a Version subkey.
         If strVersion = "0.0" Then strVersion = "1.0"
         subRegKey.SetValue("", strVersion)
+        subRegKey.Close()
+        regkey.Close()
 
     End Sub
 
