@@ -52,6 +52,7 @@ Partial Public NotInheritable Class ctrlValidation
                     If pValidFileInfo.IsNewValidation Then
                         Exit For
                     End If
+                    pValidFileInfo = Nothing
                 Next
 
                 If Not pValidFileInfo Is Nothing Then
