@@ -155,8 +155,11 @@ Public Class DataContextTests
         Click(0, 0)
         Assert.Equal("agtuicompchipsummary.agtchipsummary", LastInvoked().ProgId)
 
+        Dim before As Integer = shell.Invocations.Count
         Click(0, 0, 2)
         Assert.Equal("agtuicompelectropherogram.agtuicompepg", LastInvoked().ProgId)
+        ' A sample view is invoked once, with its sample key and display mode.
+        Assert.Single(shell.Invocations.Skip(before), Function(i) i.ProgId = "agtuicompelectropherogram.agtuicompepg")
         Dim sampleView As Host.Shell.Invocation = shell.Invocations.Last(Function(i) i.ProgId = "agtuicompelectropherogram.agtuicompepg" AndAlso i.Events IsNot Nothing)
         Assert.Equal(CInt(Root().Nodes(0).Nodes(2)(1)), CInt(CType(CType(sampleView.EventParams, Array).GetValue(1), Array).GetValue(0)))
         Assert.Contains(shell.Invocations, Function(i) i.ProgId = "agtuicompchipimage.agtchipimage")
@@ -286,6 +289,9 @@ Public Class DataContextTests
         Stubs.AnswerQueue.Enqueue("Cancel")
         Assert.False(shell.SwitchTo(other))
         Assert.True(IsDirty())
+        ' The context stays current: its tab commands still switch the view.
+        Menu(455)
+        Assert.Equal("agtuicompgelcontrol.agtuicompgel", LastInvoked().ProgId)
 
         ' No leaves the context and rolls the changes back.
         Stubs.AnswerQueue.Enqueue("No")
