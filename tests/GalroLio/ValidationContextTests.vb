@@ -279,6 +279,15 @@ Public Class ValidationContextTests
     End Sub
 
     <Fact>
+    Public Sub ANewVerificationIsListedAboveTheOpenFiles()
+        Start()
+        Stubs.AnswerQueue.Enqueue(shell.Setting("ValidationTestXML"))
+        Menu(8)
+        NewVerification(0)
+        Assert.Equal(Path.GetFileName(shell.Setting("ValidationTestXML")), CStr(Tree.Nodes(0).Nodes(1).GetValue(0)))
+    End Sub
+
+    <Fact>
     Public Sub PassedTestShowsPassedAndTheReportShowsTheFailure()
         ' Test 20 looks for a file that is not installed: one software test passes, one fails.
         Dim testSet As String = Path.Combine(folder, "tests.xml")
