@@ -7,7 +7,7 @@
 // - its start and end are those of the peak, or, when peak bounds were set, of the bound peak nearest to it;
 // - with none in the window the fragment is not found and spans the window around the expected time.
 // correctPeakFragment moves a found fragment's peak time to the highest signal point between its start and end.
-// Compiled into the analysis assembly (003_AgilentBioanalyzerAnalysis/src/Analysis.csproj).
+// Compiled into the analysis assembly (src/Analysis/Analysis.csproj).
 using System;
 using BplDataContainer;
 

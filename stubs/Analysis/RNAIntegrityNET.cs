@@ -7,7 +7,7 @@
 // - anomaly scores: 5S, fast, inter, precursor, post and pre region area / T; ribosomal ratio = 28S / 18S area;
 //   unseen = share of T outside the 5S, fast, 18S, inter and 28S regions; baseline = difference of the mean raw
 //   signal in the pre and post regions relative to the highest processed point above the niveau.
-// Compiled into the analysis assembly (003_AgilentBioanalyzerAnalysis/src/Analysis.csproj).
+// Compiled into the analysis assembly (src/Analysis/Analysis.csproj).
 using System;
 
 namespace Agilent.Bioanalyzer.Analysis.Fragments.Integrity
