@@ -44,24 +44,24 @@ Namespace Interfaces
             Dim connectionPoint As System.Runtime.InteropServices.ComTypes.IConnectionPoint
             connectionPoint = Nothing
             ' The Guid constructor used below accepts only an array of exactly 16 bytes.
-            Dim tmp0 As Byte() = New Byte(15) {}
-            tmp0(0) = &H16
-            tmp0(1) = &HB1
-            tmp0(2) = &H1E
-            tmp0(3) = &H29
-            tmp0(4) = &H73
-            tmp0(5) = &HEA
-            tmp0(6) = &HB6
-            tmp0(7) = &H48
-            tmp0(8) = &HA1
-            tmp0(9) = &HB1
-            tmp0(10) = &H90
-            tmp0(11) = &H7F
-            tmp0(12) = &HCE
-            tmp0(13) = 192
-            tmp0(14) = 21
-            tmp0(15) = 205
-            Dim IID_ICtrlDataContext_Event As New Guid(tmp0)
+            Dim iidBytes As Byte() = New Byte(15) {}
+            iidBytes(0) = &H16
+            iidBytes(1) = &HB1
+            iidBytes(2) = &H1E
+            iidBytes(3) = &H29
+            iidBytes(4) = &H73
+            iidBytes(5) = &HEA
+            iidBytes(6) = &HB6
+            iidBytes(7) = &H48
+            iidBytes(8) = &HA1
+            iidBytes(9) = &HB1
+            iidBytes(10) = &H90
+            iidBytes(11) = &H7F
+            iidBytes(12) = &HCE
+            iidBytes(13) = 192
+            iidBytes(14) = 21
+            iidBytes(15) = 205
+            Dim IID_ICtrlDataContext_Event As New Guid(iidBytes)
             ' The connection point comes back through the ByRef argument.
             m_ConnectionPointContainer.FindConnectionPoint(IID_ICtrlDataContext_Event, connectionPoint)
             m_ConnectionPoint = connectionPoint
