@@ -1306,15 +1306,12 @@ Friend Class CReporting
 
         Dim arrayIndices As Array = System.Array.CreateInstance(GetType(Integer), 1)
         Dim arrayLength As Array
-        Dim array1 As Array
 
         arrayIndices(0) = 1
         arrayLength = System.Array.CreateInstance(GetType(Integer), 1)
         arrayLength(0) = length
 
-        array1 = CType(Array.CreateInstance(type, arrayLength, arrayIndices), Array)
-
-        Return array1
+        Return Array.CreateInstance(type, arrayLength, arrayIndices)
     End Function
 
 #Region " IDisposable Support "
