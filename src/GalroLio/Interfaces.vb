@@ -36,8 +36,8 @@ Partial Public Class Interfaces
 		''' <summary>
 		''' Throws InvalidCastException if the object is not a connection point container.
 		''' </summary>
-		Public Sub New(ByVal obj1 As Object)
-			m_ConnectionPointContainer = CType(obj1, System.Runtime.InteropServices.ComTypes.IConnectionPointContainer)
+		Public Sub New(ByVal connectionPointContainer As Object)
+			m_ConnectionPointContainer = CType(connectionPointContainer, System.Runtime.InteropServices.ComTypes.IConnectionPointContainer)
 		End Sub
 
 		Private Sub Init()

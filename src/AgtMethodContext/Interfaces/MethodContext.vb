@@ -44,10 +44,10 @@ Namespace Interfaces
         Private m_ConnectionPoint As System.Runtime.InteropServices.ComTypes.IConnectionPoint
         Private m_ConnectionPointContainer As System.Runtime.InteropServices.ComTypes.IConnectionPointContainer
 
-        Public Sub New(ByVal obj1 As Object)
+        Public Sub New(ByVal connectionPointContainer As Object)
             MyBase.New()
-            ' The implicit conversion throws if obj1 is not an IConnectionPointContainer.
-            m_ConnectionPointContainer = obj1
+            ' The implicit conversion throws if connectionPointContainer is not an IConnectionPointContainer.
+            m_ConnectionPointContainer = connectionPointContainer
         End Sub
 
         Public Sub Dispose() Implements System.IDisposable.Dispose

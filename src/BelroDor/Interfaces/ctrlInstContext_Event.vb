@@ -52,12 +52,12 @@ Namespace Interfaces
         '''  Construct an instance, caching away the Connection Point
         '''  Container
         ''' </summary>
-        ''' <param name="obj1"></param>
+        ''' <param name="connectionPointContainer"></param>
         ''' <remarks></remarks>
-        Public Sub New(ByVal obj1 As Object)
-            ' Throws InvalidCastException if obj1 does not implement IConnectionPointContainer.
+        Public Sub New(ByVal connectionPointContainer As Object)
+            ' Throws InvalidCastException if connectionPointContainer does not implement IConnectionPointContainer.
             ' The connection point itself is looked up later, in Init.
-            m_ConnectionPointContainer = CType(obj1, IConnectionPointContainer)
+            m_ConnectionPointContainer = CType(connectionPointContainer, IConnectionPointContainer)
 
         End Sub
 

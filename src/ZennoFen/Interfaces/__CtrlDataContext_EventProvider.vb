@@ -14,11 +14,11 @@ Namespace Interfaces
         Dim m_ConnectionPoint As System.Runtime.InteropServices.ComTypes.IConnectionPoint
         Dim m_ConnectionPointContainer As System.Runtime.InteropServices.ComTypes.IConnectionPointContainer
 
-        Public Sub New(ByVal obj1 As Object)
+        Public Sub New(ByVal connectionPointContainer As Object)
             MyBase.New()
             ' Option Strict Off makes this a run-time conversion, so an argument that does not
             ' implement IConnectionPointContainer fails here with an InvalidCastException.
-            m_ConnectionPointContainer = obj1
+            m_ConnectionPointContainer = connectionPointContainer
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
