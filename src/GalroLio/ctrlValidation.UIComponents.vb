@@ -279,8 +279,8 @@ NextStep:    'Clean End of function. The function is structured to avoid Exit Fu
             args(0) = m_ifcDlgMgr 'ClassReference
             args(1) = m_clsDAQ 'ClassReference
             args(2) = mcollOpenFiles.Item(mlngCurrentFileID).DiagDC
-            ' mintSelectedInstruNo must be a valid index into marrInstruConn, or this line throws.
-            args(3) = marrInstruConn(mintSelectedInstruNo)
+            ' With no instrument selected (-1) the connection goes out as INVALID_CONNECTION.
+            args(3) = If(mintSelectedInstruNo <> -1, marrInstruConn(mintSelectedInstruNo), INVALID_CONNECTION)
             args(4) = m_clsFSProvider
             events(1) = AgtVespucciEventTypes.eUIFW_EVENT_DISPLAYMODE_CHANGED
             eventparams(1) = CopyArray(args)

@@ -44,7 +44,7 @@ Partial Public NotInheritable Class ctrlValidation
             End If
 
             pValidFileInfo = Nothing
-            If hConn = marrInstruConn(mintSelectedInstruNo) Then
+            If mintSelectedInstruNo <> -1 AndAlso hConn = marrInstruConn(mintSelectedInstruNo) Then
 
                 ' Exit For leaves pValidFileInfo on the first open file marked as a new
                 ' validation.
@@ -173,7 +173,7 @@ Partial Public NotInheritable Class ctrlValidation
 
             If marrInstruConn Is Nothing Then Throw New ApplicationException("marrInstruConn is Nothing")
 
-            If hConn = marrInstruConn(mintSelectedInstruNo) Then
+            If mintSelectedInstruNo <> -1 AndAlso hConn = marrInstruConn(mintSelectedInstruNo) Then
                 If m_clsDAQ Is Nothing Then Throw New ApplicationException("m_clsDAQ is Nothing")
 
                 ' Assigning the DAQ object to this interface queries it for IDAQInstrumentState.
