@@ -130,6 +130,11 @@ Public Class ValidationContextTests
         NewVerification(1)
         ' Instrument test 30 (execution engine 4) needs the molecular licence, which the stand-in refuses.
         Assert.Equal(New List(Of Integer) From {1, 10, 11, 20}, ShownTests())
+        ' Choosing no instrument (-1) again shows no error box, which would take this answer.
+        Stubs.AnswerQueue.Enqueue("OK")
+        shell.SendToCurrent(EnumAgtUIEventType.AGT_UI_REL_DATA_CATEGORY_CHECKED, New Object() {New Object() {"Instrument/Cartridge"}, CShort(0), CShort(-1)})
+        Pump()
+        Assert.True(Stubs.AnswerQueue.TryDequeue(Nothing))
     End Sub
 
     <Fact>
