@@ -207,6 +207,9 @@ namespace Analysis.Tests
             Assert.Equal(10, regions.Length);
             Assert.Equal(new[] { 19f, 68f }, new[] { regions[0], regions[9] });
             Assert.Equal(regions.OrderBy(v => v), regions);
+            // A yeast or plant large subunit (25S) bounds the same region as 28S.
+            DataFile yeast = Analysed(c => c.Setpoints().DAMFragment2[Ch].FragmentSelectionSetpoints.ItemAt(3).FragmentType = FragmentTypeConstant.Region25S);
+            Assert.Equal(regions, yeast.Results(1).DARFragment[Ch].RegionEndpoints);
             Assert.Equal(total * 150 / file.Results(0).DARIntegrator[Ch].TotalArea,
                 file.Results(1).DARConcentration[Ch].TotalConcentration, 2);
         }

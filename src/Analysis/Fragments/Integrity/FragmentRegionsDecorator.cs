@@ -57,13 +57,13 @@ namespace Agilent.Bioanalyzer.Analysis.Fragments.Integrity
                         break;
                     case FragmentTypeConstant.Region16S:
                     case FragmentTypeConstant.Region18S:
-                    case FragmentTypeConstant.Region25S:
-                        // 16S, 18S and 25S all fill one slot, just as 23S, 26S and 28S fill the
+                        // 16S and 18S fill one slot, just as 23S, 25S, 26S and 28S fill the
                         // other.
                         region16Sor18SStart = fragment.StartTime;
                         region16Sor18SEnd = fragment.EndTime;
                         break;
                     case FragmentTypeConstant.Region23S:
+                    case FragmentTypeConstant.Region25S:
                     case FragmentTypeConstant.Region26S:
                     case FragmentTypeConstant.Region28S:
                         region23Sor28SStart = fragment.StartTime;
