@@ -90,6 +90,29 @@ namespace Analysis.Tests
             }
         }
 
+        /// <summary>
+        /// With one ladder size there is one mapping and so no section: piecewise alignment warns (4603) and falls
+        /// back, as for a section that deviates too much.
+        /// </summary>
+        [Fact]
+        public void PiecewiseAlignmentWithOneLadderPeakWarnsAndFallsBack()
+        {
+            string text = System.IO.File.ReadAllText(DataFilePath).Replace("PiecewiseAlignment=\"false\"", "PiecewiseAlignment=\"true\"");
+            int start = text.IndexOf("<LadderPeakDefinition Key=\"2\"", StringComparison.Ordinal);
+            text = text.Remove(start, text.IndexOf("</LadderPeaks>", StringComparison.Ordinal) - start);
+            string copy = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Analysis.Tests.OneLadderPeak.xad");
+            System.IO.File.WriteAllText(copy, text);
+            try
+            {
+                DataFile file = Open(copy, null).Chipset.Chips.First().Files.First();
+                Assert.Contains(file.Sample(0).Errors, e => e.Code == 4603 && e.Severity == SeverityConstant.Severity_Warning);
+            }
+            finally
+            {
+                System.IO.File.Delete(copy);
+            }
+        }
+
         [Fact]
         public void NoiseWindowsStartAtTheSignalWhenTheAnalysisRangeStartsAtZero()
         {

@@ -181,8 +181,12 @@ namespace Agilent.Bioanalyzer.Analysis.Transformations
         /// </summary>
         private bool AlignmentSectionsAreFeasible()
         {
-            // Indexes element 0 without a count check, so an empty section list throws here rather
-            // than returning false.
+            // A single mapping gives no section, and no section cannot align anything.
+            if (this.alignmentSections.Count == 0)
+            {
+                return false;
+            }
+
             var prev = this.alignmentSections[0];
 
             foreach (var section in this.alignmentSections)
