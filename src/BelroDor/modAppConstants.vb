@@ -205,7 +205,7 @@ Module modAppConstants
     ''' <param name="path"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function FolderSize(ByRef path As String) As Integer
+    Public Function FolderSize(ByRef path As String) As Long
         Dim files() As String
         ' Only files directly in the folder are counted; subfolders are ignored. A missing folder
         ' throws DirectoryNotFoundException, and an empty folder gives 0.
@@ -213,12 +213,10 @@ Module modAppConstants
 
         Dim file As String
         Dim info As System.IO.FileInfo
-        Dim totalSize As Integer = 0
+        Dim totalSize As Long = 0
 
         For Each file In files
             info = New System.IO.FileInfo(file)
-            ' FileInfo.Length is a Long narrowed into an Integer total. A total above
-            ' 2,147,483,647 bytes raises OverflowException.
             totalSize += info.Length
         Next
         Return totalSize

@@ -188,6 +188,14 @@ Public Class InstrumentContextTests
 
     <Fact>
     Public Sub Run_OnTheSimulatedInstrument_WritesACompleteDataFile()
+        ' Older packet files of 3 GB in all, above the 100 MB limit: the run's end deletes them, oldest first.
+        Dim packets As String = Path.Combine(folder, "Data", "Packets")
+        Directory.CreateDirectory(packets)
+        For Each name As String In {"old1.pck", "old2.pck"}
+            Using stream As FileStream = IO.File.Create(Path.Combine(packets, name))
+                stream.SetLength(1536L * 1024 * 1024)
+            End Using
+        Next
         Start()
         Connect()
         Dim dataFile As String = StartRunBehindLicenceCheck()
@@ -204,7 +212,7 @@ Public Class InstrumentContextTests
         Dim samples = run.Chipset.Chips.First().Files.First().Samples
         Assert.True(samples.Count > 0)
         Assert.All(Enumerable.Range(0, samples.Count), Sub(i) Assert.True(samples.ItemAt(i).DataStatus.FinishedDataAcq))
-        Assert.True(IO.File.Exists(Path.Combine(folder, "Data", "Packets", Path.GetFileNameWithoutExtension(dataFile) & ".pck")))
+        Assert.Equal({Path.GetFileNameWithoutExtension(dataFile) & ".pck"}, Directory.GetFiles(packets).Select(Function(f) Path.GetFileName(f)))
         ' After the run the pane is free again with its assay reopened.
         Assert.Equal("", Pane().DataFile)
         Assert.Equal(assayFile, Pane().AssayFile)
