@@ -65,7 +65,7 @@ Friend Class RecoveryDialog
 
                 Dim serialNum As String = ""
                 Dim hConn As Integer
-                Dim isRunning As Boolean
+                Dim isRunning As Boolean = False
                 If validRunPrefs Then
                     ' After a DAQ crash, no connection is attempted. The saved record is cleared
                     ' and each run is shown as aborted.
