@@ -148,9 +148,9 @@ StartRunErr:
                     Call UpdateInstNodeImage(clsInstInfo, DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
                 End If
 
-                ' This overwrites the text UpdateInstNodeImage has just written, so a
-                ' disconnected node always reads "Demo".
-                .TreeNode(VisibleTextColumn.AbsoluteIndex) = "Demo"
+                ' Only the demo node (port 0) reads "Demo"; others keep the text that
+                ' UpdateInstNodeImage has just written.
+                If .Port = 0 Then .TreeNode(VisibleTextColumn.AbsoluteIndex) = "Demo"
             End If
             If blnIsCurrentInstPane Then
                 Call UpdateStatusBarText(DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
@@ -565,9 +565,9 @@ StartRunErr:
 
             ' UpdateUIOnSampleChange reads the selected pane's assay, which must be set at
             ' this point.
-            If Not m_Assay Is Nothing Then
+            If Not m_clsCurrentInstPaneInfo.IAssayPtr Is Nothing Then
                 If lngRunState <> DataAcqServer.DAQS_RUN_STATE.DAQS_ABORTED Then
-                    Call UpdateUIOnSampleChange(lngRunState, m_Assay.WellIDAcquiring)
+                    Call UpdateUIOnSampleChange(lngRunState, m_clsCurrentInstPaneInfo.IAssayPtr.WellIDAcquiring)
                 End If
             End If
         End If
