@@ -320,12 +320,12 @@ errHandler:
                 End If
 
                 Select Case eventArgs.tool.Name
-                    ' Both branches work on the current file, not on the node that was clicked.
+                    ' Both branches save the file of the node that was clicked.
                     Case menuItemSave
                         If mifcAppContext.IsSecureMode Then
-                            PromptForSaveOfCurrentUIComp()
+                            PromptForSaveOfCurrentUIComp(strFileName)
                         Else
-                            ProcessSaveFile(Me.CurrentFileName)
+                            ProcessSaveFile(strFileName)
                         End If
                     Case menuItemClose
                         If Not PromptForSaveOfCurrentUIComp(strFileName, True, , True) Then

@@ -189,6 +189,25 @@ Public Class MethodContextTests
         Menu(78)
     End Sub
 
+    <Fact>
+    Public Sub TreePopupSaveSavesTheFileThatWasRightClicked()
+        Dim first As String = CopyAssay("first.xsy")
+        Dim second As String = CopyAssay("second.xsy")
+        Start()
+        Menu(13001, first)
+        Rename("Popup")
+        Menu(13001, second)
+        Const hidden As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        ' A right click focuses the first file's node without making it current; then Save is chosen in its popup.
+        GetType(Control).GetMethod("OnMouseDown", hidden).Invoke(Tree(), New Object() {New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+        Tree().FocusedNode = Node("Root/1")
+        Dim state As Object = context.GetType().GetProperty("mclsContextState", hidden).GetValue(context)
+        Dim bar As AxInterop.Actbar2.AxActiveBar2 = CType(state.GetType().GetProperty("m_ifcContextMenuActiveBar", hidden).GetValue(state), AxInterop.Actbar2.AxActiveBar2)
+        Dim click As [Delegate] = CType(GetType(AxInterop.Actbar2.AxActiveBar2).GetField("ToolClick", hidden).GetValue(bar), [Delegate])
+        click.DynamicInvoke(bar, New AxInterop.Actbar2.IActiveBar2Events_ToolClickEvent(bar.Bands("AGT_CONTEXT_MENU").Tools("AGT_CONTEXT_MENU_ITEM_SAVE")))
+        Assert.Equal("Popup", SavedSampleName(first))
+    End Sub
+
     ' ---- 4. close ----
 
     <Fact>
