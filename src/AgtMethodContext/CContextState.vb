@@ -898,7 +898,7 @@ errHandler:
         If System.IO.File.Exists(strFileName) Then
             fs = New Interop.scrrun.FileSystemObject
 
-            txtStream = fs.OpenTextFile(strFileName, Interop.scrrun.IOMode.ForWriting, False)
+            txtStream = fs.OpenTextFile(strFileName, Interop.scrrun.IOMode.ForAppending, False)
             txtStream.Close()
         End If
 
