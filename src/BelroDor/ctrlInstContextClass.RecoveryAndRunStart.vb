@@ -262,7 +262,8 @@ Partial Public NotInheritable Class ctrlInstContextClass
                 UpdateInstNodeImage(clsInstPane, DataAcqServer.DAQS_RUN_STATE.DAQS_OFFLINE)
             End If
 
-            clsInstPane.TreeNode.Item(Me.VisibleTextColumn.AbsoluteIndex) = "Demo"
+            ' As in TerminateConnection, only the demo node (port 0) reads "Demo".
+            If clsInstPane.Port = 0 Then clsInstPane.TreeNode.Item(Me.VisibleTextColumn.AbsoluteIndex) = "Demo"
 
         End If
 
